@@ -1,0 +1,21 @@
+Namespace EA7
+  ''' <summary>
+  ''' Mark methods with this attribute to register this method as a field list provider.
+  ''' </summary>
+  Public Class FieldListProviderAttribute
+    Inherits Attribute
+
+    Private mGuid As String
+
+    Public ReadOnly Property FieldListProvGuid() As String
+      Get
+        Return mGuid
+      End Get
+    End Property
+
+    Public Sub New(sGuid As String)
+      ' Stored as given, with no format check. Nothing is accepted too.
+      mGuid = sGuid
+    End Sub
+  End Class
+End Namespace
