@@ -51,7 +51,7 @@ Namespace ServerControls
     Private Sub PartSelectButton_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRender
       ' Built in PreRender so that id, type and callback values set during page events are used.
       ' The API result is emitted as client script.
-      Dim sUrl As String = NetCommunity.Current.Navigation.GetPartEditURL(PartId, PartTypeId, CallbackFunctionName, CallbackContext)
+      Dim sUrl As String = API.NetCommunity.Current.Navigation.GetPartEditURL(PartId, PartTypeId, CallbackFunctionName, CallbackContext)
       ' Return false is appended so the click only opens the dialog and never posts back.
       Me.OnClientClick = sUrl & "return false;"
 

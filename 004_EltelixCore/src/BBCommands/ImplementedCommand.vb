@@ -5,7 +5,7 @@ Namespace BBCommands
     ' classes that inheirit from this command and overriden commands are not 
     ' initialized unless they are created explicitly.  This is to avoid unncesssary
     ' BBCommand implementations.
-    Public Class ImplementedCommand
+    <Serializable()> Public Class ImplementedCommand
         Inherits BBCommand
         ''' <summary>
         ''' Merges the commands registered under one category and ID into a single command. mList

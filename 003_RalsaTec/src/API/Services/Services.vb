@@ -3,10 +3,9 @@ Imports RalsaTec.Interfaces.Services
 Namespace API.Services
     Public MustInherit Class Services
         ''' <summary>
-        ''' Being the default property, it can be read by indexing a Services object directly with
-        ''' the key and secret. Both parameters default to Nothing.
+        ''' Read with the application key and secret. Both parameters default to Nothing.
         ''' </summary>
-        Default Public MustOverride ReadOnly Property Facebook(Optional ByVal ApplicationKey As String = Nothing, Optional ByVal ApplicationSecret As String = Nothing) As Facebook
+        Public MustOverride ReadOnly Property Facebook(Optional ByVal ApplicationKey As String = Nothing, Optional ByVal ApplicationSecret As String = Nothing) As Facebook
     End Class
 
     ''' <summary>
