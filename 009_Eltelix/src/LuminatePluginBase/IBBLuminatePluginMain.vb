@@ -1,0 +1,17 @@
+Imports Eltelix.PIA.RE7.BBInterfaces
+
+Namespace LuminatePluginBase
+    ''' <summary>
+    ''' What the host's COM class (PluginHost) calls on the plug-in that PluginLoader loads.
+    ''' </summary>
+    Public Interface IBBLuminatePluginMain
+        ReadOnly Property DocumentName As String
+        Sub Init(ByVal sc As IBBSessionContext)
+        Sub OnInit(ByRef oREHost As IBBShellHost)
+        Sub OnPluginInfoInit(ByVal oSC As IBBSessionContext)
+        Sub Load(ByRef oDoc As Object)
+        Function CurrentUserHasPluginRights(Optional ByVal checkUserSecurity As Boolean = True) As Boolean
+        Sub CloseDown(Optional ByVal skipCommitTransactions As Boolean = False)
+        Sub HandleException(ex As Exception, MsgBoxTitle As String, Optional IsBulkProcessing As Boolean = False)
+    End Interface
+End Namespace
