@@ -726,4 +726,185 @@ Partial Public Class frm_Transaction_Main
 
 #End Region
 
+#Region "Helpers"
+
+    ''' <summary>
+    ''' The grid of the tab on show. Nothing once the grids are freed.
+    ''' </summary>
+    Private Function CurrentGrid() As AxGridWrapper
+        If TabControl1.SelectedTab Is TabPage_Linked Then
+            Return GridLinkedTransactions
+        ElseIf TabControl1.SelectedTab Is TabPage_Matched Then
+            Return GridMatchedTransactions
+        ElseIf TabControl1.SelectedTab Is TabPage_Unmatched Then
+            Return GridUnmatchedTransactions
+        End If
+        Return GridTransactions
+    End Function
+
+    Private Sub SetSelectedRow(ByVal iRow As Integer)
+        miSelectedRow = iRow
+    End Sub
+
+    ''' <summary>
+    ''' Checks or clears the row check box of every row of the grid.
+    ''' </summary>
+    Private Sub SelectAll(ByVal bSelect As Boolean, ByVal grid As AxGridWrapper)
+        If grid Is Nothing Then Exit Sub
+        For iRow As Integer = 1 To grid.RowCount
+            grid.setText(iRow, miGridOffset, CInt(bSelect))
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Loads the transactions of the given IDs, from startIndex on, into transactions.
+    ''' </summary>
+    Private Sub GetTransactions(ByVal startIndex As Integer, ByVal transactions As List(Of Transaction), ByVal ids As List(Of Integer))
+        For i As Integer = startIndex To ids.Count - 1
+            transactions.Add(New Transaction(Plugin, moTransactionType, ids(i)))
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' IDs of the rows whose check box is ticked in the grid.
+    ''' </summary>
+    Private Function GetCheckedTransactionIDs(ByVal grid As AxGridWrapper) As List(Of Integer)
+        Dim ids As New List(Of Integer)
+        For iRow As Integer = 1 To grid.RowCount
+            If CBool(grid.getText(iRow, miGridOffset)) Then
+                ids.Add(CInt(grid.getText(iRow, moDS.GridRowLocation_PrimaryKey + miGridOffset)))
+            End If
+        Next
+        Return ids
+    End Function
+
+    ''' <summary>
+    ''' Reloads the lists. Nothing is reloaded when the user keeps the open transaction.
+    ''' </summary>
+    Private Sub RefreshForm()
+        If CloseActiveControl(True, True) Then
+            BuildForm()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' The editor rejected its transaction.
+    ''' </summary>
+    Private Sub TransactionDeletedChanged(ByVal bMarkDeleted As Boolean, ByVal bClose As Boolean)
+        Try
+            If bMarkDeleted AndAlso moCurrentNetComTransaction IsNot Nothing Then
+                moCurrentNetComTransaction.Delete()
+            End If
+        Catch ex As Exception
+            Plugin.HandleException(ex, Plugin.SessionContext.MsgBoxCaption, False)
+        End Try
+        If bClose Then
+            CloseActiveControl(False, True)
+            RefreshForm()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' The editor completed its transaction.
+    ''' </summary>
+    Private Sub TransactionProcessChanged(ByVal bMarkAsProcessed As Boolean, ByVal bClose As Boolean)
+        If bMarkAsProcessed AndAlso moCurrentNetComTransaction IsNot Nothing Then
+            moCurrentNetComTransaction.MarkProcessed()
+        End If
+        If bClose Then
+            CloseActiveControl(False, True)
+            RefreshForm()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' ID of the unprocessed constituent transaction that carries this LuminateID, 0 if none.
+    ''' </summary>
+    Private Function GetPendingConstituentTransactionID(ByVal luminateID As String) As Integer
+        Dim obj As New REDataBaseAccess(Plugin.SessionContext)
+        obj.OpenConnection(REDataBaseAccess.EConnectionType.User)
+        Try
+            Dim oCmd As Data.SqlClient.SqlCommand = obj.CreateSqlCommand("SELECT ID FROM " & obj.Schema & ".LuminateTransaction WHERE LuminateID = @LuminateID AND TransactionType = @TransactionType AND IsDeleted = 0 AND ProcessedDate IS NULL")
+            oCmd.Parameters.AddWithValue("@LuminateID", If(luminateID, String.Empty))
+            oCmd.Parameters.AddWithValue("@TransactionType", "DCEAFCC7-0290-488e-A194-953DE66D6AAB")
+            Dim oID As Object = oCmd.ExecuteScalar()
+            If oID Is Nothing OrElse IsDBNull(oID) Then Return 0
+            Return CInt(oID)
+        Finally
+            obj.CloseConnection()
+        End Try
+    End Function
+
+    Private Function IsConstituent(ByVal luminateID As String) As Boolean
+        Return GetPendingConstituentTransactionID(luminateID) > 0
+    End Function
+
+    ''' <summary>
+    ''' Pending gift panel: opens the constituent update that brings the gift's donor.
+    ''' </summary>
+    Private Sub SwitchToConstit(ByVal sender As Object, ByVal e As EventArgs)
+        Dim iConstitTxnID As Integer = GetPendingConstituentTransactionID(moCurrentNetComTransaction.LuminateID)
+        If Not CloseActiveControl(False, True) Then Exit Sub
+        TransactionType = CType(Plugin.mTransactionMain.TransactionTypes.Item("DCEAFCC7-0290-488e-A194-953DE66D6AAB"), BuiltinTransactionType)
+        TabControl1.SelectTab(TabPage_All)
+        BuildForm()
+        For iRow As Integer = 1 To GridTransactions.RowCount
+            If CInt(GridTransactions.getText(iRow, moDS.GridRowLocation_PrimaryKey + miGridOffset)) = iConstitTxnID Then
+                SetSelectedRow(iRow)
+                OpenTransaction(iRow, GridTransactions)
+                Exit For
+            End If
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Pending gift panel: links the gift to a constituent found in the database.
+    ''' </summary>
+    Private Sub FindConstituent(ByVal sender As Object, ByVal e As EventArgs)
+        Try
+            Dim oGift As Eltelix.WebServices.Adapter.RE.LO.Data.GiftTransaction
+            If String.Equals(moCurrentNetComTransaction.TransactionType, "C35B3AFF-E7F3-4940-9F22-914A61982D6F", StringComparison.OrdinalIgnoreCase) Then
+                oGift = moCurrentNetComTransaction.GetDorrivoTransactionObject(Of Eltelix.WebServices.Adapter.RE.LO.Data.LOCalendarEventRegistrationTransaction)().RegistrationFee
+            ElseIf String.Equals(moCurrentNetComTransaction.TransactionType, "F15C00B4-E4AA-45cb-BF13-BF3B58D340F1", StringComparison.OrdinalIgnoreCase) Then
+                oGift = moCurrentNetComTransaction.GetDorrivoTransactionObject(Of Eltelix.WebServices.Adapter.RE.LO.Data.TeamRaiserRegistrationTransaction)().RegistrationFee
+            Else
+                oGift = moCurrentNetComTransaction.GetDorrivoTransactionObject(Of Eltelix.WebServices.Adapter.RE.LO.Data.GiftTransaction)()
+            End If
+            moGiftInformation = oGift.Gift
+            mOriginInfo = oGift.Origin
+            Constituent = New ConstituentDataProvider(ConstituentHelper.CreateConstitDataFromDonorData(Plugin, oGift.Donor), New CyneVik.RELOEncryption().GetEncryptionKey(Plugin.SessionContext))
+
+            Using frm As New frm_ProfileEditor
+                frm.Plugin = Plugin
+                frm.TransactionType = moTransactionType
+                frm.DataProvider = Constituent
+                frm.ConstituentCodeID = oGift.Donor.ConstituentCodeID
+                frm.ShowDialog()
+                If frm.UpdateProperties AndAlso frm.ExplicitlyLinked Then
+                    Constituent = frm.DataProvider
+                    ' Linked by hand, so the gift now goes with that record.
+                    moCurrentNetComTransaction.RecordID = ConstituentID
+                    moCurrentNetComTransaction.LuminateID = Nothing
+                    moCurrentNetComTransaction.Save()
+                    OpenTransaction(miPreviousSelectedRow, CurrentGrid())
+                End If
+            End Using
+        Catch ex As Exception
+            Plugin.HandleException(ex, Plugin.SessionContext.MsgBoxCaption, False)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Pending gift panel: rejects the gift whose donor cannot be found.
+    ''' </summary>
+    Private Sub RemoveGift(ByVal sender As Object, ByVal e As EventArgs)
+        If MsgBox("Are you sure you wish to remove this pending gift?", MsgBoxStyle.YesNo, Plugin.SessionContext.MsgBoxCaption) = MsgBoxResult.Yes Then
+            RemoveThisGiftByID(moCurrentNetComTransaction.ID, moCurrentNetComTransaction.LuminateID, moCurrentNetComTransaction.TransactionType)
+            CloseActiveControl(False, True)
+            RefreshForm()
+        End If
+    End Sub
+
+#End Region
+
 End Class

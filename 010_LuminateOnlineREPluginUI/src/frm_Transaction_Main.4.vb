@@ -274,6 +274,127 @@ Partial Public Class frm_Transaction_Main
             FiltersToolStripMenuItem.Click
         Me.SliderControl.Toggle(Nothing)
     End Sub
+
+    Private Sub CheckBoxSelectAll_Click(sender As Object, e As EventArgs) Handles CheckBoxSelectAll.Click
+        SelectAll(CheckBoxSelectAll.Checked, CurrentGrid())
+        EnableButtons()
+    End Sub
+
+    Private Sub ConstituentUpdatesToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ConstituentUpdatesToolStripMenuItem.Click
+        SwitchTransactionType("DCEAFCC7-0290-488e-A194-953DE66D6AAB")
+    End Sub
+
+    Private Sub GiftsToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles GiftsToolStripMenuItem.Click
+        SwitchTransactionType("9DC7AD6E-BDAD-4704-A719-4610D665B33A")
+    End Sub
+
+    Private Sub SwitchTransactionType(ByVal sGuid As String)
+        If CloseActiveControl(True, True) Then
+            TransactionType = CType(Plugin.mTransactionMain.TransactionTypes.Item(sGuid), BuiltinTransactionType)
+            BuildForm()
+        End If
+    End Sub
+
+    Private Sub ExitToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles ExitToolStripMenuItem.Click
+        Me.Close()
+    End Sub
+
+    Private Sub Grid_CheckBoxClick(sender As Object, e As __GridWrapper_CheckBoxClickEvent) Handles GridTransactions.CheckBoxClick, GridLinkedTransactions.CheckBoxClick, GridMatchedTransactions.CheckBoxClick, GridUnmatchedTransactions.CheckBoxClick
+        EnableButtons()
+    End Sub
+
+    Private Sub Grid_DoubleClickEvent(sender As Object, e As __GridWrapper_DoubleClickEvent) Handles GridTransactions.DoubleClickEvent, GridLinkedTransactions.DoubleClickEvent, GridMatchedTransactions.DoubleClickEvent, GridUnmatchedTransactions.DoubleClickEvent
+        If transactionLoading Then Exit Sub
+        SetSelectedRow(e.lRow)
+        OpenTransaction(e.lRow, CType(sender, AxGridWrapper))
+        EnableButtons()
+    End Sub
+
+    Private Sub Grid_SelChanged(sender As Object, e As __GridWrapper_SelChangedEvent) Handles GridTransactions.SelChanged, GridLinkedTransactions.SelChanged, GridMatchedTransactions.SelChanged, GridUnmatchedTransactions.SelChanged
+        If transactionLoading Then Exit Sub
+        SetSelectedRow(e.lRow)
+        OpenTransaction(e.lRow, CType(sender, AxGridWrapper))
+        EnableButtons()
+    End Sub
+
+    Private Sub LinkLabelRefresh_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles LinkLabelRefresh.LinkClicked, LinkLabelRefresh2.LinkClicked, LinkLabelRefresh3.LinkClicked, LinkLabelRefresh4.LinkClicked
+        RefreshForm()
+    End Sub
+
+    Private Sub RefreshGridToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles RefreshGridToolStripMenuItem.Click, ToolStripButton_Refresh.Click
+        RefreshForm()
+    End Sub
+
+    Private Sub LoadTransactionToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles LoadTransactionToolStripMenuItem.Click
+        OpenTransaction(miSelectedRow, CurrentGrid())
+        EnableButtons()
+    End Sub
+
+    Private Sub OptionsToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles OptionsToolStripMenuItem.Click
+        If Plugin.EditOptions() Then
+            Options = Plugin.Options
+            RefreshForm()
+        End If
+    End Sub
+
+    Private Sub TransactionOptionsToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles TransactionOptionsToolStripMenuItem.Click
+        Using frm As New frm_transaction_options
+            frm.Plugin = Plugin
+            frm.TransactionType = moTransactionType
+            frm.BatchNumber = msBatchNumber
+            frm.LoadDefaults = mbLoadDefaults
+            If frm.ShowDialog() = DialogResult.OK Then
+                msBatchNumber = frm.BatchNumber
+                mbLoadDefaults = frm.LoadDefaults
+                SetBatchStatusText()
+            End If
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' The checked rows are checked out, those this user holds go to bulk processing, and all are
+    ''' checked in again afterwards.
+    ''' </summary>
+    Private Sub ToolStripButton_BulkProcess_Click(sender As Object, e As EventArgs) Handles ToolStripButton_BulkProcess.Click, ProcessSelectedTransactionsToolStripMenuItem.Click
+        If Not CloseActiveControl(True, True) Then Exit Sub
+        Dim ids As List(Of Integer) = GetCheckedTransactionIDs(CurrentGrid())
+        Transaction.CheckOut(Plugin, ids.ToArray())
+        Dim transactions As New List(Of Transaction)
+        GetTransactions(0, transactions, ids)
+        Dim checkedOut As New List(Of Transaction)
+        For Each txn As Transaction In transactions
+            If txn.CheckedOutUserID = Plugin.SessionContext.CurrentUserID Then
+                checkedOut.Add(txn)
+            End If
+        Next
+        Try
+            moTransactionType.ProcessBulkTransactions(checkedOut, transactions.Count - checkedOut.Count, msBatchNumber, mbLoadDefaults)
+        Finally
+            Transaction.CheckIn(Plugin, ids.ToArray())
+        End Try
+        RefreshForm()
+    End Sub
+
+    Private Sub ToolStripButton_RejectSelected_Click(sender As Object, e As EventArgs) Handles ToolStripButton_RejectSelected.Click, DeleteSelectedTransactionsToolStripMenuItem.Click
+        If MsgBox("Are you sure you wish to reject the selected " & msCurrentTransactionName.ToLower() & "?", MsgBoxStyle.YesNo, Plugin.SessionContext.MsgBoxCaption) <> MsgBoxResult.Yes Then Exit Sub
+        If Not CloseActiveControl(False, True) Then Exit Sub
+        Dim transactions As New List(Of Transaction)
+        GetTransactions(0, transactions, GetCheckedTransactionIDs(CurrentGrid()))
+        For Each txn As Transaction In transactions
+            Try
+                txn.Delete()
+            Catch ex As Exception
+                Plugin.HandleException(ex, Plugin.SessionContext.MsgBoxCaption, False)
+            End Try
+        Next
+        RefreshForm()
+    End Sub
+
+    Private Sub TransactionPanel_GotFocus(sender As Object, e As EventArgs) Handles TransactionPanel.GotFocus
+        If moCurrentTransactionEditor IsNot Nothing Then
+            moCurrentTransactionEditor.Focus()
+        End If
+    End Sub
 #End Region ' Menu Items
 
     ''' <summary>
