@@ -37,7 +37,7 @@ Partial Class GenericEditWithButton
         'tbiShowDialog
         '
         Me.tbiShowDialog.Style = Eltelix.CoreUI.Controls.BBToolbarItem.BBToolbarItemStyles.StanardButton
-        Me.tbiShowDialog.DisplayStyle = Eltelix.CoreUI.Controls.BBToolbarItem.BBToolbarItemDisplayStyles.Text
+        Me.tbiShowDialog.DisplayStyle = Eltelix.CoreUI.Controls.BBToolbarItem.BBToolbarItemDisplayStyles.ShowText
         Me.tbiShowDialog.FixedSize = New System.Drawing.Size(24, 20)
         Me.tbiShowDialog.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Bold, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.tbiShowDialog.Name = "tbiShowDialog"

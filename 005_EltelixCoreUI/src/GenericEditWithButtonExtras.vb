@@ -4,7 +4,7 @@
 ''' folder dialog is displayed.
 ''' </summary>
 Public Class OpenFile
-    Inherits Eltelix.CoreUI.Controls.GenericEditWithButton
+    Inherits Eltelix.CoreUI.GenericEditWithButton
 
     # Region "Event Declarations"
 

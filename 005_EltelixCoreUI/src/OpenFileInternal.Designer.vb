@@ -1,5 +1,5 @@
 Partial Class OpenFile
-    Inherits Eltelix.CoreUI.Controls.GenericEditWithButton
+    Inherits Eltelix.CoreUI.GenericEditWithButton
 
     'UserControl overrides dispose to clean up the component list.
     Protected Overloads Overrides Sub Dispose(ByVal disposing As Boolean)

@@ -43,7 +43,7 @@ Namespace BBComHandlers
             ' The provider's command root gets the shortcut keys first, and returning True keeps a
             ' handled key from reaching the form. Each link in the chain is tested because the
             ' handler, provider and root may all be absent.
-            If Not mHandler Is Nothing AndAlso Not mHandler.Provider Is Nothing AndAlso Not mHandler.Provider.ImplementRoot Is Nothing AndAlso mHandler.Provider.ImplementRoot.InvokeShortcut(keyData) Then
+            If Not mHandler Is Nothing AndAlso Not mHandler.Provider Is Nothing AndAlso Not mHandler.Provider.ImplementRoot Is Nothing AndAlso mHandler.Provider.ImplementRoot.InvokeShortcut(CType(keyData, Shortcut)) Then
                 Return True
             End If
             Return MyBase.ProcessCmdKey(msg, keyData)

@@ -88,8 +88,8 @@ Public Class BBComMenuItem
                 If cmnd Is Nothing Then
                     cmnd = mCmd
                 End If
-                If Not cmnd Is Nothing AndAlso TypeOf cmnd Is Eltelix.CoreUI.FontComMenu.BBFontCommand AndAlso Not CType(cmnd, Eltelix.CoreUI.FontComMenu.BBFontCommand).Font Is Nothing Then
-                    Return CType(cmnd, Eltelix.CoreUI.FontComMenu.BBFontCommand).Font
+                If Not cmnd Is Nothing AndAlso TypeOf cmnd Is FontComMenu.BBFontCommand AndAlso Not CType(cmnd, FontComMenu.BBFontCommand).Font Is Nothing Then
+                    Return CType(cmnd, FontComMenu.BBFontCommand).Font
                 Else
                     Return System.Windows.Forms.SystemInformation.MenuFont
                 End If
@@ -808,7 +808,7 @@ Public Class BBComMenuItem
                             btState = DrawingResources.BBThemeMgr.EThemeToolbarPartStates.Pressed
                         End If
                         With tm.TBTheme
-                            With .Item(e.Graphics, e.Bounds, DrawingResources.BBThemeMgr.EToolbarParts.Button, btState, e.Bounds)
+                            With .Item(e.Graphics, e.Bounds, DrawingResources.BBThemeMgr.EThemePart.ToolBarButton, btState, e.Bounds)
                                 ' A theme part that does not fill its background gets the default
                                 ' selected background. When it does fill, the text color is taken
                                 ' from the theme so it stays readable.

@@ -126,7 +126,7 @@ Namespace BBComHandlers
             Dim iButton As BBComTBItem
             Try
                 ' A failed cast means the button is not a command item, so the click is ignored.
-                iButton = CType(args.Button, BBComTBItem)
+                iButton = CType(CObj(args.Button), BBComTBItem)
             Catch
                 'The toolbarbutton may not be a 'BBComTBItem' during the intial rebuild
                 'Checks that look for the default value of nothing may not catch this conditional

@@ -480,7 +480,7 @@ Friend Class BBMenuHandler
         End If
         bounds.Offset(offsetpt)
         With Me.moRebarTheme
-            With .GetThemePart(gr, bounds, EThemePart.RebarBorder, EGenericThemePartStates.Normal, clip)
+            With .Item(gr, bounds, EThemePart.RebarBorder, EGenericThemePartStates.Normal, clip)
                 .FillBackground()
                 .Dispose()
             End With

@@ -246,11 +246,11 @@ Namespace Controls
     ''' </summary>
     <Serializable()> _
     Public Class BBGraphicalString
-        Implements Eltelix.CoreUI.IBBOwnerDrawnItem, System.IComparable
+        Implements IBBOwnerDrawnItem, System.IComparable
 
-        Public Event InvalidateSize As IBBOwnerDrawnItem.InvalidateSizeEventHandler
+        Public Event InvalidateSize As IBBOwnerDrawnItem.InvalidateSizeEventHandler Implements IBBOwnerDrawnItem.InvalidateSize
 
-        Public Event Invalidate As IBBOwnerDrawnItem.InvalidateEventHandler
+        Public Event Invalidate As IBBOwnerDrawnItem.InvalidateEventHandler Implements IBBOwnerDrawnItem.Invalidate
 
         Private mString As Object       ' value
         Private mFont As drawing.Font   ' font
@@ -425,7 +425,7 @@ Namespace Controls
             End If
             Return Nothing
         End Function
-        Public Overridable Function Measure(ByVal Container As Object, ByVal Params As OwnerDrawParameters) As System.Drawing.SizeF Implements Eltelix.CoreUI.IBBOwnerDrawnItem.Measure
+        Public Overridable Function Measure(ByVal Container As Object, ByVal Params As OwnerDrawParameters) As System.Drawing.SizeF Implements IBBOwnerDrawnItem.Measure
             ' Now handle the text
             Dim str As String = DrawingResources.DrawHelpers.FormatValue(Me.Value, Params)
             Dim sz As SizeF
@@ -527,7 +527,7 @@ Namespace Controls
         ''' The image is drawn first so that the text gets the remaining bounds. Empty formatted
         ''' text draws only the image. The result is always True.
         ''' </summary>
-        Public Overridable Function Render(ByVal Container As Object, ByVal Params As OwnerDrawParameters) As Boolean Implements Eltelix.CoreUI.IBBOwnerDrawnItem.Render
+        Public Overridable Function Render(ByVal Container As Object, ByVal Params As OwnerDrawParameters) As Boolean Implements IBBOwnerDrawnItem.Render
             Dim Str As String = DrawingResources.DrawHelpers.FormatValue(Me.Value, Params)
             Dim newbounds As Rectangle = RenderImage(Container, Params)
             If Len(Str) > 0 Then
@@ -540,7 +540,7 @@ Namespace Controls
         ''' <summary>
         ''' This base item ignores state changes; subclasses can override it to react to them.
         ''' </summary>
-        Public Overridable Function StateChange(ByVal Container As Object, ByVal OldState As OwnerDrawState, ByVal NewState As OwnerDrawState) As Boolean Implements Eltelix.CoreUI.IBBOwnerDrawnItem.StateChange
+        Public Overridable Function StateChange(ByVal Container As Object, ByVal OldState As OwnerDrawState, ByVal NewState As OwnerDrawState) As Boolean Implements IBBOwnerDrawnItem.StateChange
             ' used to change state
             Return False
         End Function

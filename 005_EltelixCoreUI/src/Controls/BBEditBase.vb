@@ -76,7 +76,7 @@ Namespace Controls
 				Dim client As Rectangle = New Rectangle(0, 0, Width, Height)
 				With client
 					Dim info As ThemePartWithState
-					Dim t As BBThemeMgr = New BBThemeMgr(Handle, EThemeClass.[Edit])
+					Dim t As DrawingResources.BBThemeMgr = New DrawingResources.BBThemeMgr(Handle, EThemeClass.[Edit])
 					If t.IsPartDefined(EThemePart.[EditBorder], Normal) Then
 						info = t(g, client, EThemePart.[EditBorder])
 						Dim im As Rectangle = info.ClientRect
@@ -116,8 +116,8 @@ Namespace Controls
 
 			'get child contols and space around them
 			SuspendLayout()
-			Dim client As New BBThemeMgr.API_RECT_STRUCT(0, 0, Width, Height)
-			Dim center As BBThemeMgr.API_RECT_STRUCT = client
+			Dim client As New DrawingResources.BBThemeMgr.API_RECT_STRUCT(0, 0, Width, Height)
+			Dim center As DrawingResources.BBThemeMgr.API_RECT_STRUCT = client
 			client.Left += mThemeClient.Left
 			client.Right -= mThemeClient.Right
 			client.Top += mThemeClient.Top

@@ -212,7 +212,7 @@ Namespace Controls
 		End Property
 #Region "Drawing"
 
-		Public Overloads Function Measure(ByVal Container As Object, ByVal Params As DrawingResources.OwnerDrawParameters) As System.Drawing.SizeF Implements IBBOwnerDrawnItem.Measure
+		Public Overloads Function Measure(ByVal Container As Object, ByVal Params As OwnerDrawParameters) As System.Drawing.SizeF Implements IBBOwnerDrawnItem.Measure
 			If mbUseRawValue Then
 				Dim GS As New BBGraphicalString(CStr(mRawValue))
 				Return GS.Measure(Container, Params)
@@ -277,7 +277,7 @@ Namespace Controls
 			End Set
 		End Property
 
-		Public Overloads Function Render(ByVal Container As Object, ByVal Params As DrawingResources.OwnerDrawParameters) As Boolean Implements IBBOwnerDrawnItem.Render
+		Public Overloads Function Render(ByVal Container As Object, ByVal Params As OwnerDrawParameters) As Boolean Implements IBBOwnerDrawnItem.Render
 			Dim bInval As Boolean
 			If mbUseRawValue Then
 				Dim GS As New BBGraphicalString(CStr(mRawValue))
@@ -541,7 +541,7 @@ Namespace Controls
 			Return True
 		End Function
 
-		Public Overridable Function StateChange(ByVal Container As Object, ByVal OldState As DrawingResources.OwnerDrawState, ByVal NewState As DrawingResources.OwnerDrawState) As Boolean Implements IBBOwnerDrawnItem.StateChange
+		Public Overridable Function StateChange(ByVal Container As Object, ByVal OldState As OwnerDrawState, ByVal NewState As OwnerDrawState) As Boolean Implements IBBOwnerDrawnItem.StateChange
 			Return False
 		End Function
 #End Region

@@ -833,7 +833,7 @@ Namespace Controls
     Private Sub doThemedPaint(ByVal gr As Graphics)
 
         If Me.Style = BBToolbarItemStyles.Seperator Then
-            gr.DrawLine(BrushCache.GetPen(BlendColors(SystemColors.Window, SystemColors.ControlDark)), 1, Height - 2, 1, 1)
+            gr.DrawLine(BrushCache.GetPen(BlendColors(SystemColors.Window, SystemColors.ControlDark, 127)), 1, Height - 2, 1, 1)
 
             Return
         End If

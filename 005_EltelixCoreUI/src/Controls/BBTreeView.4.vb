@@ -767,7 +767,7 @@ Namespace Controls
 #End Region
 
 #Region " BBTreeNode"
-        Partial Public Class BBTreeNode
+        <Serializable()> Partial Public Class BBTreeNode
             Implements IDisposable
 
 #Region " handles "

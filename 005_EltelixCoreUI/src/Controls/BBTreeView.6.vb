@@ -637,7 +637,7 @@ Partial Public Class BBTreeView
 
       ' rBounds is still Empty here, so each header works out its own bounds; rCol only receives
       ' them.
-      Dim vc As New VisibleColumns(Me, gr.ClipBounds)
+      Dim vc As New VisibleColumns(Me, Rectangle.Round(gr.ClipBounds))
 
       For Each c As BBTreeColumn In vc
 

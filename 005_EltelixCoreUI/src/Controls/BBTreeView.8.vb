@@ -43,7 +43,7 @@ Partial Public Class BBTreeView
             End If
         End Sub
 
-        Public Overrides Function InsertAt(ByVal Col As IBBColumnHeading, ByVal Index As Integer) As IBBColumnHeading
+        Public Overrides Function InsertAt(ByVal Col As IBBColumnHeading, Optional ByVal Index As Integer = -1) As IBBColumnHeading
             ' Only BBTreeColumn instances are accepted. Anything else, including Nothing, returns
             ' Nothing without inserting.
             If Col Is Nothing OrElse Not (TypeOf Col Is BBTreeColumn) Then Return Nothing

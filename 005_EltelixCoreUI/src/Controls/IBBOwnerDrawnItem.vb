@@ -14,6 +14,8 @@ Namespace Controls
 		''' </summary>
 		Delegate Sub InvalidateEventHandler(ByVal sender As Object, ByVal args As EventArgs)
 		Delegate Sub InvalidateSizeEventHandler(ByVal sender As Object, ByVal args As EventArgs)
+		Event Invalidate As InvalidateEventHandler
+		Event InvalidateSize As InvalidateSizeEventHandler
 	End Interface
 
 	Public Interface IBBOwnerDrawnFormatter

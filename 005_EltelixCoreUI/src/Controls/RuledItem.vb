@@ -21,7 +21,7 @@ Namespace Controls
 			MyBase.New(Value, Fnt, ForeColor)
 		End Sub
 
-		Public Overloads Overrides Function Measure(ByVal Container As Object, ByVal Params As DrawingResources.OwnerDrawParameters) As System.Drawing.SizeF
+		Public Overloads Overrides Function Measure(ByVal Container As Object, ByVal Params As OwnerDrawParameters) As System.Drawing.SizeF
 			Dim m As System.Drawing.Text.TextRenderingHint = Params.Graphics.TextRenderingHint
 			' Measure with the same anti-alias hint Render uses, so the sizes agree.
 			Params.Graphics.TextRenderingHint = Drawing.Text.TextRenderingHint.AntiAlias
@@ -31,7 +31,7 @@ Namespace Controls
 			' 6 px extra: 3 for the top offset and 3 for the rule band.
 			Measure.Height += 6
 		End Function
-		Public Overrides Function Render(ByVal Container As System.Object, ByVal Params As DrawingResources.OwnerDrawParameters) As Boolean
+		Public Overrides Function Render(ByVal Container As System.Object, ByVal Params As OwnerDrawParameters) As Boolean
 			Dim m As System.Drawing.Text.TextRenderingHint = Params.Graphics.TextRenderingHint
 			Params.Graphics.TextRenderingHint = Drawing.Text.TextRenderingHint.AntiAlias
 

@@ -70,7 +70,7 @@ Namespace Controls
 
 #Region "IBBCommandProvider Implementation"
 
-    Public Overridable ReadOnly Property LocalCommands() As BBCommandProvider Implements IBBCommandProvider.LocalCommands
+    Public Overridable ReadOnly Property LocalCommands() As BBCommandProvider
       Get
         If _localcommands Is Nothing Then
           _localcommands = New BBCommandProvider("")

@@ -6,7 +6,7 @@ Imports Eltelix.CoreUI.DrawingResources
 
 Namespace Controls
 
-    Partial Public Class BBTreeView
+    <Serializable()> Partial Public Class BBTreeView
         Inherits BBTranslucentControlBase
         'BBDOMEnable --> do not delete this comment
 
@@ -90,6 +90,7 @@ Namespace Controls
         ''' </summary>
         Private Const CHECKBOXCX As Integer = 15
         Private Const EXPANDBOXCX As Integer = 9
+        Private Const LINEVERTOFFSET As Integer = 9
 
         Private mCalcdSize As Size
         <NonSerialized()> Private mMaxRight As BBTreeNode
@@ -891,7 +892,7 @@ Namespace Controls
             Dim MostLeftOfText As Integer
             ' MinTextIndent counts from just past the expand box, not from past the checkbox.
             MostLeftOfText = ExpandLeft + MinTextIndent
-            If o.CheckBoxStyle = BBTreeNode.BBTreeNodeCheckStyle.Checkbox OrElse o.CheckBoxStyle = BBTreeNode.BBTreeNodeCheckStyle.Radio Then
+            If o.CheckBoxStyle = BBTreeNode.BBTreeNodeCheckStyle.Checkbox OrElse o.CheckBoxStyle = BBTreeNode.BBTreeNodeCheckStyle.OptionButton Then
                 rCheckbox = New Rectangle(ExpandLeft, DrawHelpers.MidPt(Top, Height - CHECKBOXCX), CHECKBOXCX, CHECKBOXCX)
                 ExpandLeft = rCheckbox.Right + GAP
             Else

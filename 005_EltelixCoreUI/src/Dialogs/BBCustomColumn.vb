@@ -4,7 +4,7 @@ Namespace Dialogs
 ''' the collection and closes.
 ''' </summary>
 Public NotInheritable Class BBCustomColumn
-    Inherits CoreUI.BBDialog
+    Inherits BBDialog
 
     Private m_sFormTitle As String
     Private m_sFormDesc As String

@@ -15,21 +15,15 @@ Public Class BBCustomColumnControl
         InitializeComponent()
 
         Dim ocmi As Eltelix.Core.BBCommands.BBCommandProvider
-        ocmi = New Eltelix.Core.BBCommands.BBCommandProvider(Me)  'the commands need to be owned by something
+        ocmi = New Eltelix.Core.BBCommands.BBCommandProvider("")
 
         With ocmi.Category("CONTEXTMENU")
-            moUp = .CreateCommand("MOVE UP", "Move &Up", "MOVEMENT")
-            AddHandler moUp.Click, AddressOf MoveUp
+            moUp = .CreateCommand("MOVE UP", "Move &Up", "MOVEMENT", AddressOf MoveUp)
 
-            moDown = .CreateCommand("MOVE DOWN", "Move Do&wn", "MOVEMENT")
-            AddHandler moDown.Click, AddressOf MoveDown
+            moDown = .CreateCommand("MOVE DOWN", "Move Do&wn", "MOVEMENT", AddressOf MoveDown)
 
-            With .CreateCommand("SELECT ALL", "&Select All", "SELECTION")
-                AddHandler .Click, AddressOf SelectAll
-            End With
-            With .CreateCommand("CLEAR ALL", "&Clear All", "SELECTION")
-                AddHandler .Click, AddressOf ClearAll
-            End With
+            .CreateCommand("SELECT ALL", "&Select All", "SELECTION", AddressOf SelectAll)
+            .CreateCommand("CLEAR ALL", "&Clear All", "SELECTION", AddressOf ClearAll)
         End With
 
         ' The toolbar buttons take the commands registered under CONTEXTMENU, so enabling moUp and
@@ -57,7 +51,7 @@ Public Class BBCustomColumnControl
         For Each ohead In mCols
             ' Columns without CanShow never get a node, so ApplyChanges never touches their
             ' Visible or Sequence.
-            If (ohead.Style And Controls.EBBColumnHeadingStyles.CanShow) <> 0 Then
+            If (ohead.Style And Eltelix.CoreUI.Controls.EBBColumnHeadingStyles.CanShow) <> 0 Then
                 onode = New localNode(ohead)
                 onode.Parent = tvColumns.RootNode
                 onode = Nothing
@@ -159,10 +153,10 @@ Public Class BBCustomColumnControl
 
         If tvColumns.SelectedNode IsNot Nothing Then
 
-            If (DirectCast(tvColumns.SelectedNode, localNode).ColumnHeading.Style And Controls.EBBColumnHeadingStyles.CanMove) <> 0 Then
+            If (DirectCast(tvColumns.SelectedNode, localNode).ColumnHeading.Style And Eltelix.CoreUI.Controls.EBBColumnHeadingStyles.CanMove) <> 0 Then
 
                 If tvColumns.SelectedNode.NextNode IsNot Nothing Then
-                    If (DirectCast(tvColumns.SelectedNode.NextNode, localNode).ColumnHeading.Style And Controls.EBBColumnHeadingStyles.CanMove) <> 0 Then
+                    If (DirectCast(tvColumns.SelectedNode.NextNode, localNode).ColumnHeading.Style And Eltelix.CoreUI.Controls.EBBColumnHeadingStyles.CanMove) <> 0 Then
                         moDown.Enabled = True
                     Else
                         moDown.Enabled = False
@@ -171,7 +165,7 @@ Public Class BBCustomColumnControl
                     moDown.Enabled = False
                 End If
                 If tvColumns.SelectedNode.PrevNode IsNot Nothing Then
-                    If (DirectCast(tvColumns.SelectedNode.PrevNode, localNode).ColumnHeading.Style And Controls.EBBColumnHeadingStyles.CanMove) <> 0 Then
+                    If (DirectCast(tvColumns.SelectedNode.PrevNode, localNode).ColumnHeading.Style And Eltelix.CoreUI.Controls.EBBColumnHeadingStyles.CanMove) <> 0 Then
                         moUp.Enabled = True
                     Else
                         moUp.Enabled = False
@@ -204,7 +198,7 @@ Public Class BBCustomColumnControl
             ' This sets the base property so columns without CanHide still start checked when
             ' visible, bypassing the setter's guard.
             MyBase.Checked = Col.Visible
-            If (Col.Style And Controls.EBBColumnHeadingStyles.CanHide) = 0 Then
+            If (Col.Style And Eltelix.CoreUI.Controls.EBBColumnHeadingStyles.CanHide) = 0 Then
                 ' Grey text marks a column the user cannot hide.
                 Me.Value(0) = New Eltelix.CoreUI.Controls.BBGraphicalString(Col.UserName.ToString, System.Drawing.SystemColors.GrayText)
             Else
@@ -226,7 +220,7 @@ Public Class BBCustomColumnControl
             End Get
             Set(ByVal Value As Boolean)
                 ' Unchecking a column without CanHide is silently ignored.
-                If ColumnHeading IsNot Nothing AndAlso (ColumnHeading.Style And Controls.EBBColumnHeadingStyles.CanHide) <> 0 Then
+                If ColumnHeading IsNot Nothing AndAlso (ColumnHeading.Style And Eltelix.CoreUI.Controls.EBBColumnHeadingStyles.CanHide) <> 0 Then
                     MyBase.Checked = Value
                 End If
             End Set

@@ -3,7 +3,7 @@ Imports Eltelix.CoreUI.Controls.BBTreeView
 
 Namespace Dialogs
 	Public Class TreeviewSearch
-		Inherits Eltelix.CoreUI.BBSearchObject
+		Inherits BBSearchObject
 
 		Private moTreeView As BBTreeView
 		Private moStartNode As BBTreeNode

@@ -260,6 +260,7 @@ Namespace DrawingResources
             TrayNotify
             TreeView
             Window
+            OptionsBar
             ' END - UX Theme API supports the following classes
         End Enum
 
@@ -272,7 +273,7 @@ Namespace DrawingResources
             "", "BUTTON", "CLOCK", "COMBOBOX", "EDIT", "EXPLORERBAR", "GLOBALS", "HEADER", "LISTVIEW", _
             "MENU", "MENUBAND", "PAGE", "PROGRESS", "REBAR", "SCROLLBAR", "SPIN", _
             "STARTPANEL", "STATUS", "TAB", "TASKBAND", "TASKBAR", "TOOLBAR", "TOOLTIP", _
-            "TRACKBAR", "TRAYNOTIFY", "TREEVIEW", "WINDOW"}
+            "TRACKBAR", "TRAYNOTIFY", "TREEVIEW", "WINDOW", "OPTIONSBAR"}
 
         ''' <summary>
         ''' EThemePart is position based. Its value indexes both EPartToEClass and
@@ -497,6 +498,7 @@ Namespace DrawingResources
             WindowSmallFrameRightSizingTemplate
             WindowFrameBottomSizingTemplate
             WindowSmallFrameBottomSizingTemplate
+            OptionsBar
         End Enum
 
         <Description("Maps members of the local Enum to the Windows control classes they represent.")> _
@@ -529,7 +531,7 @@ Namespace DrawingResources
             EThemeClass.Window, EThemeClass.Window, EThemeClass.Window, EThemeClass.Window, EThemeClass.Window, EThemeClass.Window, EThemeClass.Window, EThemeClass.Window, EThemeClass.Window, EThemeClass.Window, _
             EThemeClass.Window, EThemeClass.Window, EThemeClass.Window, EThemeClass.Window, EThemeClass.Window, EThemeClass.Window, EThemeClass.Window, EThemeClass.Window, EThemeClass.Window, EThemeClass.Window, _
             EThemeClass.Window, EThemeClass.Window, EThemeClass.Window, EThemeClass.Window, EThemeClass.Window, EThemeClass.Window, EThemeClass.Window, EThemeClass.Window, EThemeClass.Window, EThemeClass.Window, _
-            EThemeClass.Window, EThemeClass.Window, EThemeClass.Window, EThemeClass.Window, EThemeClass.Window, EThemeClass.Window, EThemeClass.Window, EThemeClass.Window}
+            EThemeClass.Window, EThemeClass.Window, EThemeClass.Window, EThemeClass.Window, EThemeClass.Window, EThemeClass.Window, EThemeClass.Window, EThemeClass.Window, EThemeClass.OptionsBar}
 
         ''' <summary>
         ''' Each entry is the uxtheme part id within that part's class, and the numbering restarts
@@ -537,7 +539,7 @@ Namespace DrawingResources
         ''' TabPane, because it is drawn as the pane plus a body.
         ''' </summary>
         <Description("Maps members of the local Enum to the integer values expected by DrawThemeBackground.")> _
-        Private Shared EThemePartToThemePartID() As Integer = New Integer() {0, 1, 2, 3, 4, 5, 0, 1, 0, 1, 0, 1, 2, 0, 1, 2, 3, 4, 5, 6, 7, 8, 9, 10, 11, 12, 1, 2, 3, 0, 1, 2, 3, 4, 0, 1, 2, 3, 4, 5, 0, 1, 2, 3, 4, 5, 6, 0, 1, 2, 0, 1, 2, 3, 4, 0, 1, 2, 3, 4, 0, 1, 2, 3, 4, 5, 0, 1, 2, 3, 4, 5, 6, 7, 8, 9, 10, 0, 1, 2, 3, 4, 0, 1, 2, 3, 4, 5, 6, 7, 8, 9, 10, 11, 0, 1, 2, 3, 0, 1, 2, 3, 4, 5, 6, 7, 8, 9, 10, 9, 0, 1, 2, 3, 0, 1, 2, 3, 4, 5, 6, 7, 8, 0, 1, 2, 3, 4, 5, 6, 0, 1, 2, 3, 4, 5, 0, 1, 2, 3, 4, 5, 6, 7, 8, 9, 10, 0, 1, 2, 0, 1, 2, 3, 0, 1, 2, 3, 4, 5, 6, 7, 8, 9, 10, 11, 12, 13, 14, 15, 16, 17, 18, 19, 20, 21, 22, 23, 24, 25, 26, 27, 28, 29, 30, 31, 32, 33, 34, 35, 36, 37}
+        Private Shared EThemePartToThemePartID() As Integer = New Integer() {0, 1, 2, 3, 4, 5, 0, 1, 0, 1, 0, 1, 2, 0, 1, 2, 3, 4, 5, 6, 7, 8, 9, 10, 11, 12, 1, 2, 3, 0, 1, 2, 3, 4, 0, 1, 2, 3, 4, 5, 0, 1, 2, 3, 4, 5, 6, 0, 1, 2, 0, 1, 2, 3, 4, 0, 1, 2, 3, 4, 0, 1, 2, 3, 4, 5, 0, 1, 2, 3, 4, 5, 6, 7, 8, 9, 10, 0, 1, 2, 3, 4, 0, 1, 2, 3, 4, 5, 6, 7, 8, 9, 10, 11, 0, 1, 2, 3, 0, 1, 2, 3, 4, 5, 6, 7, 8, 9, 10, 9, 0, 1, 2, 3, 0, 1, 2, 3, 4, 5, 6, 7, 8, 0, 1, 2, 3, 4, 5, 6, 0, 1, 2, 3, 4, 5, 0, 1, 2, 3, 4, 5, 6, 7, 8, 9, 10, 0, 1, 2, 0, 1, 2, 3, 0, 1, 2, 3, 4, 5, 6, 7, 8, 9, 10, 11, 12, 13, 14, 15, 16, 17, 18, 19, 20, 21, 22, 23, 24, 25, 26, 27, 28, 29, 30, 31, 32, 33, 34, 35, 36, 37, 0}
 
         ''' <summary>
         ''' These are property ids passed as iPropId. Colour ids belong with GetThemeColor, integer
@@ -1161,13 +1163,13 @@ Namespace DrawingResources
         ''' owning it. This manager must stay undisposed while the part object is used, and the part
         ''' object has its own Dispose for its BBhDC.
         ''' </summary>
-        Default Public ReadOnly Property Renderrer(ByVal gr As Graphics, ByVal rBounds As Rectangle, ByVal PartID As EThemePart) As ThemePartWithState
+        Default Public ReadOnly Property Item(ByVal gr As Graphics, ByVal rBounds As Rectangle, ByVal PartID As EThemePart) As ThemePartWithState
             Get
-                Return Renderrer(gr, rBounds, PartID, EGenericThemePartStates.Normal)
+                Return Item(gr, rBounds, PartID, EGenericThemePartStates.Normal)
             End Get
         End Property
 
-        Default Public ReadOnly Property Renderrer(ByVal gr As Graphics, ByVal rBounds As Rectangle, ByVal PartID As EThemePart, ByVal StateID As EGenericThemePartStates) As ThemePartWithState
+        Default Public ReadOnly Property Item(ByVal gr As Graphics, ByVal rBounds As Rectangle, ByVal PartID As EThemePart, ByVal StateID As EGenericThemePartStates) As ThemePartWithState
             Get
                 ' The clip is the same as the bounds here.
                 Return New ThemePartWithState(gr, rBounds, mhTheme, PartID, StateID, rBounds)
@@ -1178,7 +1180,7 @@ Namespace DrawingResources
         ''' Through this Int32 overload, negative PartIDs reach the raw-id path in the constructor.
         ''' Non-negative values are still looked up as EThemePart.
         ''' </summary>
-        Default Public ReadOnly Property Renderrer(ByVal gr As Graphics, ByVal rBounds As Rectangle, ByVal PartID As Int32, ByVal StateID As EGenericThemePartStates, ByVal rClip As Rectangle) As ThemePartWithState
+        Default Public ReadOnly Property Item(ByVal gr As Graphics, ByVal rBounds As Rectangle, ByVal PartID As Int32, ByVal StateID As EGenericThemePartStates, ByVal rClip As Rectangle) As ThemePartWithState
             Get
                 Return New ThemePartWithState(gr, rBounds, mhTheme, _
                                         CType(PartID, EThemePart), StateID, rClip)

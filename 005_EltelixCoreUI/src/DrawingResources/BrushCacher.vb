@@ -26,19 +26,19 @@ Namespace DrawingResources
 		''' Results are remembered per fancy colour. Reset clears this map too, so the colours are
 		''' worked out again afterwards.
 		''' </summary>
-		Private Function ColorKey(ByVal FancyColor As BBFancyColors) As Color
+		Private Function ColorKey(ByVal FancyColor As DrawHelpers.BBFancyColors) As Color
 			'check our fancy color hash to see if we already know what this color goes to
 			If mFancyColors.ContainsKey(FancyColor) Then
 				Return CType(mFancyColors(FancyColor), Color)
 			Else
 				'calculate what it should be!
-				Dim newColor As Color = GetFancyColor(FancyColor)
+				Dim newColor As Color = DrawHelpers.GetFancyColor(FancyColor)
 				mFancyColors.Add(FancyColor, newColor)
 				Return newColor
 			End If
 		End Function
 
-		Private Function ColorKey(ByVal FancyColor As BBFancyColors, ByVal Alpha As Integer) As Color
+		Private Function ColorKey(ByVal FancyColor As DrawHelpers.BBFancyColors, ByVal Alpha As Integer) As Color
 			' Alpha becomes part of the key, so each alpha of one fancy colour gets its own entry.
 			' FromArgb throws if alpha is outside 0 to 255.
 			Return Color.FromArgb(Alpha, ColorKey(FancyColor))
@@ -60,25 +60,25 @@ Namespace DrawingResources
 			End If
 		End Function
 
-		Public Function GetSolidBrush(ByVal FancyColor As BBFancyColors) As Brush
+		Public Function GetSolidBrush(ByVal FancyColor As DrawHelpers.BBFancyColors) As Brush
 			Return GetSolidBrush(ColorKey(FancyColor))
 		End Function
 
-		Public Function GetSolidBrush(ByVal FancyColor As BBFancyColors, ByVal Alpha As Integer) As Brush
+		Public Function GetSolidBrush(ByVal FancyColor As DrawHelpers.BBFancyColors, ByVal Alpha As Integer) As Brush
 			Return GetSolidBrush(ColorKey(FancyColor, Alpha))
 		End Function
 
 		Public Function GetSolidBrush(ByVal gr As Graphics, ByVal Color As Color) As Brush
 			' The nearest colour the device can show is used as the key, so several requested
-			' colours may share one entry.
-			Return GetSolidBrush(gr.GetNearestColor(Color))
+			' colours may share one entry (not under Mono, whose GetNearestColor answers transparent black).
+			Return GetSolidBrush(If(Type.GetType("Mono.Runtime") Is Nothing, gr.GetNearestColor(Color), Color))
 		End Function
 
-		Public Function GetSolidBrush(ByVal gr As Graphics, ByVal FancyColor As BBFancyColors) As Brush
+		Public Function GetSolidBrush(ByVal gr As Graphics, ByVal FancyColor As DrawHelpers.BBFancyColors) As Brush
 			Return GetSolidBrush(gr, ColorKey(FancyColor))
 		End Function
 
-		Public Function GetSolidBrush(ByVal gr As Graphics, ByVal FancyColor As BBFancyColors, ByVal Alpha As Integer) As Brush
+		Public Function GetSolidBrush(ByVal gr As Graphics, ByVal FancyColor As DrawHelpers.BBFancyColors, ByVal Alpha As Integer) As Brush
 			Return GetSolidBrush(gr, ColorKey(FancyColor, Alpha))
 		End Function
 
@@ -93,23 +93,23 @@ Namespace DrawingResources
 			End If
 		End Function
 
-		Public Function GetPen(ByVal FancyColor As BBFancyColors) As Pen
+		Public Function GetPen(ByVal FancyColor As DrawHelpers.BBFancyColors) As Pen
 			Return GetPen(ColorKey(FancyColor))
 		End Function
 
-		Public Function GetPen(ByVal FancyColor As BBFancyColors, ByVal Alpha As Integer) As Pen
+		Public Function GetPen(ByVal FancyColor As DrawHelpers.BBFancyColors, ByVal Alpha As Integer) As Pen
 			Return GetPen(ColorKey(FancyColor, Alpha))
 		End Function
 
 		Public Function GetPen(ByVal gr As Graphics, ByVal Color As Color) As Pen
-			Return GetPen(gr.GetNearestColor(Color))
+			Return GetPen(If(Type.GetType("Mono.Runtime") Is Nothing, gr.GetNearestColor(Color), Color))
 		End Function
 
-		Public Function GetPen(ByVal gr As Graphics, ByVal FancyColor As BBFancyColors) As Pen
+		Public Function GetPen(ByVal gr As Graphics, ByVal FancyColor As DrawHelpers.BBFancyColors) As Pen
 			Return GetPen(gr, ColorKey(FancyColor))
 		End Function
 
-		Public Function GetPen(ByVal gr As Graphics, ByVal FancyColor As BBFancyColors, ByVal Alpha As Integer) As Pen
+		Public Function GetPen(ByVal gr As Graphics, ByVal FancyColor As DrawHelpers.BBFancyColors, ByVal Alpha As Integer) As Pen
 			Return GetPen(gr, ColorKey(FancyColor, Alpha))
 		End Function
 

@@ -22,11 +22,11 @@ Namespace DrawingResources
 		End Sub
 
 		Public Sub New(ByVal h As Single, ByVal s As Single, ByVal l As Single)
-			setcolor(ColorFromHSL(255, h, s, l))
+			setcolor(DrawHelpers.ColorFromHSL(255, h, s, l))
 		End Sub
 
 		Public Sub New(ByVal alpha As Integer, ByVal h As Single, ByVal s As Single, ByVal l As Single)
-			setcolor(ColorFromHSL(alpha, h, s, l))
+			setcolor(DrawHelpers.ColorFromHSL(alpha, h, s, l))
 		End Sub
 
 		#End Region
@@ -50,7 +50,7 @@ Namespace DrawingResources
 			Get
 				' Setting H, S or L only marks the colour as stale. It is rebuilt here on the next
 				' read and keeps the old alpha.
-				If mRecalc Then setcolor(ColorFromHSL(mClr.A, H, S, L))
+				If mRecalc Then setcolor(DrawHelpers.ColorFromHSL(mClr.A, H, S, L))
 				Return mClr
 			End Get
 			Set(ByVal Value As Color)

@@ -21,14 +21,14 @@ Partial Class ctlExport
     'NOTE: The following procedure is required by the Windows Form Designer
     'It can be modified using the Windows Form Designer.  
     'Do not modify it using the code editor.
-    Friend WithEvents OpenFile1 As Eltelix.CoreUI.Export.OpenFile
+    Friend WithEvents OpenFile1 As Eltelix.CoreUI.OpenFile
     Friend WithEvents tbiShowDialog As Eltelix.CoreUI.Controls.BBToolbarItem
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
 
         Me.txt_FileName = New System.Windows.Forms.TextBox
         Me.lblFileName = New Eltelix.CoreUI.Controls.BBLabelBase
         Me.tbiShowDialog = New Eltelix.CoreUI.Controls.BBToolbarItem
-        Me.OpenFile1 = New Eltelix.CoreUI.Export.OpenFile
+        Me.OpenFile1 = New Eltelix.CoreUI.OpenFile
         Me.cmb_ExportFormat = New System.Windows.Forms.ComboBox
         Me.lblExportFormat = New Eltelix.CoreUI.Controls.BBLabelBase
         Me.SuspendLayout()
@@ -69,7 +69,7 @@ Partial Class ctlExport
         Me.OpenFile1.ForeColor = System.Drawing.SystemColors.WindowText
         Me.OpenFile1.Location = New System.Drawing.Point(16, 40)
         Me.OpenFile1.Name = "OpenFile1"
-        Me.OpenFile1.Style = Eltelix.CoreUI.Export.OpenFileStyle.ShowPath
+        Me.OpenFile1.Style = Eltelix.CoreUI.OpenFileStyle.ShowPath
         Me.OpenFile1.TabIndex = 3
         Me.OpenFile1.FixFileName = True
         Me.OpenFile1.ValueFieldIsLocked = False

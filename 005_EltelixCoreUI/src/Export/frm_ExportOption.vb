@@ -89,7 +89,7 @@ Private Sub frm_ExportOption_OKClick(ByVal sender As Object, ByRef e As Dialogs.
         ' ExportFormat and FormatImplementor must agree; each cast below fails otherwise. Formats
         ' not listed keep the designer defaults.
         Select Case m_oExportWriter.ExportFormat
-            Case Eltelix.Core.Export.ExportFormats.DelimitedText
+            Case Eltelix.Core.Export.ExportFormats.CharacterDelimited
 
                 With CType(m_oExportWriter.FormatImplementor, Eltelix.Core.Export.ExportImplementor_CharacterDelimited)
                     Me.chk_IncludeHeader.Checked = .CreateHeader
@@ -112,7 +112,7 @@ Private Sub frm_ExportOption_OKClick(ByVal sender As Object, ByRef e As Dialogs.
                 Me.Label1.Visible = False
                 Me.cmb_Separator.Visible = False
 
-            Case Eltelix.Core.Export.ExportFormats.Xls
+            Case Eltelix.Core.Export.ExportFormats.Excel
 
                 Me.chk_Quotes.Visible = False
                 Me.Label1.Visible = False
@@ -131,7 +131,7 @@ Private Sub frm_ExportOption_OKClick(ByVal sender As Object, ByRef e As Dialogs.
 
     Private Sub SaveObject()
         Select Case Me.m_oExportWriter.ExportFormat
-            Case Eltelix.Core.Export.ExportFormats.DelimitedText
+            Case Eltelix.Core.Export.ExportFormats.CharacterDelimited
 
                 With CType(Me.m_oExportWriter.FormatImplementor, Eltelix.Core.Export.ExportImplementor_CharacterDelimited)
                     .CreateHeader = Me.chk_IncludeHeader.Checked
@@ -147,7 +147,7 @@ Private Sub frm_ExportOption_OKClick(ByVal sender As Object, ByRef e As Dialogs.
                 CType(Me.m_oExportWriter.FormatImplementor, Eltelix.Core.Export.ExportImplementor_XML).IncludeSchema = _
                     Me.chk_IncludeHeader.Checked
 
-            Case Eltelix.Core.Export.ExportFormats.Xls
+            Case Eltelix.Core.Export.ExportFormats.Excel
 
                 With CType(Me.m_oExportWriter.FormatImplementor, Eltelix.Core.Export.ExportImplementor_Excel)
                     .CreateHeader = Me.chk_IncludeHeader.Checked

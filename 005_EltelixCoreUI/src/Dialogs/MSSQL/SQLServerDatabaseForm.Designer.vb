@@ -1,7 +1,7 @@
 Namespace Dialogs.MSSQL
 	<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 	Partial Class SQLServerDatabaseForm
-		Inherits Eltelix.CoreUI.BBDialog
+		Inherits Eltelix.CoreUI.Dialogs.BBDialog
 
 		'Form overrides dispose to clean up the component list.
 		Protected Overloads Overrides Sub Dispose(ByVal disposing As Boolean)
