@@ -339,7 +339,7 @@ Friend Class Dashboard
     ''' <summary>
     ''' Handles user clicks on dashboard panels
     ''' </summary>
-    Private Function DashboardClick() As Boolean
+    Private Function DashboardClick() As Boolean Handles moDashDiv.onclick
 
         Dim elm As mshtml.IHTMLElement = Nothing
 
