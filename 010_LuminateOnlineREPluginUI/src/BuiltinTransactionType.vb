@@ -198,7 +198,7 @@ Public Class BuiltinTransactionType
     End Function
 
     Public Overridable Sub ProcessBulkTransactions(ByVal oTransactions_CheckedOut As List(Of Transaction), oTransactions_NotCheckedOutCount As Integer,
-                                          Optional ByVal BatchNumber As String = Nothing, Optional ByVal bLoadDefaults As Boolean = False) Implements ITransactionType.ProcessBulkTransactions
+                                          Optional ByVal BatchNumber As String = Nothing, Optional ByVal bLoadDefaults As Boolean = False)
 
     End Sub
 

@@ -80,7 +80,7 @@ Public Class GiftsAndRegistrationsTransactionType
   End Property
 
   Public Sub New(ByVal oPlugin As Plugin)
-    MyBase.New(EBuiltinTransactionType.ltOnlineDonation,
+    MyBase.New(0,
      BUILTIN_TRANS_GUID_GIFTS,
      TRANSACTION_DISPLAY_NAME,
                IMAGE_NAME,
@@ -138,7 +138,7 @@ Public Class GiftsAndRegistrationsTransactionType
       Dim selectStuff As Tuple(Of String, SqlParameter())
       ' Keep this GUID list the same as in CheckOrphanedGiftsAndReg and GetTransactionDataSource,
       ' or the count and the grid will disagree.
-      selectStuff = Transactions.GetPendingTransactionsSQL(New String() {BUILTIN_TRANS_GUID_GIFTS,
+      selectStuff = LuminateOnlineREPluginUI.Transactions.GetPendingTransactionsSQL(New String() {BUILTIN_TRANS_GUID_GIFTS,
                                               BUILTIN_TRANS_GUID_EVENT_REGISTRATIONS,
                                               BUILTIN_TRANS_GUID_CALENDAR_EVENT})
       Dim sSQL As String
@@ -180,7 +180,7 @@ Public Class GiftsAndRegistrationsTransactionType
 
       oReDB.OpenConnection(REDataBaseAccess.EConnectionType.User)
 
-      selectStuff = Transactions.GetPendingTransactionsSQL(New String() {BUILTIN_TRANS_GUID_GIFTS,
+      selectStuff = LuminateOnlineREPluginUI.Transactions.GetPendingTransactionsSQL(New String() {BUILTIN_TRANS_GUID_GIFTS,
                                               BUILTIN_TRANS_GUID_EVENT_REGISTRATIONS,
                                               BUILTIN_TRANS_GUID_CALENDAR_EVENT})
       ' The appended " AND" needs Item1 to end inside a WHERE clause. The subquery correlates on

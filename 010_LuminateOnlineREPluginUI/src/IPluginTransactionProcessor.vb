@@ -13,6 +13,19 @@
     ''' </summary>
     Sub LoadForm()
 
+    Property Plugin() As Plugin
+    Property Transaction() As Transaction
+    Property TransactionType() As BuiltinTransactionType
+    Property TransactionIsReadonly() As Boolean
+    Property IsFirstClassTransaction() As Boolean
+    Property MarkTransactionAsProcessed() As Boolean
+    Property DeleteTransaction() As Boolean
+
+    Event TransactionDeletedChanged As TransactionDeletedChangedEventHandler
+    Event TransactionProcessChanged As TransactionProcessChangedEventHandler
+    Event ReloadControl As ReloadControlEventHandler
+    Event ControlClosing As ControlClosingEventHandler
+
     ''' <summary>
     ''' Delegate for setting Transaction for non-delete behavior
     ''' </summary>

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Only nests delegate types, so implementing it requires no members.
+''' The progress events a bulk transaction processor raises.
 ''' </summary>
 Public Interface ITransactionProcessor
 
@@ -13,5 +13,8 @@ Public Interface ITransactionProcessor
     ''' Update labels after postprocessing
     ''' </summary>
     Delegate Sub UpdateLabelsPostProcessingEventHandler()
+
+    Event IncrementCounter As IncrementCounterEventHandler
+    Event UpdateLabelsPostProcessing As UpdateLabelsPostProcessingEventHandler
 
 End Interface

@@ -12,7 +12,7 @@ Imports System.Text
 Imports System.Xml
 
 Public NotInheritable Class Merge
-    Implements IBBLuminateMergeMain
+    Implements IBBLuminateMerge
 
     Private Enum AdminMergeCriteria
         amcBiographical = 1
@@ -88,7 +88,7 @@ Public NotInheritable Class Merge
     ''' or when the gifts criterion is among the selected items. Otherwise it returns False.
     ''' deleteConstit is kept for CleanupLinkdata.
     ''' </summary>
-    Public Function CriteriaRequiresMergeInLO(ByVal criteria As Object, ByVal deleteConstit As Boolean) As Boolean
+    Public Function CriteriaRequiresMergeInLO(ByVal criteria As Object, ByVal deleteConstit As Boolean) As Boolean Implements IBBLuminateMerge.CriteriaRequiresMergeInLO
         Dim requires As Boolean = deleteConstit
         _deleteFromRE = deleteConstit
         If (Not requires) Then
@@ -510,7 +510,7 @@ Public NotInheritable Class Merge
     ''' Every failure, including loading options, is discarded, so the merge carries on even if
     ''' nothing is marked dirty.
     ''' </summary>
-    Public Sub DirtyConstituent(member_id As Integer)
+    Public Sub DirtyConstituent(member_id As Integer) Implements IBBLuminateMerge.DirtyConstituent
         ' Dirty here during the merge so that the rest of the tables (i.e. RELO contact points) are processed with the new recordid.
         Try
             'set this up to get options
@@ -697,7 +697,7 @@ Public NotInheritable Class Merge
     Public Property FromConstituentID As Integer Implements IBBLuminateMergeMain.FromConstituentID
     Public Property OriginalUsername As String Implements IBBLuminateMergeMain.OriginalUsername
 
-    Public Property FromConstituentIsLinked() As Boolean
+    Public Property FromConstituentIsLinked() As Boolean Implements IBBLuminateMerge.FromConstituentIsLinked
         Get
             If Not Me._haveCheckedFromLink Then
                 CheckConstituentLinking()
@@ -713,7 +713,7 @@ Public NotInheritable Class Merge
     End Property
 
     Public Property ToConstituentID As Integer Implements IBBLuminateMergeMain.ToConstituentID
-    Public ReadOnly Property ToConstituentIsLinked() As Boolean
+    Public ReadOnly Property ToConstituentIsLinked() As Boolean Implements IBBLuminateMerge.ToConstituentIsLinked
         Get
             If Not Me._haveCheckedToLink Then
                 CheckConstituentLinking()

@@ -103,7 +103,7 @@ Public Class Plugin
     End Property
 
 
-    Friend ReadOnly Property CommonCode As RELibB.CCommonCode
+    Friend ReadOnly Property CommonCode As RELibB.CCommonCode Implements IPlugin.CommonCode
         Get
             If mCommonCode Is Nothing Then
                 mCommonCode = New RELibB.CCommonCodeClass
@@ -266,7 +266,7 @@ Public Class Plugin
     ''' <summary>
     ''' The shell path only stores the host; options and the plugin are loaded later in Load.
     ''' </summary>
-    Public Sub OnInit(ByRef oREHost As BBInterfaces.IBBShellHost) Implements IPlugin.OnInit
+    Public Sub OnInit(ByRef oREHost As BBInterfaces.IBBShellHost) Implements IPlugin.OnInit, LuminatePluginBase.IBBLuminatePluginMain.OnInit
         _host = oREHost
         _sc = _host.SessionContext
     End Sub
@@ -318,7 +318,7 @@ Public Class Plugin
         Return versionOK
     End Function
 
-    Public Sub OnPluginInfoInit(ByVal oSC As BBInterfaces.IBBSessionContext) Implements IPlugin.OnPluginInfoInit
+    Public Sub OnPluginInfoInit(ByVal oSC As BBInterfaces.IBBSessionContext) Implements IPlugin.OnPluginInfoInit, LuminatePluginBase.IBBLuminatePluginMain.OnPluginInfoInit
         'This is just called this way for us to get the secured sector info.  Actual plugin "Init" is done elsewhere
     End Sub
 
@@ -364,7 +364,7 @@ Public Class Plugin
         End Try
     End Sub
 
-    Public Sub Load(ByRef oDoc As Object) Implements IPlugin.Load
+    Public Sub Load(ByRef oDoc As Object) Implements IPlugin.Load, LuminatePluginBase.IBBLuminatePluginMain.Load
         ' Lets the host finish pending window messages before the slow load work starts.
         System.Windows.Forms.Application.DoEvents()
         Try
@@ -817,7 +817,7 @@ Public Class Plugin
 
 #End Region
 
-    Public ReadOnly Property ServiceURL As String
+    Public ReadOnly Property ServiceURL As String Implements RalsaTec.TransactionProcessing.ITransactionProcessorHost.ServiceURL
         Get
             ' Reads the stored set directly; only the API key and password are encrypted, so the
             ' URL is readable either way.
@@ -825,13 +825,13 @@ Public Class Plugin
         End Get
     End Property
 
-    Public ReadOnly Property HeaderREID As Integer
+    Public ReadOnly Property HeaderREID As Integer Implements RalsaTec.TransactionProcessing.ITransactionProcessorHost.HeaderREID
         Get
             Return SessionContext.CurrentUserID
         End Get
     End Property
 
-    Public ReadOnly Property HeaderToken As String
+    Public ReadOnly Property HeaderToken As String Implements RalsaTec.TransactionProcessing.ITransactionProcessorHost.HeaderToken
         Get
             Return ""
         End Get
@@ -843,7 +843,7 @@ Public Class Plugin
     ''' </summary>
     ''' <param name="transactionType">The transaction type to run the automation against.</param>
     ''' <returns>Returns whether the processing completed successfully.</returns>
-    Public Function ProcessBulkTransactions(ByVal transactionType As BuiltinTransactionType.EBuiltinTransactionType) As Boolean Implements LuminatePluginBase.IBBLuminatePluginMain.ProcessBulkTransactions, IAutomatablePlugin.ProcessBulkTransactions
+    Public Function ProcessBulkTransactions(ByVal transactionType As BuiltinTransactionType.EBuiltinTransactionType) As Boolean Implements IAutomatablePlugin.ProcessBulkTransactions
         Dim transType As BuiltinTransactionType = Nothing
 
         Select Case transactionType

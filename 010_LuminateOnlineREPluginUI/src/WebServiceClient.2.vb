@@ -5,12 +5,13 @@ Imports Eltelix.WebServices.Adapter.RE.LO
 
 Partial Public Class WebServiceClient
 
+    Private _wsVersion2010R4Plus As Boolean
 
     ''' <summary>
     ''' Returns "" rather than "?" whenever the version is unknown. When _wsVersion2010R4Plus is
     ''' set, it returns "" without any query.
     ''' </summary>
-    Friend Shared Async Function GetWebServiceVersionAsync() As Task(Of String)
+    Friend Async Function GetWebServiceVersionAsync() As Task(Of String)
 
         If _wsVersion2010R4Plus Then Return ""
         Dim WebServiceURL As String = Await GeneralInfo.GetWebServiceURLAsync(_ctx)

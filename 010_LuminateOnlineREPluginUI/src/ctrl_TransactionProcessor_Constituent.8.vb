@@ -16,13 +16,6 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
 
 #Region "Properties"
 
-    Public Property DataProvider As ConstituentDataProvider
-
-    ''' <summary>
-    ''' Get the RE constituent associated with this control
-    ''' </summary>
-    Public Property Constituent As CRecord
-
 #End Region
 
 #Region "Form Level Variables"

@@ -123,12 +123,12 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
 
     Public Property UserName As String
     Public Property Password As String
-    Public Property DeleteTransaction As Boolean
-    Public Property MarkTransactionAsProcessed As Boolean
-    Public Property Transaction As Transaction
-    Public Property TransactionIsReadonly As Boolean
-    Public Property TransactionType As BuiltinTransactionType
-    Public Property Plugin As Plugin
+    Public Property DeleteTransaction As Boolean Implements IPluginTransactionProcessor.DeleteTransaction
+    Public Property MarkTransactionAsProcessed As Boolean Implements IPluginTransactionProcessor.MarkTransactionAsProcessed
+    Public Property Transaction As Transaction Implements IPluginTransactionProcessor.Transaction
+    Public Property TransactionIsReadonly As Boolean Implements IPluginTransactionProcessor.TransactionIsReadonly
+    Public Property TransactionType As BuiltinTransactionType Implements IPluginTransactionProcessor.TransactionType
+    Public Property Plugin As Plugin Implements IPluginTransactionProcessor.Plugin
     Public Property IsBulkProcessing As Boolean
 #End Region
 
@@ -166,5 +166,5 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
     End Property
 
 
-    Public Property IsFirstClassTransaction As Boolean
+    Public Property IsFirstClassTransaction As Boolean Implements IPluginTransactionProcessor.IsFirstClassTransaction
 End Class

@@ -108,7 +108,7 @@ Partial Public Class ctrl_TransactionProcessor_Gift
     ''' compared case-insensitively. For any other type this returns Nothing. Transaction must be
     ''' set before the first read.
     ''' </summary>
-    Public Property TREventRegistrationHelper() As EventRegistrationHelper Implements ISupportsResolveAndContinue.TREventRegistrationHelper
+    Public Property TREventRegistrationHelper() As EventRegistrationHelper
         Get
             If moRegistrationHelper Is Nothing AndAlso String.Equals(Me.Transaction.TransactionType, "F15C00B4-E4AA-45cb-BF13-BF3B58D340F1", StringComparison.OrdinalIgnoreCase) Then
                 moRegistrationHelper = New EventRegistrationHelper(Me.Plugin, Me.Transaction)
@@ -134,21 +134,21 @@ Partial Public Class ctrl_TransactionProcessor_Gift
     End Property
 
 #Region "Interface Properties"
-    Public Property Plugin() As Plugin
-    Public Property TransactionIsReadonly() As Boolean
-    Public Property Transaction() As Transaction
+    Public Property Plugin() As Plugin Implements IPluginTransactionProcessor.Plugin
+    Public Property TransactionIsReadonly() As Boolean Implements IPluginTransactionProcessor.TransactionIsReadonly
+    Public Property Transaction() As Transaction Implements IPluginTransactionProcessor.Transaction
 
-    Public Property TransactionType() As BuiltinTransactionType
+    Public Property TransactionType() As BuiltinTransactionType Implements IPluginTransactionProcessor.TransactionType
 
     ''' <summary>
     ''' Tells the host whether to mark the transaction as processed.
     ''' </summary>
-    Public Property MarkTransactionAsProcessed() As Boolean
+    Public Property MarkTransactionAsProcessed() As Boolean Implements IPluginTransactionProcessor.MarkTransactionAsProcessed
 
     ''' <summary>
     ''' Tells the host whether to delete the transaction.
     ''' </summary>
-    Public Property DeleteTransaction() As Boolean
+    Public Property DeleteTransaction() As Boolean Implements IPluginTransactionProcessor.DeleteTransaction
 
     Public Property IsBulkProcessing() As Boolean
 #End Region

@@ -75,7 +75,7 @@ Partial Public Class ctrl_TransactionProcessor_Gift
 
 #End Region ' ISupportsResolveAndContinue
 
-    Public Property IsFirstClassTransaction As Boolean Implements RalsaTec.ISupportsResolveAndContinue.IsFirstClassTransaction
+    Public Property IsFirstClassTransaction As Boolean Implements IPluginTransactionProcessor.IsFirstClassTransaction
 
     ''' <summary>
     ''' Form loading, Runs each time the form is loaded.

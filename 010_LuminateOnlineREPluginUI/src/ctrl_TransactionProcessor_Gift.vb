@@ -56,13 +56,13 @@ Partial Public Class ctrl_TransactionProcessor_Gift
     ''' These four events implement the IPluginTransactionProcessor contract. Renaming one or
     ''' changing its delegate type breaks the interface implementation.
     ''' </summary>
-    Public Event TransactionDeletedChanged As IPluginTransactionProcessor.TransactionDeletedChangedEventHandler
+    Public Event TransactionDeletedChanged As IPluginTransactionProcessor.TransactionDeletedChangedEventHandler Implements IPluginTransactionProcessor.TransactionDeletedChanged
 
-    Public Event TransactionProcessChanged As IPluginTransactionProcessor.TransactionProcessChangedEventHandler
+    Public Event TransactionProcessChanged As IPluginTransactionProcessor.TransactionProcessChangedEventHandler Implements IPluginTransactionProcessor.TransactionProcessChanged
 
-    Public Event ControlClosing As IPluginTransactionProcessor.ControlClosingEventHandler
+    Public Event ControlClosing As IPluginTransactionProcessor.ControlClosingEventHandler Implements IPluginTransactionProcessor.ControlClosing
 
-    Public Event ReloadControl As IPluginTransactionProcessor.ReloadControlEventHandler
+    Public Event ReloadControl As IPluginTransactionProcessor.ReloadControlEventHandler Implements IPluginTransactionProcessor.ReloadControl
 
     Dim moConstituent As ConstituentDataProvider
     Dim moConstitData As ConstitData

@@ -35,5 +35,12 @@ Public Interface ITransactionType
     ReadOnly Property HasOptions() As Boolean
     ReadOnly Property SupportsMultiUser() As Boolean
 
+    ReadOnly Property SupportsBulkProcessing() As Boolean
+    ReadOnly Property SupportsBatchProcessing() As Boolean
+    ReadOnly Property Title() As String
+    ReadOnly Property Description() As String
+    ReadOnly Property SearchTitle() As String
+    ReadOnly Property FormTitle() As String
+
 End Interface
 End Namespace

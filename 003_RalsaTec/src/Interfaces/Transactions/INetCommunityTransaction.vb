@@ -27,6 +27,21 @@ Public Interface INetCommunityTransaction
    Property CheckedOutUserID() As Integer
    Property MIVOTRAProcessed() As Boolean
 
+   Property RecordID() As Integer
+   Property BatchHeaderID() As Integer
+   ReadOnly Property TransactionIdentifier() As String
+   Property ProfileInfoProcessed() As Boolean
+   Property RecordREVersion() As Integer
+   Property RecordLuminateVersion() As Integer
+   Property LuminateID() As String
+   Property LuminateGiftID() As String
+   Property LuminateLinkedRecurringGiftID() As String
+   Property OriginalLuminateID() As String
+   Property OriginalRecordID() As Integer
+   Property OriginalRecordREVersion() As Integer
+   Property OriginalRecordLuminateVersion() As Integer
+   Property IsOnlineTransaction() As Integer
+
 
 End Interface
 
