@@ -6,9 +6,9 @@ Imports System
 Imports System.Runtime.InteropServices
 Namespace Eltelix.PIA.RE7.BBInterfaces
 	''' <summary>
-	''' Matched to the host's enum by the TypeIdentifier scope GUID and name, so neither may change.
+	''' Matched to the host's enum by name, so it may not change.
 	''' </summary>
-	<Guid("F57388FA-8E0D-11D3-BE68-00C04F20D357"), TypeIdentifier("9c06fd0c-0d04-11d2-bc7d-00e0290e1347", "Eltelix.PIA.RE7.BBInterfaces.ERECORDSFields")> _
+	<Guid("F57388FA-8E0D-11D3-BE68-00C04F20D357")> _
 	Public Enum ERECORDSFields
 		''' <summary>
 		''' Values run from 1 to 112 without gaps, and 0 is not a member. A variable of this type
@@ -144,6 +144,51 @@ Namespace Eltelix.PIA.RE7.BBInterfaces
 		''' GENDER2 is a separate number from GENDER at 48, so the two must not be interchanged.
 		''' </summary>
 		RECORDS_fld_GENDER2 = 112
+		''' <summary>
+		''' Other names the plug-in uses for the fields above, and the fields the record works out
+		''' from others (113 and up).
+		''' </summary>
+		ID = RECORDS_fld_ID
+		RECORDS_ID = RECORDS_fld_ID
+		ERFldID = RECORDS_fld_ID
+		eRecordsRecordID = RECORDS_fld_ID
+		ERECFIELD_FRECORDID = RECORDS_fld_ID
+		IUniqueID = RECORDS_fld_ID
+		FIRST_NAME = RECORDS_fld_FIRST_NAME
+		BIO_FNAME = RECORDS_fld_FIRST_NAME
+		EFldRECORDSFirstName = RECORDS_fld_FIRST_NAME
+		eRECORDSFields_FirstName = RECORDS_fld_FIRST_NAME
+		KEY_NAME = RECORDS_fld_LAST_NAME
+		BIO_LNAME = RECORDS_fld_LAST_NAME
+		eRECORDSFields_Lastname = RECORDS_fld_LAST_NAME
+		MIDDLE_NAME = RECORDS_fld_MIDDLE_NAME
+		NAME_TITLE = RECORDS_fld_TITLE_1
+		ORG_NAME = RECORDS_fld_ORG_NAME
+		FULL_NAME = RECORDS_fld_FULL_NAME
+		eRecordsFullName = RECORDS_fld_FULL_NAME
+		RECORD_NAME = RECORDS_fld_FULL_NAME
+		RECORDSRecordName = RECORDS_fld_FULL_NAME
+		ERECFIELD_FNAME = RECORDS_fld_FULL_NAME
+		ERFldSortName = RECORDS_fld_SORT_NAME
+		ERFldCreatedDate = RECORDS_fld_DATE_ADDED
+		ERFldType = RECORDS_fld_KEY_INDICATOR
+		ERFldState = RECORDS_fld_PREFERRED_ADDRESS_STATE
+		RECORDSSpouseCNH = RECORDS_fld_SPOUSE_ID
+		EFldRECORDSSpouseRecID = RECORDS_fld_SPOUSE_ID
+		Addressee_SysID = RECORDS_fld_PRIMARY_ADDRESSEE_ID
+		Addressee_Formula = RECORDS_fld_PRIMARY_ADDRESSEE
+		Addressee_CustomFormat = RECORDS_fld_PRIMARY_ADDRESSEE_EDIT
+		Salutation_SysID = RECORDS_fld_PRIMARY_SALUTATION_ID
+		Salutation_Formula = RECORDS_fld_PRIMARY_SALUTATION
+		Salutation_CustomFormat = RECORDS_fld_PRIMARY_SALUTATION_EDIT
+		constit_records_ra_soliciter_6 = RECORDS_fld_SOLICITOR_FLAG
+		''' <summary>
+		''' The phone type field of a phone (the plug-in reads it with this enum from a phone).
+		''' </summary>
+		EFldConstitAddressPhoneType = 3
+		CONSTITUENT_TYPE_CODE = 113
+		ERECFIELD_FBUSINESSTYPE = 114
+		ERECFIELD_FDUPEINDICATOR = 115
 	End Enum
 
 End Namespace

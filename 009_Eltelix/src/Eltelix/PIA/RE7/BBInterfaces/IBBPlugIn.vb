@@ -8,7 +8,7 @@ Namespace Eltelix.PIA.RE7.BBInterfaces
 	''' <summary>
 	''' The host calls these members by DispId, so each number must stay as the host defines it.
 	''' </summary>
-	<ComImport(), Guid("DFDC6170-3564-11D3-9064-00C04F75D3B8"), TypeIdentifier()> _
+	<ComImport(), Guid("DFDC6170-3564-11D3-9064-00C04F75D3B8")> _
 	Public Interface IBBPlugIn
 		<DispId(1610809348)> _
 		Sub OnInit(<[In](), Out(), MarshalAs(UnmanagedType.Interface)> ByRef oREHost As IBBShellHost)
@@ -29,6 +29,12 @@ Namespace Eltelix.PIA.RE7.BBInterfaces
         Function PluginName() As <MarshalAs(UnmanagedType.BStr)> String
         <DispId(1610809353)> _
         Function PluginDescription() As <MarshalAs(UnmanagedType.BStr)> String
+        Sub OnInitWithoutIntentToLoad(ByRef oREHost As IBBShellHost)
+        Sub CustomizeFrontEnd_CustomFrontEndItem(ByVal customItem As Integer, ByRef pluginProgId As String, ByRef reserved As Object)
+        Sub CustomizeFrontEnd_UseCustomFrontEnd(ByRef useCustomFrontEnd As Boolean, ByRef replaceFrontEnd As Boolean, ByRef numCustomItems As Integer)
+        Sub MergeConstituents_BeforeMergeRecord2(ByRef recordFrom As ConstitData.CRecord, ByRef recordTo As ConstitData.CRecord, ByRef deleteConstit As Boolean, ByRef cancelled As Boolean, ByRef criteria As Object)
+        Sub MergeConstituents_AfterMergeRecord2(ByRef recordTo As ConstitData.CRecord, ByRef recordFrom As ConstitData.CRecord, ByRef mbCanceled As Boolean)
+        Sub MergeConstituents_AfterMergeRecord(ByRef recordTo As ConstitData.CRecord, ByRef recordFrom As ConstitData.CRecord)
     End Interface
     
 End Namespace

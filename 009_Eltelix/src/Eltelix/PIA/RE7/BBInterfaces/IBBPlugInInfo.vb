@@ -5,7 +5,7 @@ Imports Microsoft.VisualBasic
 Imports System
 Imports System.Runtime.InteropServices
 Namespace Eltelix.PIA.RE7.BBInterfaces
-	<ComImport(), Guid("B7C3579E-F69C-11D3-BE01-00C04F20D2DD"), TypeIdentifier()> _
+	<ComImport(), Guid("B7C3579E-F69C-11D3-BE01-00C04F20D2DD")> _
 	Public Interface IBBPlugInInfo
 		<DispId(1610809344)> _
 		Sub CloseDown()
@@ -16,5 +16,9 @@ Namespace Eltelix.PIA.RE7.BBInterfaces
 		''' </summary>
 		<DispId(1610809346)> _
 		Function ValidForSystem() As Boolean
+		ReadOnly Property DocumentName() As String
+		ReadOnly Property DocumentType() As REShellDocumentTypes
+		ReadOnly Property HeaderCaption() As String
+		ReadOnly Property HeaderImage() As String
 	End Interface
 End Namespace

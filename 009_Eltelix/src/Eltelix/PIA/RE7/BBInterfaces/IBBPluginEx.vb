@@ -5,7 +5,7 @@ Imports Microsoft.VisualBasic
 Imports System
 Imports System.Runtime.InteropServices
 Namespace Eltelix.PIA.RE7.BBInterfaces
-	<ComImport(), Guid("BFAA8532-A919-47BC-9F0F-FC745A6EDB17"), TypeIdentifier()> _
+	<ComImport(), Guid("BFAA8532-A919-47BC-9F0F-FC745A6EDB17")> _
 	Public Interface IBBPluginEx
 		''' <summary>
 		''' This member is separate from IBBPlugIn.OnInit but receives the same shell host type.

@@ -6,10 +6,10 @@ Imports System
 Imports System.Runtime.InteropServices
 Namespace Eltelix.PIA.RE7.BBInterfaces
 	''' <summary>
-	''' Embedded interop type: the GUID must match the host's interface so the runtime treats the
+	''' The GUID must match the host's interface so the runtime treats the
 	''' two as the same type.
 	''' </summary>
-	<ComImport(), Guid("659ADB4F-33CA-11D3-9062-00C04F75D3B8"), TypeIdentifier()> _
+	<ComImport(), Guid("659ADB4F-33CA-11D3-9062-00C04F75D3B8")> _
 	Public Interface IBBShellHost
 		<DispId(1745027075)> _
 		ReadOnly Property SessionContext() As <MarshalAs(UnmanagedType.Interface)> IBBSessionContext
@@ -17,9 +17,10 @@ Namespace Eltelix.PIA.RE7.BBInterfaces
 	''' <summary>
 	''' Values cross COM as plain integers, so they must equal the host's numbering.
 	''' </summary>
-	<Guid("659ADB52-33CA-11D3-9062-00C04F75D3B8"), TypeIdentifier("9c06fd0c-0d04-11d2-bc7d-00e0290e1347", "Eltelix.PIA.RE7.BBInterfaces.REShellDocumentTypes")> _
+	<Guid("659ADB52-33CA-11D3-9062-00C04F75D3B8")> _
 	Public Enum REShellDocumentTypes
 		redocHTMLPage = 1
 		redocActiveXDocument = 2
+		REDocTypeGIFT = 1
 	End Enum
 End Namespace

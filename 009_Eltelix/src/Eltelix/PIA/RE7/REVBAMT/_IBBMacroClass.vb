@@ -5,7 +5,7 @@ Imports Microsoft.VisualBasic
 Imports System
 Imports System.Runtime.InteropServices
 Namespace Eltelix.PIA.RE7.REVBAMT
-	<ComImport(), Guid("F89DE7F5-D3CB-11D5-A70C-00B0D029A7D3"), TypeIdentifier()> _
+	<ComImport(), Guid("F89DE7F5-D3CB-11D5-A70C-00B0D029A7D3")> _
 	Public Interface _IBBMacroClass
 		''' <summary>
 		''' Both strings are passed in and out as BSTRs, so the host can read back whatever the
