@@ -387,10 +387,12 @@ Namespace HostDatabase
                     Throw New SqlError("Procedure or function '" & p.Name & "' expects parameter '@" & pp.Name & "', which was not supplied.")
                 End If
             Next
+            Dim noCount = _s.NoCount ' SET NOCOUNT inside a procedure ends with it
             Try
                 Exec(p.Body, child)
             Finally
                 DropTableVars(child)
+                _s.NoCount = noCount
             End Try
             For k = 0 To p.Params.Count - 1
                 If p.Params(k).IsOutput AndAlso given(k) IsNot Nothing AndAlso given(k).IsOutput Then given(k).Value = child.Vars(p.Params(k).Name)

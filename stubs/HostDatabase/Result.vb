@@ -53,7 +53,7 @@ Namespace HostDatabase
         Public Count As Integer = -1         ' rows affected by INSERT/UPDATE/DELETE
         Public Cmd As Integer = 193          ' TDS command of the DONE token (SELECT, INSERT...)
 
-        Private Shared ReadOnly DatePattern As New Regex("^\d{4}-\d\d-\d\d( \d\d:\d\d:\d\d(\.\d+)?)?$")
+        Private Shared ReadOnly DatePattern As New Regex("^\d{4}-\d\d-\d\d \d\d:\d\d:\d\d(\.\d+)?$")
         Private Shared ReadOnly Inv As CultureInfo = CultureInfo.InvariantCulture
 
         Public Shared Function FromReader(r As SqliteDataReader) As Result
@@ -150,7 +150,7 @@ Namespace HostDatabase
         End Function
 
         ' No declared type (an expression): all integers -> int (bigint beyond int32), any real ->
-        ' float, decimals -> decimal, strings -> nvarchar (datetime when all look like dates).
+        ' float, decimals -> decimal, strings -> nvarchar (datetime when all read 'yyyy-MM-dd HH:mm:ss').
         Private Shared Sub Infer(rows As List(Of Object()), i As Integer, c As Column)
             Dim total = 0, ints = 0, reals = 0, decs = 0, strs = 0, dateStrs = 0, bins = 0, bools = 0, dates = 0, guids = 0
             For Each row In rows

@@ -262,6 +262,7 @@ Namespace HostDatabase
                 If first = "MERGE" OrElse Not StmtWords.Contains(x.Text) Then Continue For
                 Dim prev = t(j - 1), u = x.Text.ToUpperInvariant()
                 If u = "SELECT" AndAlso (prev.Kw("UNION", "ALL", "EXCEPT", "INTERSECT") OrElse (first = "INSERT" AndAlso Not seenSel)) Then seenSel = True : Continue For
+                If first = "WITH" AndAlso Not seenSel AndAlso (u = "SELECT" OrElse u = "INSERT" OrElse u = "UPDATE" OrElse u = "DELETE") Then seenSel = True : Continue For
                 If (u = "EXEC" OrElse u = "EXECUTE") AndAlso first = "INSERT" AndAlso Not seenSel Then seenSel = True : Continue For
                 If u = "SET" AndAlso first = "UPDATE" AndAlso Not seenSet Then seenSet = True : Continue For
                 If u = "IF" AndAlso prev.Kw("TABLE", "PROC", "PROCEDURE", "VIEW", "INDEX") Then Continue For ' DROP TABLE IF EXISTS
@@ -482,7 +483,7 @@ Namespace HostDatabase
         End Function
 
         Private Class FromItem
-            Public Join As String, NameStart, NameEnd, SrcEnd As Integer, OnStart As Integer = -1, OnEnd As Integer
+            Public Join As String, NameStart, NameEnd As Integer, OnStart As Integer = -1, OnEnd As Integer
             Public [Alias] As String, Name As String
             Public Function Matches(n As String) As Boolean
                 Return String.Equals(n, If([Alias], Name), StringComparison.OrdinalIgnoreCase)
