@@ -18,7 +18,7 @@ Namespace HostDatabase
         Private ReadOnly _procs As New Dictionary(Of String, ProcDef)(StringComparer.OrdinalIgnoreCase)
 
         ' Stored procedures are kept as text; sys.* and INFORMATION_SCHEMA are views over sqlite_master.
-        Private Const Setup As String = "PRAGMA synchronous = OFF;
+        Private Const Setup As String = "PRAGMA synchronous = OFF; PRAGMA busy_timeout = 5000;
 CREATE TABLE IF NOT EXISTS __procs (name TEXT PRIMARY KEY COLLATE NOCASE, definition TEXT);
 CREATE TEMP VIEW sys_objects AS
  SELECT rowid AS object_id, name COLLATE NOCASE AS name, CASE type WHEN 'view' THEN 'V' ELSE 'U' END AS type,

@@ -348,7 +348,7 @@ Namespace HostDatabase
     Friend Class Translator
         Private ReadOnly _scope As Scope
         Private t As List(Of Tok)
-        Private _concat As HashSet(Of Integer)
+        Private _concat As HashSet(Of Integer), _marks As Integer
         ''' <summary>Variables the SQL refers to, bound as SQLite parameters of the same name.</summary>
         Public ReadOnly Params As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
         ''' <summary>Temp table created (CREATE TABLE #x / SELECT INTO #x) or dropped by the statement.</summary>
@@ -734,6 +734,9 @@ Namespace HostDatabase
                             Case "+" : Add(sb, If(_concat.Contains(i), "||", "+"))
                             Case "!<" : Add(sb, ">=")
                             Case "!>" : Add(sb, "<=")
+                            Case "?" ' a positional parameter (ODBC style) is @p0, @p1 ... in order
+                                Add(sb, VarRef("p" & _marks))
+                                _marks += 1
                             Case Else : Add(sb, x.Text)
                         End Select
                         i += 1
