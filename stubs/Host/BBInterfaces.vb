@@ -357,66 +357,68 @@ Namespace Eltelix.PIA.RE7.BBInterfaces
 
     ''' <summary>An address of a constituent (CONSTIT_ADDRESS).</summary>
     Public Enum ECONSTIT_ADDRESSFields
-        ID = 6
-        ECONSTIT_ADDRESSBBNC_RowId32 = 6
         CONSTIT_ID = 2
         ECONSTIT_ADDRESSFIELD_FCONSTITID = 2
-        ADDRESS_BLOCK = 3
-        constit_address_line1 = 3
-        BIO_ADDRESS_STREET = 3
-        eConstAddrAddressBlock = 3
-        CITY = 4
-        constit_address_city = 4
-        BIO_ADDRESS_CITY = 4
-        eConstAddrCity = 4
-        STATE = 5
-        constit_address_state = 5
-        BIO_ADDRESS_STATE = 5
-        eConstAddrState = 5
-        POST_CODE = 1
-        constit_address_ZIP = 1
-        BIO_ADDRESS_ZIP = 1
-        COUNTY = 7
-        constit_address_county = 7
-        BIO_ADDRESS_COUNTY = 7
-        eConstAddrCounty = 7
-        COUNTRY = 8
-        cuf_country_8 = 8
-        BIO_ADDRESS_COUNTRY = 8
-        [TYPE] = 9
-        ECONSTIT_ADDRESSBBNC_AddressType = 9
-        INFO_SOURCE = 10
-        constit_address_source = 10
-        NZ_CITY = 11
-        cuf_NZCity_14 = 11
-        BIO_ADDRESS_NZ_CITY = 11
-        NZ_SUBURB = 12
-        cuf_NZSub_15 = 12
-        BIO_ADDRESS_NZ_SUBURB = 12
-        PREFERRED = 13
-        SEQUENCE = 14
-        [SHARED] = 15
+        ID = 6
+        ECONSTIT_ADDRESSBBNC_RowId32 = 6
+        SEND_MAIL = 10
+        PREFERRED = 12
+        SEQUENCE = 13
+        [TYPE] = 14
+        ECONSTIT_ADDRESSBBNC_AddressType = 14
+        INFO_SOURCE = 15
+        constit_address_source = 15
         DATE_FROM = 16
-        constit_address_line6 = 17
         ADDRESS_LINE6 = 17
+        constit_address_line6 = 17
         FORMATTED_ADDRESS = 18
+        ADDRESS_BLOCK = 22
+        constit_address_line1 = 22
+        BIO_ADDRESS_STREET = 22
+        eConstAddrAddressBlock = 22
+        CITY = 24
+        constit_address_city = 24
+        BIO_ADDRESS_CITY = 24
+        eConstAddrCity = 24
+        COUNTRY = 25
+        cuf_country_8 = 25
+        BIO_ADDRESS_COUNTRY = 25
+        COUNTY = 26
+        constit_address_county = 26
+        BIO_ADDRESS_COUNTY = 26
+        eConstAddrCounty = 26
+        POST_CODE = 27
+        constit_address_ZIP = 27
+        BIO_ADDRESS_ZIP = 27
+        STATE = 29
+        constit_address_state = 29
+        BIO_ADDRESS_STATE = 29
+        eConstAddrState = 29
+        [SHARED] = 32
+        NZ_CITY = 33
+        cuf_NZCity_14 = 33
+        BIO_ADDRESS_NZ_CITY = 33
+        NZ_SUBURB = 34
+        cuf_NZSub_15 = 34
+        BIO_ADDRESS_NZ_SUBURB = 34
     End Enum
 
     ''' <summary>A phone or e-mail of an address (CONSTIT_ADDRESS_PHONES).</summary>
     Public Enum EPhonesFields
-        ID = 1
-        CONSTIT_ADDRESS_ID = 2
-        PHONE_TYPE = 3
-        NUMBER1 = 4
-        cpPHONE = 4
+        CONSTITADDRESSPHONESID = 1
+        PHONE_TYPE = 2
+        NUMBER1 = 3
+        cpPHONE = 3
+        CONSTIT_ADDRESS_ID = 4
         SEQUENCE = 5
         PRIMARY_FLAG = 6
-        [SHARED] = 7
-        cpSHARED = 7
-        cpSHAREDISCONFIRMED = 8
-        SHARED_CONFIRMED = 8
-        SHARE_STATUS = 9
+        EMAIL_fld_NUMBER1 = 7
+        DO_NOT_SHARE = 8
+        [SHARED] = 9
+        cpSHARED = 9
         DO_NOT_CALL = 10
+        SHARE_STATUS = 11
+        cpSHAREDISCONFIRMED = 11
     End Enum
 
 End Namespace

@@ -213,7 +213,7 @@ Namespace Eltelix.PIA.RE7.ConstitData
             Get
                 If _phones Is Nothing Then
                     _phones = New CConstitAddressPhones
-                    _phones.LoadFor(Context, RowID, "SEQUENCE, ID")
+                    _phones.LoadFor(Context, RowID, "SEQUENCE, CONSTITADDRESSPHONESID")
                 End If
                 Return _phones
             End Get
@@ -281,17 +281,13 @@ Namespace Eltelix.PIA.RE7.ConstitData
         Inherits _CConstitAddresses
     End Class
 
-    ''' <summary>A phone or e-mail of an address, as the address's phone list hands it out.</summary>
+    ''' <summary>A phone or e-mail of an address.</summary>
     Public Class CConstitAddressPhone
         Inherits DataObject
         Implements IBBPhone
 
         Public Sub New()
-            MyBase.New("CONSTIT_ADDRESS_PHONES", GetType(ECONSTIT_ADDRESS_PHONEFields))
-        End Sub
-
-        Protected Sub New(fieldsEnum As Type)
-            MyBase.New("CONSTIT_ADDRESS_PHONES", fieldsEnum)
+            MyBase.New("CONSTIT_ADDRESS_PHONES", GetType(ECONSTIT_ADDRESS_PHONEFields), "CONSTITADDRESSPHONESID")
         End Sub
 
         Protected Overrides Function CodeTableOf(column As String) As Integer
@@ -299,15 +295,7 @@ Namespace Eltelix.PIA.RE7.ConstitData
         End Function
     End Class
 
-    ''' <summary>The same phone row as the record's phone list hands it out (EPhonesFields).</summary>
-    Public Class CConstitPhone
-        Inherits CConstitAddressPhone
-
-        Public Sub New()
-            MyBase.New(GetType(EPhonesFields))
-        End Sub
-    End Class
-
+    ''' <summary>The phones of a record (those of its preferred address).</summary>
     Public Class CConstitPhones
         Inherits DataObjectList(Of CConstitAddressPhone)
 
@@ -697,12 +685,23 @@ Namespace Eltelix.PIA.RE7.ConstitData
             MyBase.New("CONSTITUENT_BANK", GetType(EFINANCIAL2Fields))
         End Sub
 
+        ''' <summary>The bank's name and sort code come from BANK; the account type is kept as its
+        ''' number in the account-type static table.</summary>
         Protected Overrides Function GetField(column As String) As Object
-            If column.Equals("BANK_NAME", StringComparison.OrdinalIgnoreCase) Then
-                Return Host.Db.Scalar("SELECT NAME FROM BANK WHERE ID = @p0", If(GetValue("BANK_ID"), 0))
-            End If
+            Select Case column.ToUpperInvariant()
+                Case "BANK_NAME" : Return Host.Db.Scalar("SELECT NAME FROM BANK WHERE ID = @p0", If(GetValue("BRANCH_ID"), 0))
+                Case "ROUTING_NUMBER" : Return Host.Db.Scalar("SELECT SORT_CODE FROM BANK WHERE ID = @p0", If(GetValue("BRANCH_ID"), 0))
+                Case "ACCOUNTTYPE" : Return New RELibB.CCodeTablesServer().StaticTableTranslation(AccountTypes, CInt(If(GetValue("ACCOUNTTYPE"), 0)))
+            End Select
             Return MyBase.GetField(column)
         End Function
+
+        Protected Overrides Sub SetField(column As String, value As Object)
+            If column.Equals("ACCOUNTTYPE", StringComparison.OrdinalIgnoreCase) AndAlso Not IsNumeric(value) Then value = New RELibB.CCodeTablesServer().StaticGetItemID(AccountTypes, value)
+            MyBase.SetField(column, value)
+        End Sub
+
+        Friend Const AccountTypes As Integer = 8
     End Class
 
     Public Class CFinancial2Class
@@ -711,25 +710,28 @@ Namespace Eltelix.PIA.RE7.ConstitData
 #End Region
 
 #Region "Field enums"
+    ''' <summary>Numbered as EPhonesFields (the same rows); 7 is the number again, as the merge reads
+    ''' an e-mail address there.</summary>
     Public Enum ECONSTIT_ADDRESS_PHONEFields
-        ID = 1
-        CONSTIT_ADDRESS_ID = 2
-        SEQUENCE = 3
-        PRIMARY_FLAG = 4
-        cadphPRIMARY = 4
-        [SHARED] = 5
-        cadphSHARED = 5
-        PHONE_TYPE = 6
-        PhoneType = 6
-        NUMBER1 = 7
-        Phone = 7
-        cadphPHONE = 7
-        cadphPHONENUM = 7
-        SHARE_STATUS = 8
-        ECONSTIT_ADDRESS_PHONEShareStatus = 8
+        CONSTITADDRESSPHONESID = 1
+        PHONE_TYPE = 2
+        PhoneType = 2
+        NUMBER1 = 3
+        Phone = 3
+        cadphPHONE = 3
+        cadphPHONENUM = 3
+        CONSTIT_ADDRESS_ID = 4
+        SEQUENCE = 5
+        PRIMARY_FLAG = 6
+        cadphPRIMARY = 6
+        EMAIL_fld_NUMBER1 = 7
+        DO_NOT_SHARE = 8
+        [SHARED] = 9
+        cadphSHARED = 9
         DO_NOT_CALL = 10
         cadphSOLICIT = 10
-        SHARED_CONFIRMED = 13
+        SHARE_STATUS = 11
+        ECONSTIT_ADDRESS_PHONEShareStatus = 11
     End Enum
 
     Public Enum EINDIVIDUAL2Fields
@@ -836,8 +838,8 @@ Namespace Eltelix.PIA.RE7.ConstitData
         ID = 1
         CONSTIT_ID = 2
         CONSTITUENT_CODE = 3
-        CONSTITUENT_CODE_DATE_ADDED = 4
         DATE_FROM = 4
+        CONSTITUENT_CODE_DATE_ADDED = 4
     End Enum
 
     Public Enum ETributeFields
@@ -872,12 +874,11 @@ Namespace Eltelix.PIA.RE7.ConstitData
         ID = 1
         CONSTIT_ID = 2
         ConstitId = 2
-        BANK_ID = 3
+        BRANCH_ID = 3
         BankId = 3
-        ACCOUNT_NUMBER = 4
+        ACCOUNT_NO = 4
         AccountNumber = 4
-        ACCOUNT_TYPE = 5
-        AccountType = 5
+        ACCOUNTTYPE = 5
         ACCOUNT_HOLDER = 6
         AccountHolder = 6
         ROUTING_NUMBER = 7

@@ -49,7 +49,7 @@ Namespace HostStandIn
 
     ''' <summary>The session of one user of the host: who it is, what it may do, the settings.</summary>
     Public Class SessionContext
-        Implements IBBSessionContext, IBBSessionContext2
+        Implements IBBSessionContext, IBBSessionContext2, IBBCOMRoomate
 
         Private ReadOnly _userId As Integer
         Private _regRoot As String
@@ -133,6 +133,14 @@ Namespace HostStandIn
                 Return False
             End Get
         End Property
+
+        ''' <summary>Creates the host class whose ProgID this is (the host's classes are this
+        ''' assembly's; ProgIDs compare without case).</summary>
+        Public Function CreateObjectInSameApartment(progId As String) As Object Implements IBBCOMRoomate.CreateObjectInSameApartment
+            Dim t = GetType(Host).Assembly.GetTypes().First(Function(x) x.GetCustomAttributes(GetType(Runtime.InteropServices.ProgIdAttribute), False).
+                Cast(Of Runtime.InteropServices.ProgIdAttribute)().Any(Function(a) a.Value.Equals(progId, StringComparison.OrdinalIgnoreCase)))
+            Return Activator.CreateInstance(t)
+        End Function
     End Class
 
     ''' <summary>The user's rights, read from USER_RIGHTS (RIGHT_ID, SUB_ID) and USERS.SUPERVISOR.</summary>

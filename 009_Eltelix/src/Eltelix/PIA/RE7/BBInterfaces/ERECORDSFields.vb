@@ -185,7 +185,7 @@ Namespace Eltelix.PIA.RE7.BBInterfaces
 		''' <summary>
 		''' The phone type field of a phone (the plug-in reads it with this enum from a phone).
 		''' </summary>
-		EFldConstitAddressPhoneType = 3
+		EFldConstitAddressPhoneType = 2
 		CONSTITUENT_TYPE_CODE = 113
 		ERECFIELD_FBUSINESSTYPE = 114
 		ERECFIELD_FDUPEINDICATOR = 115
