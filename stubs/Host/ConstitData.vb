@@ -36,7 +36,7 @@ Namespace Eltelix.PIA.RE7.ConstitData
         ''' <summary>Saves the record, then its addresses (with their phones), relationships, codes,
         ''' tributes and attributes under its ID.</summary>
         Public Overrides Sub Save()
-            If String.IsNullOrEmpty(CStr(GetValue("FULL_NAME"))) Then Values("FULL_NAME") = CStr(GetField("FULL_NAME"))
+            Values("FULL_NAME") = CStr(GetField("FULL_NAME"))
             Values("SORT_NAME") = If(CStr(GetValue("KEY_INDICATOR")) = "O", GetValue("ORG_NAME"), Trim(GetValue("LAST_NAME") & " " & GetValue("FIRST_NAME")))
             Values("DATE_LAST_CHANGED") = Now
             MyBase.Save()
@@ -82,6 +82,9 @@ Namespace Eltelix.PIA.RE7.ConstitData
                     Values("KEY_INDICATOR") = If(CInt(value) = bbKeyIndicator.biPrimary, "I", "O")
                 Case "ERECFIELD_FBUSINESSTYPE"
                     Values("KEY_INDICATOR") = If(CBool(value), "O", "I")
+                Case "FIRST_NAME", "MIDDLE_NAME", "LAST_NAME", "TITLE_1", "SUFFIX_1", "ORG_NAME"
+                    MyBase.SetField(column, value)
+                    Values("FULL_NAME") = Nothing
                 Case Else
                     MyBase.SetField(column, value)
             End Select
@@ -387,6 +390,7 @@ Namespace Eltelix.PIA.RE7.ConstitData
                 If Not column.Equals("FULL_NAME", StringComparison.OrdinalIgnoreCase) Then Related.ValuesOf("FULL_NAME") = Nothing
             Else
                 MyBase.SetField(column, value)
+                If column.Equals("RELATION_ID", StringComparison.OrdinalIgnoreCase) Then _related = Nothing
             End If
         End Sub
 
@@ -739,11 +743,10 @@ Namespace Eltelix.PIA.RE7.ConstitData
         INDIVIDUAL2Id = 1
         eIndividual2ConstitID = 1
         CONSTIT_ID = 2
-        ConstitID = 2
+        RecordID = 2
+        eIndividual2RelatedrecordID = 2
         RELATION_ID = 3
-        RecordID = 3
         RECORD2Id = 3
-        eIndividual2RelatedrecordID = 3
         EFldINDIVIDUAL2SpouseRecID = 3
         IS_SPOUSE = 4
         GIFT_AID = 5
@@ -758,6 +761,8 @@ Namespace Eltelix.PIA.RE7.ConstitData
         RECORD2ModifiedOnImport = 9
         FULL_NAME = 10
         eIndividual2FullName = 10
+        CONSTITUENT_ID = 11
+        ConstitID = 11
         FORMATTED_NAME = 12
         FormattedName = 12
         RELATION_CODE = 13

@@ -1,7 +1,8 @@
 ' Stand-in for the host's data objects: the common part of every record the host API hands out.
 ' Each object is one row of one host table (stubs/Host/HostSchema.sql); Fields(n) reads and
 ' writes the column named by the first name of n in the object's field enum (a "PREFIX_fld_"
-' part of that name is left out). Save writes the columns the table has.
+' part of that name is left out; True is kept as -1, as the host does). Save writes the columns
+' the table has.
 Imports Eltelix.PIA.RE7.BBInterfaces
 
 Namespace HostStandIn
@@ -105,6 +106,7 @@ Namespace HostStandIn
                 Return GetField(ColumnOf(field))
             End Get
             Set(value As Object)
+                If TypeOf value Is Boolean Then value = If(CBool(value), -1, 0)
                 SetField(ColumnOf(field), value)
                 _dirty = True
             End Set
