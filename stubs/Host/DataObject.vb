@@ -142,7 +142,8 @@ Namespace HostStandIn
             Return v
         End Function
 
-        ''' <summary>The column a field number names in this object's field enum.</summary>
+        ''' <summary>The column a field number names in this object's field enum (a field the enum
+        ''' does not name is kept with the object only, as FIELD_n).</summary>
         Protected Function ColumnOf(field As Integer) As String
             Dim names As Dictionary(Of Integer, String) = Nothing
             SyncLock _columnNames
@@ -159,8 +160,7 @@ Namespace HostStandIn
                 End If
             End SyncLock
             Dim name As String = Nothing
-            If Not names.TryGetValue(field, name) Then Throw New ArgumentOutOfRangeException(NameOf(field), field, _fieldsEnum.Name & " has no field " & field)
-            Return name
+            Return If(names.TryGetValue(field, name), name, "FIELD_" & field)
         End Function
 
         ''' <summary>The columns of a host table.</summary>

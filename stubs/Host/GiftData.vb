@@ -61,6 +61,7 @@ Namespace Eltelix.PIA.RE7.GiftData
         FUND = 5
         APPEAL = 6
         TRANSACTION_ID = 7
+        [TYPE] = 8
     End Enum
 
     Public Enum EGiftSoftCreditFields
