@@ -12,7 +12,19 @@ Namespace Eltelix.PIA.RE7.RELibA
 
         Public Sub Init(sc As IBBSessionContext)
             _sc = sc
+            For Each r As DataRow In Host.Db.Query("SELECT DISTINCT CONNECTION_ID FROM NAMED_LOCKS").Rows
+                If Not ProcessRuns(CInt(r(0)) \ 1000) Then Host.Db.Execute("DELETE FROM NAMED_LOCKS WHERE CONNECTION_ID = @p0", r(0))
+            Next
         End Sub
+
+        ''' <summary>Locks of a session whose process has ended are freed (connection = process * 1000 + n).</summary>
+        Private Shared Function ProcessRuns(id As Integer) As Boolean
+            Try
+                Return Not Process.GetProcessById(id).HasExited
+            Catch ex As ArgumentException
+                Return False
+            End Try
+        End Function
 
         Public Sub CloseDown()
             _sc = Nothing

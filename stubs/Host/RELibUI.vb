@@ -35,8 +35,8 @@ Namespace Eltelix.PIA.RE7.RELibUI
         Inherits CMiscUI
     End Class
 
-    ''' <summary>The search screen: finds rows of the first search type added by name (or number)
-    ''' and hands back the one picked.</summary>
+    ''' <summary>The search screen: finds rows of the first search type added by name (or number),
+    ''' starting from the KEY_NAME it is given, and hands back the one picked.</summary>
     <Runtime.InteropServices.ProgId("RE7.CSearchScreen")>
     Public Class CSearchScreen
         Implements IBBSearchScreen
@@ -113,7 +113,7 @@ Namespace Eltelix.PIA.RE7.RELibUI
         Public Function ShowSearchForm() As Boolean Implements IBBSearchScreen.ShowSearchForm
             _selectedId = 0
             _option = bbSearchScreenOption.bbSearchScreenOptionCancel
-            Using f As New TableForm("Search", AddressOf Find, True, AllowAddNew(SearchType) OrElse AllowAddNew())
+            Using f As New TableForm("Search", AddressOf Find, True, AllowAddNew(SearchType) OrElse AllowAddNew(), CStr(CustomProperty("KEY_NAME")))
                 If SearchOnLoad Then f.Search()
                 If f.ShowDialog() <> DialogResult.OK Then Return False
                 If f.AddNewChosen Then
@@ -170,8 +170,9 @@ Namespace HostStandIn
 
         Public Property AddNewChosen As Boolean
 
-        Public Sub New(title As String, load As Func(Of String, DataTable), picking As Boolean, canAddNew As Boolean)
+        Public Sub New(title As String, load As Func(Of String, DataTable), picking As Boolean, canAddNew As Boolean, Optional filter As String = Nothing)
             _load = load
+            _filter.Text = filter
             Text = title
             Size = New Drawing.Size(600, 400)
             StartPosition = FormStartPosition.CenterParent
