@@ -19,7 +19,7 @@ Namespace Eltelix.OpenAPI.Proxy.V1_0
     Friend Module ApiClient
         ''' <summary>Posts the call and returns the service's answer as T.</summary>
         Function Post(Of T)(url As String, key As String, user As String, password As String, method As String, args As Object) As T
-            Dim body = JObject.FromObject(If(args, New Object()))
+            Dim body = JObject.FromObject(If(args, New Object()), New JsonSerializer With {.NullValueHandling = NullValueHandling.Ignore})
             body("api_key") = key
             body("login_name") = user
             body("login_password") = password
