@@ -105,7 +105,7 @@ Namespace Eltelix.WebServices.Adapter.RE.LO
 
         ''' <summary>Whether the code table holds the entry (by short or long description); its ID in tableEntryID.</summary>
         Public Shared Function IsTableEntry(sessionContext As Object, codeTableServer As Object, codeNum As Integer, entry As String, useShortDescription As Boolean, Optional ByRef tableEntryID As Integer = 0) As Boolean
-            Dim id = HostDb.Database.Current.Scalar("SELECT TABLEENTRIESID FROM dbo.TABLEENTRIES WHERE CODETABLESID = @p0 AND " & If(useShortDescription, "SHORTDESCRIPTION", "LONGDESCRIPTION") & " = @p1", codeNum, entry)
+            Dim id = HostDatabase.Database.Current.Scalar("SELECT TABLEENTRIESID FROM dbo.TABLEENTRIES WHERE CODETABLESID = @p0 AND " & If(useShortDescription, "SHORTDESCRIPTION", "LONGDESCRIPTION") & " = @p1", codeNum, entry)
             tableEntryID = If(id Is Nothing OrElse TypeOf id Is DBNull, 0, CInt(id))
             Return tableEntryID > 0
         End Function
@@ -114,7 +114,7 @@ Namespace Eltelix.WebServices.Adapter.RE.LO
         Public Shared Function EnsureTableEntry(sessionContext As Object, codeTableServer As Object, codeNum As Integer, entry As String, useShortDescription As Boolean, promptToAdd As Boolean, checkSecurity As Boolean) As Integer
             Dim id As Integer
             If String.IsNullOrEmpty(entry) OrElse IsTableEntry(sessionContext, codeTableServer, codeNum, entry, useShortDescription, id) Then Return id
-            HostDb.Database.Current.Execute("INSERT INTO dbo.TABLEENTRIES (CODETABLESID, LONGDESCRIPTION, SHORTDESCRIPTION, ACTIVE) VALUES (@p0, @p1, @p2, 1)", codeNum, entry, Left(entry, 12))
+            HostDatabase.Database.Current.Execute("INSERT INTO dbo.TABLEENTRIES (CODETABLESID, LONGDESCRIPTION, SHORTDESCRIPTION, ACTIVE) VALUES (@p0, @p1, @p2, 1)", codeNum, entry, Left(entry, 12))
             IsTableEntry(sessionContext, codeTableServer, codeNum, entry, useShortDescription, id)
             Return id
         End Function

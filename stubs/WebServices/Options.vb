@@ -20,7 +20,7 @@ Namespace Eltelix.WebServices.Adapter.RE.LO
         Public Rate As Double
 
         Public Shared Function LoadFromByID(lookupId As Integer, sessionContext As Object) As CountryWrapper
-            Dim t = HostDb.Database.Current.Query("SELECT * FROM dbo.COUNTRY_CODES WHERE ID = @p0", lookupId)
+            Dim t = HostDatabase.Database.Current.Query("SELECT * FROM dbo.COUNTRY_CODES WHERE ID = @p0", lookupId)
             If t.Rows.Count = 0 Then Return Nothing
             Dim r = t.Rows(0)
             Return New CountryWrapper With {.ID = lookupId, .CountryDescription = CStr(If(t.Columns.Contains("DESCRIPTION"), r("DESCRIPTION"), "")),
@@ -67,7 +67,7 @@ Namespace Eltelix.WebServices.Adapter.RE.LO
         ''' <summary>The stored options, or Nothing when none are stored.</summary>
         Public Shared Function Load(sessionContext As Object) As Options
             EnsureTable()
-            Dim xml = HostDb.Database.Current.Scalar("SELECT Data FROM dbo.LuminateOptions WHERE ID = 1")
+            Dim xml = HostDatabase.Database.Current.Scalar("SELECT Data FROM dbo.LuminateOptions WHERE ID = 1")
             If xml Is Nothing OrElse TypeOf xml Is DBNull Then Return Nothing
             Using r As New StringReader(CStr(xml))
                 Using x = Xml.XmlReader.Create(r)
@@ -85,14 +85,14 @@ Namespace Eltelix.WebServices.Adapter.RE.LO
                 Dim ser As New DataContractSerializer(GetType(Options))
                 ser.WriteObject(x, Me)
             End Using
-            Dim db = HostDb.Database.Current
+            Dim db = HostDatabase.Database.Current
             db.Execute("DELETE FROM dbo.LuminateOptions WHERE ID = 1")
             db.Execute("INSERT INTO dbo.LuminateOptions (ID, Data) VALUES (1, @p0)", sb.ToString())
         End Sub
 
         ''' <summary>Options are read at start-up, before the revisions run: their table's revision runs first.</summary>
         Private Shared Sub EnsureTable()
-            HostDb.Database.Current.RunScript(Revisions.GetRevision(OptionsRevision).Command)
+            HostDatabase.Database.Current.RunScript(Revisions.GetRevision(OptionsRevision).Command)
         End Sub
     End Class
 
