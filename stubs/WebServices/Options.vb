@@ -58,6 +58,9 @@ Namespace Eltelix.WebServices.Adapter.RE.LO
             Me.SessionContext = sessionContext
         End Sub
 
+        Private Sub New()
+        End Sub
+
         ''' <summary>Whether the matching field (a FIELDID of ConstitMatchingSearchFields) is checked.</summary>
         Public Function ConstituentSearchFieldIsChecked(fieldId As Integer) As Boolean
             If ConstitMatchingSearchFields Is Nothing Then Return False
@@ -67,9 +70,9 @@ Namespace Eltelix.WebServices.Adapter.RE.LO
         ''' <summary>The stored options, or Nothing when none are stored.</summary>
         Public Shared Function Load(sessionContext As Object) As Options
             EnsureTable()
-            Dim xml = HostDatabase.Database.Current.Scalar("SELECT Data FROM dbo.LuminateOptions WHERE ID = 1")
-            If xml Is Nothing OrElse TypeOf xml Is DBNull Then Return Nothing
-            Using r As New StringReader(CStr(xml))
+            Dim stored = HostDatabase.Database.Current.Scalar("SELECT Data FROM dbo.LuminateOptions WHERE ID = 1")
+            If stored Is Nothing OrElse TypeOf stored Is DBNull Then Return Nothing
+            Using r As New StringReader(CStr(stored))
                 Using x = Xml.XmlReader.Create(r)
                     Dim o = CType(New DataContractSerializer(GetType(Options)).ReadObject(x), Options)
                     o.SessionContext = sessionContext

@@ -55,7 +55,7 @@ Namespace Eltelix.WebServices.Adapter.RE.LO
                     ' The online IDs a host record also answers to (set by Common.SetLuminateIDAlias).
                     command = Table("LuminateAlias", "RecordID int NOT NULL, LuminateID nvarchar(50) NOT NULL")
                 Case 12
-                    command = "IF NOT EXISTS (SELECT * FROM sys.objects WHERE name = 'IX_LuminateTransaction_Type') CREATE INDEX IX_LuminateTransaction_Type ON dbo.LuminateTransaction (TransactionType, IsDeleted, ProcessedDate)"
+                    command = "IF NOT EXISTS (SELECT * FROM sys.indexes WHERE name = 'IX_LuminateTransaction_Type') CREATE INDEX IX_LuminateTransaction_Type ON dbo.LuminateTransaction (TransactionType, IsDeleted, ProcessedDate)"
                 Case 13
                     ' Links the host record to the online ID (Nothing unlinks it): the ID leaves any other record, and the
                     ' record's REVersion goes up so that the record is sent again.
