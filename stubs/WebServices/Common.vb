@@ -1,7 +1,11 @@
 ' Stand-in for the online service adapter's helpers (Eltelix.WebServices.Adapter.Common and
 ' Eltelix.WebServices.Adapter.RE.LO.Common): database value conversion, the string encryption of the
-' options and transaction data (AES with a key derived from the given key text), code table entries.
+' options and transaction data (AES with a key derived from the given key text), code table entries (through
+' the host's code table objects) and the online ID alias of a host record.
 Imports System.Security.Cryptography
+Imports Eltelix.PIA.RE7.BBInterfaces
+Imports Eltelix.PIA.RE7.ConstitData
+Imports Eltelix.PIA.RE7.RELibB
 Imports System.Text
 
 Namespace Eltelix.WebServices.Adapter.Common
@@ -94,7 +98,10 @@ Namespace Eltelix.WebServices.Adapter.RE.LO
         End Function
 
         ''' <summary>Records the online ID as an alias of the host record (LuminateAlias), replacing its old one.</summary>
-        Public Shared Sub SetLuminateIDAlias(record As Object, luminateID As String)
+        Public Shared Sub SetLuminateIDAlias(record As CRecord, luminateID As String)
+            If record.RowID <= 0 Then Return
+            HostDatabase.Database.Current.Execute("DELETE FROM dbo.LuminateAlias WHERE RecordID = @p0", record.RowID)
+            If Not String.IsNullOrEmpty(luminateID) Then HostDatabase.Database.Current.Execute("INSERT INTO dbo.LuminateAlias (RecordID, LuminateID) VALUES (@p0, @p1)", record.RowID, luminateID)
         End Sub
 
         ''' <summary>A database value in the text form the online service takes.</summary>
@@ -103,20 +110,22 @@ Namespace Eltelix.WebServices.Adapter.RE.LO
             Return If(v Is Nothing, "", v.ToString())
         End Function
 
-        ''' <summary>Whether the code table holds the entry (by short or long description); its ID in tableEntryID.</summary>
-        Public Shared Function IsTableEntry(sessionContext As Object, codeTableServer As Object, codeNum As Integer, entry As String, useShortDescription As Boolean, Optional ByRef tableEntryID As Integer = 0) As Boolean
-            Dim id = HostDatabase.Database.Current.Scalar("SELECT TABLEENTRIESID FROM dbo.TABLEENTRIES WHERE CODETABLESID = @p0 AND " & If(useShortDescription, "SHORTDESCRIPTION", "LONGDESCRIPTION") & " = @p1", codeNum, entry)
-            tableEntryID = If(id Is Nothing OrElse TypeOf id Is DBNull, 0, CInt(id))
+        ''' <summary>Whether the code table holds the entry (by its long or short description); its ID in tableEntryID.</summary>
+        Public Shared Function IsTableEntry(sessionContext As IBBSessionContext, codeTableServer As CCodeTablesServer, codeNum As Integer, entry As String, useShortDescription As Boolean, Optional ByRef tableEntryID As Integer = 0) As Boolean
+            tableEntryID = codeTableServer.GetTableEntryID(entry, codeNum, False)
             Return tableEntryID > 0
         End Function
 
         ''' <summary>Adds the entry to the code table when it is not there; returns its ID.</summary>
-        Public Shared Function EnsureTableEntry(sessionContext As Object, codeTableServer As Object, codeNum As Integer, entry As String, useShortDescription As Boolean, promptToAdd As Boolean, checkSecurity As Boolean) As Integer
+        Public Shared Function EnsureTableEntry(sessionContext As IBBSessionContext, codeTableServer As CCodeTablesServer, codeNum As Integer, entry As String, useShortDescription As Boolean, promptToAdd As Boolean, checkSecurity As Boolean) As Integer
             Dim id As Integer
             If String.IsNullOrEmpty(entry) OrElse IsTableEntry(sessionContext, codeTableServer, codeNum, entry, useShortDescription, id) Then Return id
-            HostDatabase.Database.Current.Execute("INSERT INTO dbo.TABLEENTRIES (CODETABLESID, LONGDESCRIPTION, SHORTDESCRIPTION, ACTIVE) VALUES (@p0, @p1, @p2, 1)", codeNum, entry, Left(entry, 12))
-            IsTableEntry(sessionContext, codeTableServer, codeNum, entry, useShortDescription, id)
-            Return id
+            Dim newEntry As New CTableEntry
+            newEntry.Init(sessionContext)
+            newEntry.Fields(ETableEntryFields.CODETABLESID) = codeNum
+            newEntry.Fields(ETableEntryFields.LONGDESCRIPTION) = entry
+            newEntry.Save()
+            Return newEntry.RowID
         End Function
 
     End Class

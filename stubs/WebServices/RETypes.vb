@@ -7,12 +7,10 @@ Namespace Eltelix.WebServices.DTO.RE
         Text = 1
         Number = 2
         DateTime = 3
-        Year = 4
-        Currency = 5
-        YesNo = 6
+        Currency = 4
+        YesNo = 5
         Table = 7
-        ConstituentName = 8
-        PartialDate = 9
+        PartialDate = 8
     End Enum
 
     ''' <summary>The host's AttributeTypes.RecordType.</summary>
