@@ -168,7 +168,7 @@ Namespace Eltelix.PIA.RE7.BBInterfaces
 		eRecordsFullName = RECORDS_fld_FULL_NAME
 		RECORD_NAME = RECORDS_fld_FULL_NAME
 		RECORDSRecordName = RECORDS_fld_FULL_NAME
-		ERECFIELD_FNAME = RECORDS_fld_FULL_NAME
+		ERECFIELD_FNAME = RECORDS_fld_ORG_NAME
 		ERFldSortName = RECORDS_fld_SORT_NAME
 		ERFldCreatedDate = RECORDS_fld_DATE_ADDED
 		ERFldType = RECORDS_fld_KEY_INDICATOR
@@ -185,7 +185,7 @@ Namespace Eltelix.PIA.RE7.BBInterfaces
 		''' <summary>
 		''' The phone type field of a phone (the plug-in reads it with this enum from a phone).
 		''' </summary>
-		EFldConstitAddressPhoneType = 3
+		EFldConstitAddressPhoneType = 2
 		CONSTITUENT_TYPE_CODE = 113
 		ERECFIELD_FBUSINESSTYPE = 114
 		ERECFIELD_FDUPEINDICATOR = 115
