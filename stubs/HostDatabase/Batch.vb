@@ -341,7 +341,7 @@ Namespace HostDatabase
         Public Function CallProc(name As String, args As List(Of Arg), sc As Scope) As Integer
             Select Case name.ToUpperInvariant()
                 Case "SP_EXECUTESQL"
-                    Dim inner As New Scope(_db, _s)
+                    Dim inner As New Scope(_db, _s), declared As New List(Of String)
                     If args.Count > 1 Then
                         Dim d = Tokenize(Convert.ToString(args(1).Value))
                         For Each it In SplitCommas(d, 0, d.Count)
@@ -349,10 +349,12 @@ Namespace HostDatabase
                             While te < it(1) AndAlso Not d(te).Kw("OUTPUT", "OUT", "=") : te += 1 : End While
                             inner.Types(d(it(0)).Text) = String.Concat(d.GetRange(it(0) + 1, te - it(0) - 1).Select(Function(x) x.Text))
                             inner.Vars(d(it(0)).Text) = DBNull.Value
+                            declared.Add(d(it(0)).Text)
                         Next
                     End If
-                    For Each a In args.Skip(2)
-                        inner.Vars(a.Name) = If(a.Value, DBNull.Value)
+                    For k = 2 To args.Count - 1 ' named, or in the order declared
+                        If args(k).Name Is Nothing Then args(k).Name = declared(k - 2)
+                        inner.Vars(args(k).Name) = If(args(k).Value, DBNull.Value)
                     Next
                     Run(Convert.ToString(args(0).Value), inner)
                     For Each a In args.Skip(2)

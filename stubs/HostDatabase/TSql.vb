@@ -335,7 +335,7 @@ Namespace HostDatabase
             Return """" & s.Replace("""", """""") & """"
         End Function
 
-        ''' <summary>SQLite collation for a declared T-SQL type: text compares ignoring case, as on the host.</summary>
+        ''' <summary>True for the character types (and uniqueidentifier), which compare ignoring case on the host.</summary>
         Public Function IsTextType(typeName As String) As Boolean
             Dim p = typeName.IndexOf("("c)
             Return TextTypes.Contains(If(p >= 0, typeName.Substring(0, p), typeName).Trim())
