@@ -81,6 +81,11 @@ namespace Eltelix.PIA.RE7.LO_SCWrap {
         /// 98.
         /// </summary>
         styUseCustomPicture = 98,
+        /// <summary>
+        /// The plug-in's names for the drop-down list button and the ellipsis (search) button.
+        /// </summary>
+        kStyleCodeTableListOnLook = styDropDown,
+        kStyleOperatorList = styEllipses,
     }
     
     /// <summary>
@@ -104,7 +109,7 @@ namespace Eltelix.PIA.RE7.LO_SCWrap {
     [ComSourceInterfacesAttribute("Eltelix.PIA.RE7.LO_SCWrap.__GridWrapper\0\0")]
     [ClassInterfaceAttribute(ClassInterfaceType.None)]
     [TypeLibTypeAttribute(TypeLibTypeFlags.FControl)]
-    public class GridWrapperClass : _GridWrapper, GridWrapper, __GridWrapper_Event {
+    public partial class GridWrapperClass : _GridWrapper, GridWrapper, __GridWrapper_Event {
 
         [MethodImpl(MethodImplOptions.InternalCall)]
         [DispId(0x6003001B)]

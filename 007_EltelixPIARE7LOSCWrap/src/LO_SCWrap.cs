@@ -13,7 +13,16 @@ namespace Eltelix.PIA.RE7.LO_SCWrap
 		/// The enum's Guid and numeric values identify it to COM and must stay the same.
 		/// </summary>
 		sgUnLock   = 0,
-		sgLock     = 1
+		sgLock     = 1,
+		/// <summary>
+		/// Names the plug-in uses (it was written against another version of the type library).
+		/// LS_LOCKSILENTLY locks the cell without giving it the locked look.
+		/// </summary>
+		sgLockNone      = sgUnLock,
+		UNLOCKED        = sgUnLock,
+		sgFullLock      = sgLock,
+		EBBCellLocked   = sgLock,
+		LS_LOCKSILENTLY = 2
 	}
 
 	/// <summary>
@@ -57,7 +66,13 @@ namespace Eltelix.PIA.RE7.LO_SCWrap
         selAlignTopRight = 5,
         selAlignBottomLeft = 6,
         selAlignBottomCenter = 7,
-        selAlignBottomRight = 8
+        selAlignBottomRight = 8,
+        /// <summary>
+        /// Names the plug-in uses for the same alignments.
+        /// </summary>
+        LEFT = selAlignLeft,
+        ColAlignLeft = selAlignLeft,
+        CENTER = selAlignCenter
     }
     /// <summary>
     /// SelectModes Enum
@@ -84,7 +99,11 @@ namespace Eltelix.PIA.RE7.LO_SCWrap
 		/// </summary>
 		sgSelectRow          = 1,
 		sgClearRowSelection  = 2,
-		sgSelectOnlyThisRow  = 3
+		sgSelectOnlyThisRow  = 3,
+		/// <summary>
+		/// The plug-in's name for selecting only the given row.
+		/// </summary>
+		sgClearSelectedCheck = sgSelectOnlyThisRow
 	}
 
 	/// <summary>
@@ -108,7 +127,27 @@ namespace Eltelix.PIA.RE7.LO_SCWrap
 		sgc3DRect           = 8,
 		sgcEditCombo        = 9,
 		sgcMultiLineEdit    = 10,
-		sgcMultiLineNonEdit = 11
+		sgcMultiLineNonEdit = 11,
+		/// <summary>
+		/// Names the plug-in uses for the same column types. The move-text types are editable
+		/// text; the list columns (sgCHARACTER, LO_COLTYPE_CONS) and sgLocation are multi-line
+		/// read-only text.
+		/// </summary>
+		LABEL               = sgcNonEditable,
+		EDIT                = sgcEdit,
+		sgMoveText          = sgcEdit,
+		COMBO               = sgcCombo,
+		CHECK               = sgcCheckBox,
+		sgCheck             = sgcCheckBox,
+		sgColCheck          = sgcCheckBox,
+		sgCellTypeCheckBox  = sgcCheckBox,
+		DATE_COLUMN         = sgcDate,
+		NUMBER_COLUMN       = sgcAmount,
+		TABLE_COMBO         = sgcEditCombo,
+		sgMoveLText         = sgcMultiLineEdit,
+		sgLocation          = sgcMultiLineNonEdit,
+		sgCHARACTER         = sgcMultiLineNonEdit,
+		LO_COLTYPE_CONS     = sgcMultiLineNonEdit
 	}
 
 	/// <summary>

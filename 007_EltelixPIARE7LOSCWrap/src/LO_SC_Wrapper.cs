@@ -29,6 +29,16 @@ namespace Eltelix.PIA.RE7.LO_SCWrap
 		/// </summary>
 		[MethodImpl(MethodImplOptions.InternalCall), SpecialName, DispId(0x68030002)]
 		void set_Text([In, Out, MarshalAs(UnmanagedType.BStr)] ref string p0);
+		/// <summary>
+		/// The members below are those the plug-in uses that this copy of the type library lacked;
+		/// their DispIds are not known here. TextBoxObject is the control's inner text box.
+		/// </summary>
+		object TextBoxObject { [return: MarshalAs(UnmanagedType.IDispatch)] get; }
+		bool CtlEnabled { get; set; }
+		bool Locked { get; set; }
+		bool ShowSecondaryButton { get; set; }
+		BitmapStyles style { get; set; }
+		BitmapStyles styleSecondary { get; set; }
 	}
 
 	[ComImport, Guid("469AD627-1D60-4ACF-BD8F-FD623917F9DF"), TypeLibType(((short) 0x10d0))]
@@ -148,7 +158,7 @@ namespace Eltelix.PIA.RE7.LO_SCWrap
 	/// CLSID, and events are sourced from __SEditWrapper.
 	/// </summary>
 	[ComImport, ClassInterface(ClassInterfaceType.None), TypeLibType(((short) 0x20)), Guid("DD02F1C2-C887-4B0C-83AC-211D3588516D"), ComSourceInterfaces("Eltelix.PIA.RE7.LO_SCWrap.__SEditWrapper\0\0")]
-	public class SEditWrapperClass : _SEditWrapper, SEditWrapper, __SEditWrapper_Event
+	public partial class SEditWrapperClass : _SEditWrapper, SEditWrapper, __SEditWrapper_Event
     {
         /// <summary>
         /// These externs must keep the same DispIds as _SEditWrapper so that calls through the

@@ -1435,9 +1435,8 @@ namespace Eltelix.PIA.RE7.LO_SCWrap
 
         public void Dispose()
         {
-            Finalize();
-            // Keeps the garbage collector from running the finalizer again after the explicit call
-            // above.
+            // There is no finalizer to run here; advised sinks stay connected until their handlers
+            // are removed.
             System.GC.SuppressFinalize(this);
         }
     }
