@@ -68,6 +68,12 @@ namespace AxEltelix.PIA.RE7.LO_SCWrap {
             return (T)method.CreateDelegate(typeof(T));
         }
 
+        /// <summary>Focus given to the wrapper goes on to the hosted control.</summary>
+        protected override void OnGotFocus(EventArgs e) {
+            base.OnGotFocus(e);
+            ocxControl.Focus();
+        }
+
         protected override void CreateHandle() { createHandle(this); }
         protected override void OnHandleCreated(EventArgs e) { onHandleCreated(this, e); }
         protected override void OnLostFocus(EventArgs e) { onLostFocus(this, e); }

@@ -95,6 +95,12 @@ namespace LoScWrap
         public event __GridWrapper_SEButonClickEventHandler SEButonClick;
 #pragma warning restore CS0067
 
+        protected override void OnGotFocus(EventArgs e)
+        {
+            base.OnGotFocus(e);
+            grid.Focus();
+        }
+
         // ---- columns and rows ----
 
         public void AddColumn(string sHeaderText, int lWidth, sgColTypes colType, colAligns lCellAlign = colAligns.selAlignLeft)
@@ -185,10 +191,16 @@ namespace LoScWrap
             grid.Columns[lCol - 1].Visible = bVisible;
         }
 
+        /// <summary>Makes the row (-1: every row) as tall as its tallest cell text, wrapped to the column widths.</summary>
         public void AutosizeRow(int lRow = -1)
         {
-            if (lRow == -1) grid.AutoResizeRows(DataGridViewAutoSizeRowsMode.AllCells);
-            else grid.AutoResizeRow(lRow - 1, DataGridViewAutoSizeRowMode.AllCells);
+            IEnumerable<DataGridViewRow> rows = lRow == -1 ? grid.Rows.Cast<DataGridViewRow>() : new[] { grid.Rows[lRow - 1] };
+            foreach (DataGridViewRow row in rows)
+            {
+                row.Height = row.Cells.Cast<DataGridViewCell>().Where(c => c.OwningColumn.Visible)
+                    .Select(c => TextRenderer.MeasureText(Text(c), c.InheritedStyle.Font, new Size(c.OwningColumn.Width, 0), TextFormatFlags.WordBreak).Height + 6)
+                    .DefaultIfEmpty(0).Max(h => Math.Max(h, grid.RowTemplate.Height));
+            }
         }
 
         public bool AutoAdjustColumnSize
@@ -203,7 +215,7 @@ namespace LoScWrap
 
         public void AdjustLastColumnToFitGrid(bool bRedraw = false)
         {
-            DataGridViewColumn last = grid.Columns.GetLastColumn(DataGridViewElementStates.Visible, DataGridViewElementStates.None);
+            DataGridViewColumn last = grid.Columns.Cast<DataGridViewColumn>().LastOrDefault(c => c.Visible);
             if (last != null) last.AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill;
             if (bRedraw) grid.Invalidate();
         }
@@ -379,7 +391,7 @@ namespace LoScWrap
             if (lSelectAction == sgSelRowActions.sgSelectOnlyThisRow)
             {
                 grid.ClearSelection();
-                DataGridViewColumn first = grid.Columns.GetFirstColumn(DataGridViewElementStates.Visible);
+                DataGridViewColumn first = grid.Columns.Cast<DataGridViewColumn>().FirstOrDefault(c => c.Visible);
                 if (first != null) grid.CurrentCell = row.Cells[first.Index];
             }
             row.Selected = true;

@@ -47,6 +47,12 @@ namespace LoScWrap
             box.LostFocus += (s, e) => Raise<__SEditWrapper_ctlLostFocusEventHandler>("ctlLostFocus")?.Invoke();
         }
 
+        protected override void OnGotFocus(EventArgs e)
+        {
+            base.OnGotFocus(e);
+            box.Focus();
+        }
+
         public object TextBoxObject => textBoxObject;
 
         /// <summary>A disabled control greys its text box and buttons.</summary>
