@@ -35,7 +35,6 @@ namespace LoScWrap
             EditMode = DataGridViewEditMode.EditOnKeystrokeOrF2, BackgroundColor = SystemColors.Window };
         private readonly TextBoxObject multiLineTextBox = new TextBoxObject(new TextBox { Multiline = true });
         private bool redraw = true;
-        private bool autoAdjustColumnSize;
         private int previousRow, previousCol;
         private Control editingControl;
 
@@ -49,7 +48,7 @@ namespace LoScWrap
                 OnCellClicked(e.RowIndex + 1, e.ColumnIndex + 1);
             };
             grid.CellMouseDoubleClick += (s, e) => { if (e.RowIndex >= 0 && e.ColumnIndex >= 0) DoubleClick?.Invoke(e.RowIndex + 1, e.ColumnIndex + 1); };
-            grid.CellEnter += (s, e) => CellGotFocus?.Invoke(e.RowIndex + 1, e.ColumnIndex + 1, Text(grid[e.ColumnIndex, e.RowIndex]));
+            grid.CellEnter += (s, e) => CellGotFocus?.Invoke(e.RowIndex + 1, e.ColumnIndex + 1, CellText(grid[e.ColumnIndex, e.RowIndex]));
             grid.CellValidating += OnCellValidating;
             grid.CellBeginEdit += (s, e) => e.Cancel = !Editable(grid[e.ColumnIndex, e.RowIndex]);
             grid.ColumnHeaderMouseClick += (s, e) => OnHeaderClicked(e.ColumnIndex + 1);
@@ -112,16 +111,6 @@ namespace LoScWrap
             grid.Columns.Add(column);
         }
 
-        public void AddColumnEx(string sHeaderText = "", int lWidth = 0, sgColTypes colType = sgColTypes.sgcNonEditable, colAligns lHeaderAlign = colAligns.selAlignLeft,
-                                colAligns lCellAlign = colAligns.selAlignLeft, bool bSortable = true, sgSortTypes lSortType = sgSortTypes.sgSortNumber,
-                                int lSuperEditStyle = -1, string sBuddyName = "")
-        {
-            AddColumn(sHeaderText, lWidth, colType, lCellAlign);
-            DataGridViewColumn column = grid.Columns[grid.Columns.Count - 1];
-            column.HeaderCell.Style.Alignment = alignments[(int)lHeaderAlign];
-            column.SortMode = bSortable ? DataGridViewColumnSortMode.Programmatic : DataGridViewColumnSortMode.NotSortable;
-        }
-
         public void AddRow(ref object[] Cols)
         {
             DataGridViewRow row = new DataGridViewRow();
@@ -141,13 +130,6 @@ namespace LoScWrap
             {
                 ShowLock(cell);
             }
-        }
-
-        public void addRowFromArray(ref string[] s, ref int lRowHeight, ref stdole.StdFont CustomFont)
-        {
-            object[] cols = s?.Cast<object>().ToArray();
-            AddRow(ref cols);
-            if (lRowHeight > 0) grid.Rows[grid.Rows.Count - 1].Height = lRowHeight;
         }
 
         public void Clear(bool bRemoveAllColumns = false)
@@ -198,19 +180,16 @@ namespace LoScWrap
             foreach (DataGridViewRow row in rows)
             {
                 row.Height = row.Cells.Cast<DataGridViewCell>().Where(c => c.OwningColumn.Visible)
-                    .Select(c => TextRenderer.MeasureText(Text(c), c.InheritedStyle.Font, new Size(c.OwningColumn.Width, 0), TextFormatFlags.WordBreak).Height + 6)
+                    .Select(c => TextRenderer.MeasureText(CellText(c), c.InheritedStyle.Font, new Size(c.OwningColumn.Width, 0), TextFormatFlags.WordBreak).Height + 6)
                     .DefaultIfEmpty(0).Max(h => Math.Max(h, grid.RowTemplate.Height));
             }
         }
 
+        /// <summary>The columns share the grid's width.</summary>
         public bool AutoAdjustColumnSize
         {
-            get => autoAdjustColumnSize;
-            set
-            {
-                autoAdjustColumnSize = value;
-                grid.AutoSizeColumnsMode = value ? DataGridViewAutoSizeColumnsMode.Fill : DataGridViewAutoSizeColumnsMode.None;
-            }
+            get => grid.AutoSizeColumnsMode == DataGridViewAutoSizeColumnsMode.Fill;
+            set => grid.AutoSizeColumnsMode = value ? DataGridViewAutoSizeColumnsMode.Fill : DataGridViewAutoSizeColumnsMode.None;
         }
 
         public void AdjustLastColumnToFitGrid(bool bRedraw = false)
@@ -278,14 +257,14 @@ namespace LoScWrap
                 DataGridViewCell cell = NewCell(value);
                 State(cell).Lock = State(old).Lock;
                 grid.Rows[lRow - 1].Cells[lCol - 1] = cell;
-                SetValue(cell, Text(old));
+                SetValue(cell, CellText(old));
                 ShowLock(cell);
             }
         }
 
         public string getText(int lRow, int lCol)
         {
-            return Text(Cell(lRow, lCol));
+            return CellText(Cell(lRow, lCol));
         }
 
         public void setText(int lRow, int lCol, object sText)
@@ -358,7 +337,7 @@ namespace LoScWrap
         public object get_ComboItemData(int lRow, int lCol)
         {
             DataGridViewComboBoxCell cell = (DataGridViewComboBoxCell)Cell(lRow, lCol);
-            int index = cell.Items.IndexOf(Text(cell));
+            int index = cell.Items.IndexOf(CellText(cell));
             return index >= 0 ? State(cell).ItemData[index] : null;
         }
 
@@ -405,19 +384,14 @@ namespace LoScWrap
 
         public int SelectedRowCount => grid.SelectedRows.Count;
 
-        public selectModes SelectionMode
-        {
-            get => grid.SelectionMode == DataGridViewSelectionMode.CellSelect ? selectModes.selModeCell : grid.MultiSelect ? selectModes.selModeMulti : selectModes.selModeSingle;
-            set
-            {
-                grid.SelectionMode = value == selectModes.selModeCell || value == selectModes.selModeCellExtended ? DataGridViewSelectionMode.CellSelect : DataGridViewSelectionMode.FullRowSelect;
-                grid.MultiSelect = value == selectModes.selModeMulti || value == selectModes.selModeCellExtended;
-            }
-        }
-
         // ---- not used by the plug-in ----
 
         private static Exception Unused() => new NotSupportedException("The stand-in grid does not offer this member; the plug-in does not use it.");
+        public void AddColumnEx(string sHeaderText = "", int lWidth = 0, sgColTypes colType = sgColTypes.sgcNonEditable, colAligns lHeaderAlign = colAligns.selAlignLeft,
+                                colAligns lCellAlign = colAligns.selAlignLeft, bool bSortable = true, sgSortTypes lSortType = sgSortTypes.sgSortNumber,
+                                int lSuperEditStyle = -1, string sBuddyName = "") => throw Unused();
+        public void addRowFromArray(ref string[] s, ref int lRowHeight, ref stdole.StdFont CustomFont) => throw Unused();
+        public selectModes SelectionMode { get => throw Unused(); set => throw Unused(); }
         public void addColumnGroup(string sCaption = "", int lNumColumns = 0) => throw Unused();
         public int AddComboItem(int lCol, string sItem, object vItemData) => throw Unused();
         public void addCustomFont(ref stdole.StdFont f, string sKey) => throw Unused();
@@ -468,6 +442,8 @@ namespace LoScWrap
                 : type == sgColTypes.sgcCombo || type == sgColTypes.sgcEditCombo ? new DataGridViewComboBoxCell()
                 : (DataGridViewCell)new DataGridViewTextBoxCell();
             cell.Tag = new CellState { Type = type };
+            // Read-only to the grid itself, so that only OnCellClicked ticks it.
+            cell.ReadOnly = type == sgColTypes.sgcCheckBox;
             if (IsMultiLine(type)) cell.Style.WrapMode = DataGridViewTriState.True;
             return cell;
         }
@@ -507,7 +483,7 @@ namespace LoScWrap
             return double.TryParse(s, out double d) && d != 0;
         }
 
-        private static string Text(DataGridViewCell cell)
+        private static string CellText(DataGridViewCell cell)
         {
             if (IsCheck(cell)) return Checked(cell.Value) ? "-1" : "0";
             return Convert.ToString(cell.Value);
@@ -533,10 +509,10 @@ namespace LoScWrap
             if (IsCheck(cell) && State(cell).Lock == lockStatuses.sgUnLock)
             {
                 cell.Value = !Checked(cell.Value);
-                CheckBoxClick?.Invoke(lRow, lCol, Text(cell));
+                CheckBoxClick?.Invoke(lRow, lCol, CellText(cell));
             }
             Click?.Invoke(lRow, lCol);
-            CellClick?.Invoke(lRow, lCol, Text(cell));
+            CellClick?.Invoke(lRow, lCol, CellText(cell));
         }
 
         /// <summary>
@@ -561,7 +537,7 @@ namespace LoScWrap
             if (e.RowIndex < 0 || e.ColumnIndex < 0 || e.RowIndex >= grid.Rows.Count) return;
             DataGridViewCell cell = grid[e.ColumnIndex, e.RowIndex];
             bool cancel = false;
-            CellLostFocus?.Invoke(e.RowIndex + 1, e.ColumnIndex + 1, IsCheck(cell) ? Text(cell) : Convert.ToString(e.FormattedValue), ref cancel);
+            CellLostFocus?.Invoke(e.RowIndex + 1, e.ColumnIndex + 1, IsCheck(cell) ? CellText(cell) : Convert.ToString(e.FormattedValue), ref cancel);
             e.Cancel = cancel;
         }
 
