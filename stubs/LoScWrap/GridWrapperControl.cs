@@ -348,7 +348,7 @@ namespace LoScWrap
         public void LoadSuperGridComboCellFromCodeTable(ref object oCTS, int lRow, int lColumn, int lTableNumber, bool bUseShort, ref bool bActiveOnly)
         {
             ComboClear(lRow, lColumn);
-            DataTable entries = HostDatabase.HostDatabase.Database.Current.Query(
+            DataTable entries = HostDatabase.Database.Current.Query(
                 "SELECT TABLEENTRIESID, LONGDESCRIPTION, SHORTDESCRIPTION FROM TABLEENTRIES WHERE CODETABLESID = @p0 AND (@p1 = 0 OR ACTIVE <> 0) ORDER BY LONGDESCRIPTION",
                 lTableNumber, bActiveOnly ? 1 : 0);
             foreach (DataRow entry in entries.Rows)
