@@ -141,8 +141,8 @@ Namespace BBComHandlers
         Private Function canPaste(ByVal Cntrl As Control) As Boolean
             'If Not clipboard contains text data, return false
             If Me.IsReadonly(Cntrl) Then Return False
-            ' This reads the clipboard on every idle pass through HandleIdle.
-            Return Clipboard.GetDataObject().GetDataPresent(DataFormats.Text)
+            ' This reads the clipboard on every idle pass through HandleIdle. Mono answers Nothing for an empty clipboard.
+            Return If(Clipboard.GetDataObject()?.GetDataPresent(DataFormats.Text), False)
         End Function
 
         'has sel?

@@ -98,6 +98,9 @@ Namespace Controls
         Protected Overridable Sub AdjustScrollPos(ByVal RelativeAmount As System.Drawing.Size)
             If IsHandleCreated Then
                 If RelativeAmount.IsEmpty Then Exit Sub
+                If Type.GetType("Mono.Runtime") IsNot Nothing Then ' Mono has no user32: scroll through AutoScrollPosition
+                    AutoScrollPosition = New System.Drawing.Point(-AutoScrollPosition.X + RelativeAmount.Width, -AutoScrollPosition.Y + RelativeAmount.Height) : Exit Sub
+                End If
                 Dim MaxSize As System.Drawing.Size = AutoScrollMinSize - ClientSize
                 Dim hRef As New System.Runtime.InteropServices.HandleRef(Me, Me.Handle)
                 DoScroll(hRef, RelativeAmount.Height, MaxSize.Height, True)

@@ -30,7 +30,7 @@ Namespace Controls
 
         Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
             Dim intTextLen As Integer = Len(Me.Text)
-            If TextFormat() = DrawingResources.BBThemeMgr.EDrawTextFlags.DT_LEFT OrElse intTextLen <= 0 Then
+            If TextFormat() = DrawingResources.BBThemeMgr.EDrawTextFlags.DT_LEFT OrElse intTextLen <= 0 OrElse Type.GetType("Mono.Runtime") IsNot Nothing Then ' Mono has no user32 DrawText
                 MyBase.OnPaint(e)
                 Exit Sub
             End If

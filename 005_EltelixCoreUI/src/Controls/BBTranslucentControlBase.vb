@@ -721,7 +721,7 @@ Namespace Controls
             g = CreateGraphics()
             ' A bErase of 0 marks the client area for repainting without erasing its background
             ' first.
-            InvalidateRgn(Handle, rg.GetHrgn(g), 0)
+            If Type.GetType("Mono.Runtime") Is Nothing Then InvalidateRgn(Handle, rg.GetHrgn(g), 0) Else Invalidate() ' Mono has no user32
             g.Dispose()
             rg.Dispose()
         End Sub
@@ -733,7 +733,7 @@ Namespace Controls
             g = CreateGraphics()
             ' Removes the pending repaint and schedules one Invalidate on the next idle. The flag
             ' keeps it to a single Idle handler however many times this is called.
-            ValidateRgn(Handle, rg.GetHrgn(g))
+            If Type.GetType("Mono.Runtime") Is Nothing Then ValidateRgn(Handle, rg.GetHrgn(g)) ' Mono has no user32
             g.Dispose()
             rg.Dispose()
             If Not mbDelayedInvalidate Then
