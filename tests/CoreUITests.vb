@@ -1,0 +1,62 @@
+Imports System.IO
+Imports System.Windows.Forms
+Imports Eltelix.CoreUI.Controls
+Imports Xunit
+Imports Node = Eltelix.CoreUI.Controls.BBTreeView.BBTreeNode
+
+Public Class CoreUITests
+    <Fact>
+    Public Sub TreeViewAddsExpandsSelectsAndChecks()
+        Dim tv As New BBTreeView With {.Size = New Drawing.Size(200, 100)}
+        Dim root As New Node
+        Dim parent = root.Nodes.Add("Parent")
+        Dim child = parent.Nodes.Add("Child")
+        root.ExpandState = Node.BBTreeNodeExpandState.expanded
+        tv.RootNode = root
+        Dim events As New List(Of String)
+        AddHandler tv.AfterExpand, Sub(s, e) events.Add("expand " & e.Node.Text)
+        AddHandler tv.AfterSelect, Sub(s, e) events.Add("select " & e.Node.Text)
+        AddHandler tv.AfterCheck, Sub(s, e) events.Add("check " & e.Node.Text)
+
+        parent.ExpandState = Node.BBTreeNodeExpandState.expanded
+        tv.SelectedNode = child
+        child.CheckBoxStyle = Node.BBTreeNodeCheckStyle.Checkbox
+        child.Checked = True
+
+        Assert.Equal({"expand Parent", "select Child", "check Child"}, events)
+        Assert.Same(child, tv.SelectedNode)
+        Assert.Same(parent, child.Parent)
+        Assert.True(child.Checked)
+    End Sub
+
+    <Fact>
+    Public Sub DualListMovesAllItemsAcrossAndBack()
+        Dim dual As New BBDualList
+        For Each s In {"Appeal", "Fund", "Event"}
+            dual.LeftList.RootNode.Nodes.Add(s)
+        Next
+        dual.MoveAllRight()
+        Assert.Null(dual.LeftList.RootNode.FirstNode)
+        Assert.Equal("Appeal", dual.RightList.RootNode.FirstNode.Text)
+        dual.MoveAllLeft()
+        Dim n = dual.LeftList.RootNode.FirstNode
+        Assert.Equal({"Appeal", "Fund", "Event"}, {n.Text, n.NextNode.Text, n.NextNode.NextNode.Text})
+        Assert.Null(dual.RightList.RootNode.FirstNode)
+    End Sub
+
+    <Fact>
+    Public Sub ExportControlWritesTheChosenFormat()
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "coreui" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Dim table As New DataTable("Gifts")
+        table.Columns.Add("Donor") : table.Columns.Add("Amount", GetType(Decimal))
+        table.Rows.Add("Ann Lee", 25D) : table.Rows.Add("Bob Ray", 7.5D)
+        Dim ctl As New Eltelix.CoreUI.Export.ctlExport With {.PathName = dir, .FileName = "gifts", .Separator = ";", .CreateHeader = True}
+        ctl.LoadExportFormats()
+
+        ctl.SelectedExportFormat.FormatImplementor.ExportData(table, ctl.FileNameandPath)
+
+        Assert.Equal(Path.Combine(dir, "gifts.csv"), ctl.FileNameandPath)
+        Assert.Equal({"Donor;Amount", "Ann Lee;25", "Bob Ray;7.5"}, File.ReadAllLines(ctl.FileNameandPath))
+    End Sub
+End Class
