@@ -186,7 +186,7 @@ Namespace LuminateOnlineREPlugin
     Public Function PluginName() As String Implements Eltelix.PIA.RE7.BBInterfaces.IBBPlugIn.PluginName
         Return "Luminate Online"
     End Function
-    Public Sub OnInitWithoutIntentToLoad(ByRef oREHost As Eltelix.PIA.RE7.BBInterfaces.IBBShellHost) Implements Eltelix.PIA.RE7.BBInterfaces.IBBPlugIn.OnInitWithoutIntentToLoad
+    Public Sub OnInitWithoutIntentToLoad(ByRef oREHost As Eltelix.PIA.RE7.BBInterfaces.IBBShellHost) Implements Eltelix.PIA.RE7.BBInterfaces.IBBPlugIn.OnInitWithoutIntentToLoad, IBBPluginEx.OnInitWithoutIntentToLoad
 
         InitLocalVariables(oREHost.SessionContext)
 

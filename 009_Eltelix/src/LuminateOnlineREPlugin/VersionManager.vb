@@ -21,7 +21,7 @@ Namespace LuminateOnlineREPlugin
         Private Const loPluginUrlKey As String = "LOPluginUrl"
 
         Public Sub New(ByVal sc As Eltelix.PIA.RE7.BBInterfaces.IBBSessionContext)
-            Me.defaultPluginUpdateServiceURL = "http://pluginupdate.example/PluginUpdateService/PluginUpdateService.svc"
+            Me.defaultPluginUpdateServiceURL = My.Settings.LuminateOnlineREPlugin_PluginUpdateService_UpdateService
             Dim sdlkk As String = VbTypeName("System.DateTime")
             Me.SDLK1 = sdlkk & StrReverse("laireS")
             _sc = sc
@@ -158,7 +158,7 @@ Namespace LuminateOnlineREPlugin
         Private Function WebServiceMeetsRequiredVersion(ByVal ver As Version) As Boolean
             Dim extension As String = GetWebServicesExtension()
             If Not String.IsNullOrWhiteSpace(extension) Then
-                Dim webServiceURL As String = "https://re-luminate" & GetEnvironment() & ".servicebus.windows.net/" & extension
+                Dim webServiceURL As String = String.Format(My.Settings.WebServicesVersionUrl, GetEnvironment()) & extension
                 Try
                     Dim wsInstalledVersion = GetWebServiceVersion(webServiceURL)
                     If wsInstalledVersion IsNot Nothing Then
@@ -202,9 +202,9 @@ Namespace LuminateOnlineREPlugin
                 'do nothing...
             Finally
                 'release the COM objects...
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(cts)
+                If System.Runtime.InteropServices.Marshal.IsComObject(cts) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(cts)
                 If Not cts_CDBTextStream Is Nothing Then
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(cts_CDBTextStream)
+                    If System.Runtime.InteropServices.Marshal.IsComObject(cts_CDBTextStream) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(cts_CDBTextStream)
 
                 End If
             End Try
@@ -280,7 +280,7 @@ Namespace LuminateOnlineREPlugin
             appRoot = System.IO.Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly.Location)
 
             Dim folderRoot As String
-            folderRoot = System.IO.Path.Combine(appRoot, String.Format("versions\{0}", ver & "_" & _uniquePath))
+            folderRoot = System.IO.Path.Combine(appRoot, "versions", ver & "_" & _uniquePath)
 
             If CreateIfNotFound Then
                 If Not IO.Directory.Exists(folderRoot) Then
@@ -351,7 +351,7 @@ Namespace LuminateOnlineREPlugin
                 'read the inputstream from ZipFile and write contents to file
                 Dim zipStream As System.IO.Stream = ZipFile.GetInputStream(ZipEntry)
                 Dim buffer(Math.Max(CInt(ZipEntry.Size), 0) - 1) As Byte
-                zipStream.Read(buffer, 0, buffer.Length)
+                ICSharpCode.SharpZipLib.Core.StreamUtils.ReadFully(zipStream, buffer)
 
                 System.IO.File.WriteAllBytes(zipFilePath, buffer)
                 zipStream.Close()
