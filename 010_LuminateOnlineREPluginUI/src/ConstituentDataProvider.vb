@@ -140,6 +140,24 @@ Imports Eltelix.WebServices.Adapter.RE.LO.Common
         EFldGiftAttributes = 500
         EFldRemoveSpouse = 600
         EFldRemovePrimaryBusiness = 601
+        ' Row and case identifiers of the editor's grids (whole addresses, the primary business
+        ' address lines, the spouse relationship row); not fields of the online data.
+        EFLDBioPrimaryAddress = 2001
+        EFLDBioSecondaryAddress = 2002
+        EFldAddressLine1 = 2003
+        EFldAddressLine2 = 2004
+        EFldAddressLine3 = 2005
+        EFldAddressLine4 = 2006
+        EFldAddressLine5 = 2007
+        EFldCity = 2008
+        EFldState = 2009
+        EFldZip = 2010
+        EFldCountry = 2011
+        EFldBusinessNAICSCode = 2012
+        EFldBusinessNAICSDescription = 2013
+        EFldPreferredAddressFullAddress = 2014
+        EFldPrimaryBusinessFullAddress = 2015
+        EFldSpouseRelationship = 2016
     End Enum
 
     ''' <summary>
@@ -686,7 +704,7 @@ Imports Eltelix.WebServices.Adapter.RE.LO.Common
     ''' swallows errors. sPhoneType is used only with EFldPhoneOrEmail, where it picks the
     ''' preferred-address phone type.
     ''' </summary>
-    Public Function GetFieldById(ByVal fieldid As EConstituentFieldsDorrivo, ByVal AttributeID As Integer, Optional ByVal AlternateData As Object = Nothing, Optional ByVal sPhoneType As String = "") As String
+    Public Function GetFieldById(ByVal fieldid As EConstituentFieldsDorrivo, Optional ByVal AttributeID As Integer = 0, Optional ByVal AlternateData As Object = Nothing, Optional ByVal sPhoneType As String = "") As String
 
         Return Trim(CType(GetConstitFieldByID(mConstitData, fieldid, AttributeID, sPhoneType), String))
     End Function
@@ -1381,5 +1399,12 @@ Imports Eltelix.WebServices.Adapter.RE.LO.Common
 
         End If
     End Sub
+
+    ''' <summary>The online birth date (ISO text, with or without a time) as a short date; other text as it is.</summary>
+    Private Shared Function FormatBirthDate(ByVal birthDate As String) As String
+        Dim d As Date
+        If Date.TryParse(birthDate, Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, d) Then Return d.ToShortDateString()
+        Return birthDate
+    End Function
 
 End Class

@@ -488,6 +488,19 @@ Partial Public Class ConstituentHelper
         Return iConstituentID
     End Function
 
+    ''' <summary>
+    ''' Opens the host's record window on a loaded constituent (modal when asked, with the record
+    ''' in read-only mode when asked) and returns the record's ID.
+    ''' </summary>
+    Public Function OpenConstituent(ByVal oConstit As CRecord, ByVal bModal As Boolean, ByVal readOnlyMode As Boolean) As Integer
+        oConstit.ReadOnlyMode = readOnlyMode
+        Dim miscui As IBBMiscUI = CType(New Eltelix.PIA.RE7.RELibUI.CMiscUIClass, IBBMiscUI)
+        miscui.Init(Me.Plugin.SessionContext)
+        miscui.ShowUIForDataObjectO(bbDataObjConstants.eRecord, CType(oConstit, IBBDataObject), bModal, 0, Nothing, Nothing)
+        miscui.CloseDown()
+        Return CInt(oConstit.Fields(ERECORDSFields.eRecordsRecordID))
+    End Function
+
 #Region " Phone Type Enumeration "
     ''' <summary>
     ''' Phone Type Enumeration
@@ -544,7 +557,7 @@ Partial Public Class ConstituentHelper
                         ' two digits.
                         .Fields(Eltelix.PIA.RE7.ConstitData.ECONSTITUENT_CODEFields.CONSTITUENT_CODE_DATE_ADDED) = String.Concat(Year(Now).ToString(),
                                                                                                                                    Month(Now).ToString("00"),
-                                                                                                                                   Day(Now).ToString("00"))
+                                                                                                                                   Now.Day.ToString("00"))
                     End With
                 End If
             End If

@@ -8,6 +8,11 @@ Public Class GiftGridRow
     Private _tranType As String
     Public Const StatusColumn As Integer = 2
     ''' <summary>
+    ''' The 1-based position of the transaction ID in Columns (its first appearance), the data
+    ''' set's primary key.
+    ''' </summary>
+    Public Const APPEARANCE_COLUMN As Integer = 4
+    ''' <summary>
     ''' Must equal the index of _pluginTrans in Columns, the last of seven elements.
     ''' </summary>
     Public Const TransactionColumn As Integer = 6

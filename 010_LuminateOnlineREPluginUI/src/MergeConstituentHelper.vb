@@ -71,6 +71,23 @@ Partial Friend NotInheritable Class MergeConstituentHelper
 
 #Region "Public Methods"
 
+    ''' <summary>
+    ''' The linked constituent as the online merge sends it: its online ID and versions, and with
+    ''' getFields its profile fields. Nothing when the record has no online link.
+    ''' </summary>
+    Public Function GetMergeConstituent(ByVal constituentID As Integer, ByVal getFields As Boolean) As OpenAPI.Proxy.V1_0.DTO.MergeConstituent
+        Dim context As IBBSessionContext = If(_plugin.SessionContext, _pluginContext)
+        Dim sud As CSuperData = CType(context.SuperData(_plugin.SDLK1), CSuperData)
+        Dim sql As String = GetSQL(getFields).Replace("RECORDS.ID = ?", "RECORDS.ID = " & CStr(constituentID))
+        Dim sd As CDataSet = sud.DataSets.Add(sql, CType(128 * 1024, sudRecordsetFlags), "", 0, Nothing)
+        Try
+            sd.OpenDataSet()
+            If sd.Eof Then Return Nothing
+            Return GetMergeConstituentFromDataSet(sd, getFields)
+        Finally
+            sd.closeDS()
+        End Try
+    End Function
 
 #End Region
 
@@ -376,6 +393,20 @@ Partial Friend NotInheritable Class MergeConstituentHelper
         Next
 
     End Sub
+    ''' <summary>One column per mapped phone type (its number), in the cached list order.</summary>
+    Private Sub AddMappedPhonesToSelectFields(ByRef selectFields As CSelectFields)
+        For Each phone As TableEntryMapping In GetMappedPhoneTypes()
+            selectFields.add(ConstituentQueryFields.SpecificPhoneTypeNumber).PhoneType = phone.ID
+        Next
+    End Sub
+
+    ''' <summary>One column per mapped email type (its address), in the cached list order.</summary>
+    Private Sub AddMappedEmailsToSelectFields(ByRef selectFields As CSelectFields)
+        For Each email As TableEntryMapping In GetMappedEmailTypes()
+            selectFields.add(ConstituentQueryFields.SpecificPhoneTypeNumber).PhoneType = email.ID
+        Next
+    End Sub
+
     ''' <summary>
     ''' Loaded once per instance and then reused, even when the list is empty. Building the query
     ''' and reading the result must see the same list, or the column positions diverge. Mapping

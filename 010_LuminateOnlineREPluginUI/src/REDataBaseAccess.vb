@@ -1,5 +1,6 @@
 Imports System.Data.SqlClient
 Imports Eltelix.PIA.RE7.BBInterfaces
+Imports HostDb = HostDatabase.HostDatabase
 
 ''' <summary>
 ''' SQL access to the host's database for the plug-in's own tables and queries. One connection is
@@ -39,7 +40,7 @@ Public Class REDataBaseAccess
 
     ''' <summary>The host session's database; the host keeps it open for the session.</summary>
     Private Shared Function ConnectionString() As String
-        Return HostDatabase.Database.Current.ConnectionString
+        Return HostDb.Database.Current.ConnectionString
     End Function
 
     Public Sub OpenConnection(ByVal connectionType As EConnectionType)

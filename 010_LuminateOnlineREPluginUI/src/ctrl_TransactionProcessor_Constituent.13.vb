@@ -28,6 +28,8 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
                    & "On the Luminate Online Options page, verify your username, password, URL, and API key are correct. If the problem persists, contact your system administrator.",
                    MsgBoxStyle.Exclamation, Plugin.SessionContext.MsgBoxCaption)
         Else
+            _unlinkREID = RE_ID
+            _unlinkLOID = LO_ID
             Dim op As New OpenApiProgress(AddressOf UnlinkProcess)
             Using pf As New ProgressForm(op)
                 pf.Title = Plugin.SessionContext.MsgBoxCaption
@@ -37,6 +39,25 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
         End If
         Return bReturn
     End Function
+
+    Private _unlinkREID As Integer
+    Private _unlinkLOID As Integer
+
+    ''' <summary>The online unlink that UnlinkConstituentInLO runs in its progress dialog.</summary>
+    Private Sub UnlinkProcess(ByVal onStatusChange As OpenApiProgress.StatusChangeCallback, ByVal onStatusComplete As OpenApiProgress.StatusCompleteCallback)
+        onStatusChange("Unlinking in Luminate Online...")
+        Dim Request As New Eltelix.OpenAPI.Proxy.V1_0.DTO.UnlinkConstituentRequest()
+        Request.MemberId = CStr(_unlinkREID)
+        Request.ConvioId = CStr(_unlinkLOID)
+        Dim Response As Eltelix.OpenAPI.Proxy.V1_0.DTO.UnlinkConstituentResponse = Eltelix.OpenAPI.Proxy.V1_0.Force.UnlinkConstituent.GetResponse(Plugin.Options.ConvioAPIURL, Plugin.Options.ConvioAPIKey, Plugin.Options.ConvioAPIUsername, Plugin.Options.ConvioAPIPassword, Request)
+        If Response Is Nothing OrElse (Response.ResultSpecified AndAlso Response.Result = False) Then
+            If Response IsNot Nothing AndAlso Not String.IsNullOrEmpty(Response.ErrorMessage) Then
+                onStatusComplete("Unlink error, Luminate Online responded with the following error:" & vbNewLine & Response.ErrorMessage, False)
+            Else
+                onStatusComplete("Connection to Luminate Online could not be established. If the problem persists, contact your system administrator.", False)
+            End If
+        End If
+    End Sub
 
 #End Region
 #End Region
@@ -575,6 +596,20 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
         Return sValueToFormat
 
     End Function
+
+    ''' <summary>
+    ''' Adds one update row: process check, caption, online and RE value (formatted for display),
+    ''' the phone's sharing status, the search-field check, then the field ID, category and
+    ''' attribute (as XML) that the processing reads back from columns 7 to 9.
+    ''' </summary>
+    Private Sub AddRow(ByVal grid As AxGridWrapper, ByVal info As UpdateInfo, ByVal bSearchField As Boolean)
+        Dim oMeta As IBBMetaField = MetaObjectForCategory(ConstituentDataProvider.GetDorrivoCategoryForDorrivoFieldID(info.MIVOTRAFieldID))
+        grid.AddRow(New Object() {CInt(info.MIVOTRAIsInSelection), info.Caption,
+                                  FormatToGridValue(oMeta, info.MIVOTRAChangedToValue, info.MIVOTRAFieldID, info.MIVOTRAAttribute),
+                                  FormatToGridValue(oMeta, info.SystemCurrentValue, info.MIVOTRAFieldID, info.MIVOTRAAttribute),
+                                  info.SharedPhoneStatus, CInt(bSearchField), CInt(info.MIVOTRAFieldID), info.MIVOTRAFieldCategory,
+                                  If(info.MIVOTRAAttribute Is Nothing, "", ToXML(info.MIVOTRAAttribute))})
+    End Sub
 
 #End Region
 

@@ -58,6 +58,7 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
 		GridRowID
 		GridRowCategory
 		AttributeTypeID
+		SourceColumn = GridRowID
 	End Enum
 
 	''' <summary>
@@ -77,6 +78,7 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
 	''' </summary>
 	Private Enum EAttributeServerType
 		Constituent = 0
+		EConstituent = Constituent
 	End Enum
 
 	''' <summary>

@@ -157,7 +157,7 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
             If Not hasNecessaryAddressPhoneRecords Then
                 oIBBPhone.Fields(EPhonesFields.NUMBER1) = sData
                 oIBBPhone = Nothing
-                Core.CodeTable.EnsureTableEntry(Plugin, ECodeTableNumbers.PhoneType, sPhoneType, False, True)
+                CodeTable.EnsureTableEntry(Plugin, ECodeTableNumbers.PhoneType, sPhoneType, False, True)
             End If
         End If
 

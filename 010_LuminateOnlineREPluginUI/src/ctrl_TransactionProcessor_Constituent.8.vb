@@ -248,7 +248,7 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
 
     End Sub 'DoUpdateSpouseRecord
 
-    Private ReadOnly Property SharedPhoneStatus(ByVal x As BBInterfaces.EST_PhoneShareStatus) As String
+    Default Friend ReadOnly Property SharedPhoneStatus(ByVal x As BBInterfaces.EST_PhoneShareStatus) As String
         Get
             ' Turns a phone share status into its display text from the static code table.
             Return Me.Plugin.CodeTableServer.StaticTableTranslation(BBInterfaces.EStaticTableNumbers.ESTPhoneShareStatus, CInt(x))

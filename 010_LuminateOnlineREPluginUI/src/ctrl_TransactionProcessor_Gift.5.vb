@@ -517,6 +517,25 @@ Partial Public Class ctrl_TransactionProcessor_Gift
         BuildConstitBankGrid()
     End Sub
 
+    ''' <summary>
+    ''' Opens the host's bank record (a new one when bankID is 0) in its modal form and returns the
+    ''' bank's ID once the form closes (0 when a new bank was not saved).
+    ''' </summary>
+    Private Function ShowBankForm(ByVal bankID As Integer) As Integer
+        Dim bank As New CBankClass
+        bank.Init(Plugin.SessionContext)
+        Try
+            If bankID > 0 Then bank.Load(bankID, False)
+            Dim miscui As IBBMiscUI = CType(New Eltelix.PIA.RE7.RELibUI.CMiscUIClass, IBBMiscUI)
+            miscui.Init(Plugin.SessionContext)
+            miscui.ShowUIForDataObjectO(bbDataObjConstants.eBank, CType(bank, IBBDataObject), True, 0, Nothing, Nothing)
+            miscui.CloseDown()
+            Return CInt(Val(bank.Fields(EBANKFields.Id)))
+        Finally
+            bank.CloseDown()
+        End Try
+    End Function
+
     Private Function StripSortCode(ByVal bankName As String) As String
         Dim oMatch As Match
         ' Drops a trailing space and parenthesized digits. For example, "Main Bank (123456)" gives
