@@ -760,11 +760,11 @@ Partial Friend NotInheritable Class BatchCreator
 
         Dim donors As Serializer.Data = Serializer.Data.DeserializeJson(jsonValue)
 
-        If donors Is Nothing OrElse donors.gh Is Nothing Then
+        If donors Is Nothing OrElse donors.Data Is Nothing Then
             Return results.ToArray()
         End If
 
-        For Each _source As Serializer.Data In donors.gh.Where(Function(x) x IsNot Nothing AndAlso x.Fields IsNot Nothing)
+        For Each _source As Serializer.Data In donors.Data.Where(Function(x) x IsNot Nothing AndAlso x.Fields IsNot Nothing)
             Dim attendeeName As String = String.Empty
             Dim surveyQuestion As String = String.Empty
             Dim surveyAnswer As String = String.Empty

@@ -878,5 +878,44 @@ Imports RalsaTec.Interfaces.Transactions
            End If
        End Sub
 
+       ''' <summary>
+       ''' Records the processed constituent's link in LuminateRecord: a new link sets the online
+       ''' ID (USP_LUMINATE_SETLUMINATEID) and this transaction's versions, the online account
+       ''' (ui/up) is stored when given, and an updated username marks the record to be sent
+       ''' online. The transaction then points at the record.
+       ''' </summary>
+       Friend Sub UpdateLuminateRecordFields(recordID As Integer, luminateID As String, isNewLink As Boolean, userName As String, password As String, newUsername As String)
+           If recordID <= 0 Then Return
+           Try
+               REDBAccess.OpenConnection(REDataBaseAccess.EConnectionType.User)
+               If isNewLink AndAlso Not String.IsNullOrEmpty(luminateID) Then
+                   Run("exec dbo.USP_LUMINATE_SETLUMINATEID @RECORDID = @RecordID, @LUMINATEID = @LuminateID; " &
+                       "update dbo.LuminateRecord set REVersion = @REVersion, LOVersion = @LOVersion where RecordID = @RecordID",
+                       recordID, luminateID)
+               End If
+               If Not String.IsNullOrEmpty(userName) Then
+                   Run("update dbo.LuminateRecord set ui = @UserName, up = @Password where RecordID = @RecordID", recordID, luminateID, userName, password)
+               End If
+               If Not String.IsNullOrEmpty(newUsername) Then
+                   Run("update dbo.LuminateRecord set Dirty = 1, Action = (case when Action = 0 then 2 else Action end), REVersion = REVersion + 1 where RecordID = @RecordID", recordID, luminateID)
+               End If
+           Finally
+               REDBAccess.CloseConnection()
+           End Try
+           Me.RecordID = recordID
+           Me.LuminateID = luminateID
+       End Sub
+
+       Private Sub Run(sql As String, recordID As Integer, luminateID As String, Optional userName As String = Nothing, Optional password As String = Nothing)
+           Dim cmd As SqlCommand = REDBAccess.CreateSqlCommand(sql)
+           cmd.Parameters.AddWithValue("@RecordID", recordID)
+           cmd.Parameters.AddWithValue("@LuminateID", If(CObj(luminateID), DBNull.Value))
+           cmd.Parameters.AddWithValue("@REVersion", RecordREVersion)
+           cmd.Parameters.AddWithValue("@LOVersion", RecordLuminateVersion)
+           cmd.Parameters.AddWithValue("@UserName", If(CObj(userName), DBNull.Value))
+           cmd.Parameters.AddWithValue("@Password", If(CObj(password), DBNull.Value))
+           cmd.ExecuteNonQuery()
+       End Sub
+
 #End Region
    End Class
