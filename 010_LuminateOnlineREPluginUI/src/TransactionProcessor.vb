@@ -197,7 +197,7 @@ Public Class GiftAndRegTransactionProcessor
 
         If ready.Count > 0 Then
             Try
-                Dim creator As New BatchCreator(Plugin, ready.Select(Function(t) CType(t.DorrivoUnprocessedTransactionObject, UnprocessedDonationOrReg)).ToArray())
+                Dim creator As New BatchCreator(Plugin, ready.Select(Function(t) CType(t.DorrivoUnprocessedTransactionObject, Eltelix.WebServices.Adapter.RE.LO.Data.UnprocessedDonationOrReg)).ToArray())
                 creator.BatchNumber = Options.BatchNumber
                 creator.LoadDefaults = Options.LoadDefaults
                 If Not creator.CreateBatch() Then Throw New ApplicationException("No gifts were added to the batch.")

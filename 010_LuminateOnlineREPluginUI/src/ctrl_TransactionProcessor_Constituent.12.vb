@@ -270,7 +270,7 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
             For Each oRecord As CRecord In oRecords
                 ' Column order is sort name, state, ID. MatchConstituent and the double-click
                 ' handler read the ID from column 3.
-                oGrid.AddRow(oRecord.Fields(BBInterfaces.ERECORDSFields.ERFldSortName), oRecord.Fields(BBInterfaces.ERECORDSFields.ERFldState), oRecord.Fields(BBInterfaces.ERECORDSFields.ERFldID))
+                oGrid.AddRow(New Object() {oRecord.Fields(BBInterfaces.ERECORDSFields.ERFldSortName), oRecord.Fields(BBInterfaces.ERECORDSFields.ERFldState), oRecord.Fields(BBInterfaces.ERECORDSFields.ERFldID)})
                 ' Spreads about 50 progress steps over the records, e.g. 5 records add 10 each.
                 ProgressBar1.Increment(50 / oRecords.Count)
                 ' Each record is closed as soon as its row is added.
