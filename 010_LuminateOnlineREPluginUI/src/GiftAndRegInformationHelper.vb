@@ -1083,6 +1083,24 @@ Public Class GiftAndRegInformationHelper
      Return Nothing
   End Function
 
+  ''' <summary>
+  ''' The host record a tribute honors: the selected constituent, or, without one, a new
+  ''' individual named after the online tribute (parsed like the tribute search does).
+  ''' </summary>
+  Public Function CreateTributeRecord(ByVal tribute As GiftInformation.TributeInformation, ByVal oRecord As CRecord) As CRecord
+     If oRecord IsNot Nothing Then Return oRecord
+
+     Dim giveName As String = Nothing
+     Dim keyName As String = Nothing
+     Plugin.CommonCode.ParseName(tribute.Name, , giveName, , keyName)
+     oRecord = New CRecord
+     oRecord.Init(Plugin.SessionContext)
+     oRecord.Fields(ERECORDSFields.CONSTITUENT_TYPE_CODE) = bbKeyIndicator.biPrimary
+     oRecord.Fields(ERECORDSFields.FIRST_NAME) = giveName
+     oRecord.Fields(ERECORDSFields.KEY_NAME) = keyName
+     Return oRecord
+  End Function
+
   Public Sub SetTributeInformation(ByVal oTributeRecord As CRecord)
      Dim foundTribute As CTribute = Nothing
      With mGiftInformation.Tribute
