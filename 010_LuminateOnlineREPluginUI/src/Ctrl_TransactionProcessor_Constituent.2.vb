@@ -116,10 +116,10 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
                         ' of its fields are copied across.
                         phone8 = CurrentAddress.Phones.Add
                         'add phone type/phone/extension
-                        phone8.Fields(CType(6, ConstitData.ECONSTIT_ADDRESS_PHONEFields)) = phone9.Fields(CType(6, ConstitData.ECONSTIT_ADDRESS_PHONEFields))
-                        phone8.Fields(CType(7, ConstitData.ECONSTIT_ADDRESS_PHONEFields)) = phone9.Fields(CType(7, ConstitData.ECONSTIT_ADDRESS_PHONEFields))
-                        phone8.Fields(CType(10, ConstitData.ECONSTIT_ADDRESS_PHONEFields)) = phone9.Fields(CType(10, ConstitData.ECONSTIT_ADDRESS_PHONEFields))
-                        phone8.Fields(CType(13, ConstitData.ECONSTIT_ADDRESS_PHONEFields)) = phone9.Fields(CType(13, ConstitData.ECONSTIT_ADDRESS_PHONEFields))
+                        phone8.Fields(CType(6, ECONSTIT_ADDRESS_PHONEFields)) = phone9.Fields(CType(6, ECONSTIT_ADDRESS_PHONEFields))
+                        phone8.Fields(CType(7, ECONSTIT_ADDRESS_PHONEFields)) = phone9.Fields(CType(7, ECONSTIT_ADDRESS_PHONEFields))
+                        phone8.Fields(CType(10, ECONSTIT_ADDRESS_PHONEFields)) = phone9.Fields(CType(10, ECONSTIT_ADDRESS_PHONEFields))
+                        phone8.Fields(CType(13, ECONSTIT_ADDRESS_PHONEFields)) = phone9.Fields(CType(13, ECONSTIT_ADDRESS_PHONEFields))
                     Next
                 End If
 

@@ -1,6 +1,6 @@
 Imports System.Data.SqlClient
 Imports Eltelix.PIA.RE7.BBInterfaces
-Imports HostDb = HostDatabase.HostDatabase
+Imports HostDb = HostDatabase
 
 ''' <summary>
 ''' SQL access to the host's database for the plug-in's own tables and queries. One connection is

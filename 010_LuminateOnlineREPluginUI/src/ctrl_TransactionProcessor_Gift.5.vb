@@ -522,7 +522,7 @@ Partial Public Class ctrl_TransactionProcessor_Gift
     ''' bank's ID once the form closes (0 when a new bank was not saved).
     ''' </summary>
     Private Function ShowBankForm(ByVal bankID As Integer) As Integer
-        Dim bank As New CBankClass
+        Dim bank As New Eltelix.PIA.RE7.RELibB.CBankClass
         bank.Init(Plugin.SessionContext)
         Try
             If bankID > 0 Then bank.Load(bankID, False)
@@ -530,7 +530,7 @@ Partial Public Class ctrl_TransactionProcessor_Gift
             miscui.Init(Plugin.SessionContext)
             miscui.ShowUIForDataObjectO(bbDataObjConstants.eBank, CType(bank, IBBDataObject), True, 0, Nothing, Nothing)
             miscui.CloseDown()
-            Return CInt(Val(bank.Fields(EBANKFields.Id)))
+            Return CInt(Val(bank.Fields(Eltelix.PIA.RE7.RELibB.EBANKFields.ID)))
         Finally
             bank.CloseDown()
         End Try
