@@ -54,6 +54,14 @@ Public Class OpenApiProgress
         End Try
     End Sub
 
+    ''' <summary>Runs the callback in a progress dialog; True when it completed successfully.</summary>
+    Public Function ShowProgress(callback As StartProcessCallback) As Boolean
+        _callback = callback
+        Using pf As New ProgressForm(Me)
+            Return pf.ShowDialog() = DialogResult.OK
+        End Using
+    End Function
+
     Public Sub OnStatusChange(status As String)
         Me._currentStatus = status
         RaiseEvent StatusChange(status)

@@ -140,7 +140,7 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
 	''' <summary>
 	''' This will get used by the processing form when the user clicks unlink.
 	''' </summary>
-	Private Sub Unlink(ByVal ID1 As Integer, ByVal ID2 As Integer, ByVal ConvioFirst As Boolean, ByVal Progress As Eltelix.WebServices.Adapter.RE.OpenApiProgress) Implements Eltelix.PIA.RE7.BBInterfaces.IBBMoveServer.Unlink
+	Private Sub Unlink(ByVal ID1 As Integer, ByVal ID2 As Integer, ByVal ConvioFirst As Boolean, ByVal Progress As OpenApiProgress)
 		Progress.ShowProgress( _
 			Sub(onStatusChange As OpenApiProgress.StatusChangeCallback, onStatusComplete As OpenApiProgress.StatusCompleteCallback)
 				onStatusChange("Unlinking in Luminate Online...")
