@@ -25,7 +25,7 @@ Public Class AttributesEditor
     ''' grid. Rows that are not ticked are dropped from the gift. Assign Gift before reading it with
     ''' True.
     ''' </summary>
-    Default Property Gift(Optional ByVal bGetNewAttributeValues As Boolean = False) As Eltelix.WebServices.Adapter.RE.LO.Data.GiftInformation
+    Property Gift(Optional ByVal bGetNewAttributeValues As Boolean = False) As Eltelix.WebServices.Adapter.RE.LO.Data.GiftInformation
         Get
             If bGetNewAttributeValues Then
                 moGift.Attributes = GetAttributeData()

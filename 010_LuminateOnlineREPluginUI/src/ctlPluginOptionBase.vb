@@ -16,6 +16,20 @@ Public Class ctlPluginOptionBase
     Public Property StringLocalizer As RELibA.CStringLocalizer
 
     ''' <summary>
+    ''' The text at the top of the page; each page sets it when it loads.
+    ''' </summary>
+    Friend WithEvents lblTop As System.Windows.Forms.Label
+
+    Public Sub New()
+        lblTop = New System.Windows.Forms.Label()
+        lblTop.Anchor = AnchorStyles.Top Or AnchorStyles.Left Or AnchorStyles.Right
+        lblTop.Location = New System.Drawing.Point(5, 5)
+        lblTop.Name = "lblTop"
+        lblTop.Size = New System.Drawing.Size(390, 60)
+        Controls.Add(lblTop)
+    End Sub
+
+    ''' <summary>
     ''' Writes the page's values into Options.
     ''' </summary>
     Public Overridable Sub Save()

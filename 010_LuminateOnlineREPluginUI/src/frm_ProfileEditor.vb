@@ -1,7 +1,6 @@
 Imports Eltelix.PIA.RE7
 Imports Eltelix.PIA.RE7.ConstitData
 Imports LuminateOnlineREPluginUI.TransactionProcessor
-Imports LuminateOnlineREPluginUI.IPluginTransactionProcessor
 Imports LuminateOnlineREPluginUI.CyneVik
 
 <CLSCompliant(False)> _

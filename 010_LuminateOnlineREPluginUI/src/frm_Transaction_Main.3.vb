@@ -824,7 +824,7 @@ Partial Public Class frm_Transaction_Main
         Dim obj As New REDataBaseAccess(Plugin.SessionContext)
         obj.OpenConnection(REDataBaseAccess.EConnectionType.User)
         Try
-            Dim oCmd As Data.SqlClient.SqlCommand = obj.CreateSqlCommand("SELECT ID FROM " & obj.Schema & ".LuminateTransaction WHERE LuminateID = @LuminateID AND TransactionType = @TransactionType AND IsDeleted = 0 AND ProcessedDate IS NULL")
+            Dim oCmd As System.Data.SqlClient.SqlCommand = obj.CreateSqlCommand("SELECT ID FROM " & obj.Schema & ".LuminateTransaction WHERE LuminateID = @LuminateID AND TransactionType = @TransactionType AND IsDeleted = 0 AND ProcessedDate IS NULL")
             oCmd.Parameters.AddWithValue("@LuminateID", If(luminateID, String.Empty))
             oCmd.Parameters.AddWithValue("@TransactionType", "DCEAFCC7-0290-488e-A194-953DE66D6AAB")
             Dim oID As Object = oCmd.ExecuteScalar()

@@ -893,4 +893,31 @@ Imports Eltelix.PIA.RE7.RELibB
         Me.txtAckn.Text = BuildAcknowledgeeBlock()
     End Sub
 
+    ''' <summary>
+    ''' F7 in the acknowledgee box: lists the individual relationships of the honor/memorial record;
+    ''' the one chosen becomes the linked acknowledgee.
+    ''' </summary>
+    Private Sub SearchForAckRelation()
+        If Me.m_oRecord Is Nothing Then Exit Sub
+        Dim relations As New ConstitData.CIndividuals2Class
+        relations.Init(Me.Plugin.SessionContext, CInt(Me.m_oRecord.Fields(ERECORDSFields.eRecordsRecordID)), ConstitData.TopViewFilter_Individual2.bbTVFilteredView, Nothing, False)
+        Dim list As New ListBox With {.Dock = DockStyle.Fill}
+        For Each rel As ConstitData.CIndividual2 In relations
+            list.Items.Add(New ComboBoxItem(CStr(rel.Fields(ConstitData.EINDIVIDUAL2Fields.eIndividual2FullName)), CInt(rel.Fields(ConstitData.EINDIVIDUAL2Fields.eIndividual2ConstitID))))
+            rel.CloseDown()
+        Next
+        relations.CloseDown()
+        Using picker As New Form With {.Text = "Acknowledgee", .Size = New Size(320, 260), .StartPosition = FormStartPosition.CenterParent, .ShowInTaskbar = False}
+            Dim ok As New Button With {.Text = "OK", .Dock = DockStyle.Bottom, .DialogResult = DialogResult.OK}
+            picker.Controls.Add(list)
+            picker.Controls.Add(ok)
+            picker.AcceptButton = ok
+            AddHandler list.DoubleClick, Sub() picker.DialogResult = DialogResult.OK
+            If picker.ShowDialog(Me) = DialogResult.OK AndAlso list.SelectedItem IsNot Nothing Then
+                Me.cbSelfAck.Checked = False
+                Me.LoadLinkedAckInfo(CType(list.SelectedItem, ComboBoxItem).id)
+            End If
+        End Using
+    End Sub
+
 End Class

@@ -1,5 +1,4 @@
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
-<System.CLSCompliant(False)> _
 Partial Class frm_transaction_options
     Inherits System.Windows.Forms.Form
 
