@@ -52,6 +52,7 @@ Namespace Eltelix.PIA.RE7.ConstitData
         End Sub
 
         Public Overrides Sub Delete()
+            Host.Db.Execute("DELETE FROM CONSTIT_ADDRESS_PHONES WHERE CONSTIT_ADDRESS_ID IN (SELECT ID FROM CONSTIT_ADDRESS WHERE CONSTIT_ID = @p0)", RowID)
             For Each t In {"CONSTIT_ADDRESS", "CONSTIT_RELATIONSHIPS", "CONSTITUENT_CODES", "TRIBUTE", "CONSTITUENTATTRIBUTES"}
                 Host.Db.Execute("DELETE FROM " & t & If(t = "CONSTITUENTATTRIBUTES", " WHERE PARENTID = @p0", " WHERE CONSTIT_ID = @p0"), RowID)
             Next

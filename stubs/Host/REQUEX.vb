@@ -59,7 +59,8 @@ Namespace Eltelix.PIA.RE7.REQUEX
 
         ''' <summary>The SELECT of the select fields (the record ID when there are none) with the
         ''' joins they and the filter fields need, the filters as WHERE and the sort fields as
-        ''' ORDER BY (the record ID when there are none).</summary>
+        ''' ORDER BY (the record ID when there are none). The upper-case WHERE appears once only:
+        ''' callers find the filter by it.</summary>
         Friend Function BuildSql(Optional header As CQueryHeader = Nothing) As String
             Dim joins As New List(Of String)
             Dim aliases As New Dictionary(Of String, String)
@@ -88,7 +89,7 @@ Namespace Eltelix.PIA.RE7.REQUEX
 
         Private Shared Function SelectExpression(f As CSelectField, expr As Func(Of Integer, String)) As String
             If f.AttributeType = 0 Then Return expr(f.FieldID)
-            Return "(SELECT MIN(A.TEXT) FROM DBO.CONSTITUENTATTRIBUTES AS A WHERE A.PARENTID = RECORDS.ID AND A.ATTRIBUTETYPESID = " & CInt(f.AttributeType) & ")"
+            Return "(select MIN(A.TEXT) from DBO.CONSTITUENTATTRIBUTES AS A where A.PARENTID = RECORDS.ID and A.ATTRIBUTETYPESID = " & CInt(f.AttributeType) & ")"
         End Function
 
         ''' <summary>The join a query field needs; PHONES and STATES joins get a T_n alias that the
