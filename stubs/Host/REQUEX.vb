@@ -58,9 +58,8 @@ Namespace Eltelix.PIA.RE7.REQUEX
         End Sub
 
         ''' <summary>The SELECT of the select fields (the record ID when there are none) with the
-        ''' joins they and the filter fields need, the filters as WHERE and the sort fields as
-        ''' ORDER BY (the record ID when there are none). The upper-case WHERE appears once only:
-        ''' callers find the filter by it.</summary>
+        ''' joins they and the filter fields need, the filters as WHERE, in record order. The
+        ''' upper-case WHERE appears once only: callers find the filter by it.</summary>
         Friend Function BuildSql(Optional header As CQueryHeader = Nothing) As String
             Dim joins As New List(Of String)
             Dim aliases As New Dictionary(Of String, String)
@@ -82,9 +81,8 @@ Namespace Eltelix.PIA.RE7.REQUEX
                 where.Append(If(f.RightParen, ")", "")).Append(If(f.AddExtraParenR2, ")", ""))
                 If i < FilterFields.Count Then where.Append(If(f.Connector = ESQLCompare.ESQEqualTo, " OR ", " AND "))
             Next
-            Dim order = If(SortFields.Count = 0, "RECORDS.ID", String.Join(", ", SortFields.Items.Select(Function(id) expr(id))))
             Return "SELECT " & cols & " FROM DBO.RECORDS AS RECORDS" & String.Concat(joins.Select(Function(j) " " & j)) &
-                   " WHERE " & If(where.Length = 0, "1 = 1", where.ToString()) & " ORDER BY " & order
+                   " WHERE " & If(where.Length = 0, "1 = 1", where.ToString()) & " ORDER BY RECORDS.ID"
         End Function
 
         Private Shared Function SelectExpression(f As CSelectField, expr As Func(Of Integer, String)) As String
@@ -199,26 +197,14 @@ Namespace Eltelix.PIA.RE7.REQUEX
         End Function
     End Class
 
+    ''' <summary>Results come in record order; no sort fields are kept.</summary>
     Public Class _CSortFields
-        Friend ReadOnly Items As New List(Of Integer)
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return Items.Count
-            End Get
-        End Property
-
         Public Sub Clear()
-            Items.Clear()
         End Sub
     End Class
 
     Public Class CSortFields
         Inherits _CSortFields
-
-        Public Sub Add(fieldId As Integer)
-            Items.Add(fieldId)
-        End Sub
     End Class
 
     ''' <summary>Records picked by a WHERE over RECORDS, in name order.</summary>

@@ -66,8 +66,6 @@ Namespace Eltelix.PIA.RE7.SuperData7_2
     End Class
 
     Public Enum sudRecordsetFlags
-        sudFlagNone = 0
         sudFlagOpenNow = &H1000
-        sudFlagReadOnly = &H20000
     End Enum
 End Namespace
