@@ -36,7 +36,7 @@ Namespace Eltelix.PIA.RE7.REQUEX
 
         ''' <summary>Writes the statement's SQL into sql.</summary>
         Public Sub BuildUserQuerySQL(statement As CSqlStmt, header As CQueryHeader, ByRef sql As String, Optional unused As Boolean = False, Optional unused2 As String = "")
-            sql = statement.BuildSql(header)
+            sql = statement.BuildSql()
         End Sub
     End Class
 
@@ -60,7 +60,7 @@ Namespace Eltelix.PIA.RE7.REQUEX
         ''' <summary>The SELECT of the select fields (the record ID when there are none) with the
         ''' joins they and the filter fields need, the filters as WHERE, in record order. The
         ''' upper-case WHERE appears once only: callers find the filter by it.</summary>
-        Friend Function BuildSql(Optional header As CQueryHeader = Nothing) As String
+        Friend Function BuildSql() As String
             Dim joins As New List(Of String)
             Dim aliases As New Dictionary(Of String, String)
             Dim expr = Function(fieldId As Integer) As String
