@@ -33,12 +33,12 @@ Namespace Eltelix.PIA.RE7.BatchData
             _fields = Nothing
         End Sub
 
-        ''' <summary>Takes the columns (with their defaults) of an existing batch for this new one.</summary>
+        ''' <summary>Takes the columns (with their defaults) of an existing batch for this new one
+        ''' (which gets its own number when saved).</summary>
         Public Sub LoadFromExistingBatch(batchId As Integer)
             Dim other As New CBatchHeader
             other.Init(Context)
             other.Load(batchId)
-            Values("BATCH_NUMBER") = other.ValuesOf("BATCH_NUMBER")
             For Each f As CBatchField In other.BatchFields
                 Dim n = BatchFields.Add()
                 For Each c In {"METAOBJECTID", "FIELDNUMBER", "OBJECTID", "OBJECTSEQUENCE", "DEFAULTVALUE", "HIDDEN"}
