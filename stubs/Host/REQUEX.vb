@@ -36,7 +36,7 @@ Namespace Eltelix.PIA.RE7.REQUEX
 
         ''' <summary>Writes the statement's SQL into sql.</summary>
         Public Sub BuildUserQuerySQL(statement As CSqlStmt, header As CQueryHeader, ByRef sql As String, Optional unused As Boolean = False, Optional unused2 As String = "")
-            sql = statement.BuildSql(header)
+            sql = statement.BuildSql()
         End Sub
     End Class
 
@@ -58,9 +58,9 @@ Namespace Eltelix.PIA.RE7.REQUEX
         End Sub
 
         ''' <summary>The SELECT of the select fields (the record ID when there are none) with the
-        ''' joins they and the filter fields need, the filters as WHERE and the sort fields as
-        ''' ORDER BY (the record ID when there are none).</summary>
-        Friend Function BuildSql(Optional header As CQueryHeader = Nothing) As String
+        ''' joins they and the filter fields need, the filters as WHERE, in record order. The
+        ''' upper-case WHERE appears once only: callers find the filter by it.</summary>
+        Friend Function BuildSql() As String
             Dim joins As New List(Of String)
             Dim aliases As New Dictionary(Of String, String)
             Dim expr = Function(fieldId As Integer) As String
@@ -81,14 +81,13 @@ Namespace Eltelix.PIA.RE7.REQUEX
                 where.Append(If(f.RightParen, ")", "")).Append(If(f.AddExtraParenR2, ")", ""))
                 If i < FilterFields.Count Then where.Append(If(f.Connector = ESQLCompare.ESQEqualTo, " OR ", " AND "))
             Next
-            Dim order = If(SortFields.Count = 0, "RECORDS.ID", String.Join(", ", SortFields.Items.Select(Function(id) expr(id))))
             Return "SELECT " & cols & " FROM DBO.RECORDS AS RECORDS" & String.Concat(joins.Select(Function(j) " " & j)) &
-                   " WHERE " & If(where.Length = 0, "1 = 1", where.ToString()) & " ORDER BY " & order
+                   " WHERE " & If(where.Length = 0, "1 = 1", where.ToString()) & " ORDER BY RECORDS.ID"
         End Function
 
         Private Shared Function SelectExpression(f As CSelectField, expr As Func(Of Integer, String)) As String
             If f.AttributeType = 0 Then Return expr(f.FieldID)
-            Return "(SELECT MIN(A.TEXT) FROM DBO.CONSTITUENTATTRIBUTES AS A WHERE A.PARENTID = RECORDS.ID AND A.ATTRIBUTETYPESID = " & CInt(f.AttributeType) & ")"
+            Return "(select MIN(A.TEXT) from DBO.CONSTITUENTATTRIBUTES AS A where A.PARENTID = RECORDS.ID and A.ATTRIBUTETYPESID = " & CInt(f.AttributeType) & ")"
         End Function
 
         ''' <summary>The join a query field needs; PHONES and STATES joins get a T_n alias that the
@@ -198,26 +197,14 @@ Namespace Eltelix.PIA.RE7.REQUEX
         End Function
     End Class
 
+    ''' <summary>Results come in record order; no sort fields are kept.</summary>
     Public Class _CSortFields
-        Friend ReadOnly Items As New List(Of Integer)
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return Items.Count
-            End Get
-        End Property
-
         Public Sub Clear()
-            Items.Clear()
         End Sub
     End Class
 
     Public Class CSortFields
         Inherits _CSortFields
-
-        Public Sub Add(fieldId As Integer)
-            Items.Add(fieldId)
-        End Sub
     End Class
 
     ''' <summary>Records picked by a WHERE over RECORDS, in name order.</summary>
