@@ -1,7 +1,8 @@
 ' Stand-in for the host's data objects: the common part of every record the host API hands out.
 ' Each object is one row of one host table (stubs/Host/HostSchema.sql); Fields(n) reads and
 ' writes the column named by the first name of n in the object's field enum (a "PREFIX_fld_"
-' part of that name is left out). Save writes the columns the table has.
+' part of that name is left out; True is kept as -1, as the host does). Save writes the columns
+' the table has.
 Imports Eltelix.PIA.RE7.BBInterfaces
 
 Namespace HostStandIn
@@ -105,6 +106,7 @@ Namespace HostStandIn
                 Return GetField(ColumnOf(field))
             End Get
             Set(value As Object)
+                If TypeOf value Is Boolean Then value = If(CBool(value), -1, 0)
                 SetField(ColumnOf(field), value)
                 _dirty = True
             End Set
@@ -140,7 +142,8 @@ Namespace HostStandIn
             Return v
         End Function
 
-        ''' <summary>The column a field number names in this object's field enum.</summary>
+        ''' <summary>The column a field number names in this object's field enum (a field the enum
+        ''' does not name is kept with the object only, as FIELD_n).</summary>
         Protected Function ColumnOf(field As Integer) As String
             Dim names As Dictionary(Of Integer, String) = Nothing
             SyncLock _columnNames
@@ -157,8 +160,7 @@ Namespace HostStandIn
                 End If
             End SyncLock
             Dim name As String = Nothing
-            If Not names.TryGetValue(field, name) Then Throw New ArgumentOutOfRangeException(NameOf(field), field, _fieldsEnum.Name & " has no field " & field)
-            Return name
+            Return If(names.TryGetValue(field, name), name, "FIELD_" & field)
         End Function
 
         ''' <summary>The columns of a host table.</summary>
