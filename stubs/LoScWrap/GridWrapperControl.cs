@@ -113,6 +113,12 @@ namespace LoScWrap
 
         public void AddRow(ref object[] Cols)
         {
+            // Values past the last column are kept in hidden columns, as the host's grid keeps them.
+            for (int i = grid.Columns.Count; i < (Cols?.Length ?? 0); i++)
+            {
+                AddColumn("", 0, sgColTypes.sgCHARACTER);
+                grid.Columns[i].Visible = false;
+            }
             DataGridViewRow row = new DataGridViewRow();
             foreach (DataGridViewColumn column in grid.Columns)
             {
