@@ -6,11 +6,13 @@ Imports System.Xml.Serialization
 
 Namespace Eltelix.WebServices.Adapter.RE.LO.Data
 
-    ''' <summary>The XML form of the transaction objects (XmlSerializer).</summary>
+    ''' <summary>The XML form of the transaction objects (XmlSerializer, namespace urn:eltelix.RE7.XDATA).</summary>
     Public NotInheritable Class XData
+        Public Const XmlNamespace As String = "urn:eltelix.RE7.XDATA"
+
         Public Shared Function ObjectToXML(value As Object, encoding As Encoding) As String
             If value Is Nothing Then Return ""
-            Dim ser As New XmlSerializer(value.GetType())
+            Dim ser As New XmlSerializer(value.GetType(), XmlNamespace)
             Using ms As New MemoryStream()
                 Using w As New StreamWriter(ms, encoding)
                     ser.Serialize(w, value)
@@ -22,7 +24,7 @@ Namespace Eltelix.WebServices.Adapter.RE.LO.Data
         Public Shared Function ObjectFromXML(t As Type, xml As String) As Object
             If String.IsNullOrEmpty(xml) Then Return Nothing
             Using r As New StringReader(xml)
-                Return New XmlSerializer(t).Deserialize(r)
+                Return New XmlSerializer(t, XmlNamespace).Deserialize(r)
             End Using
         End Function
     End Class
@@ -56,6 +58,11 @@ Namespace Eltelix.WebServices.Adapter.RE.LO.Data
         Public Overrides Function ToString() As String
             Return Value
         End Function
+    End Class
+
+    ''' <summary>What every transaction the online service leaves has.</summary>
+    Public Class Transaction
+        Public Origin As OriginInformation
     End Class
 
     Public Class OriginInformation
@@ -186,6 +193,7 @@ Namespace Eltelix.WebServices.Adapter.RE.LO.Data
     End Class
 
     Public Class ConstituentTransaction
+        Inherits Transaction
         Public RERecordID As Integer
         Public Linked As Boolean
         Public AutoMatched As Boolean
@@ -195,7 +203,6 @@ Namespace Eltelix.WebServices.Adapter.RE.LO.Data
         Public DifferentSpouse As Boolean
         Public DeletePrimaryBusiness As Boolean
         Public IgnorePrimaryConstituentObjects As Boolean
-        Public Origin As OriginInformation
         Public Data As ConstitData
         Public OriginalData As ConstitData
     End Class
@@ -333,11 +340,11 @@ Namespace Eltelix.WebServices.Adapter.RE.LO.Data
     End Class
 
     Public Class GiftTransaction
+        Inherits Transaction
         Public LuminateID As String
         Public RERecordID As Integer
         Public EEREEventID As Integer
         Public IsOnlineTransation As Integer
-        Public Origin As OriginInformation
         Public Donor As DonorInformation
         Public Solicitor As SolicitorInformation
         Public Gift As GiftInformation
@@ -348,10 +355,10 @@ Namespace Eltelix.WebServices.Adapter.RE.LO.Data
     End Class
 
     Public Class LOEventRegistrationTransaction
+        Inherits Transaction
         Public LuminateID As String
         Public LOEventName As String
         Public REEventID As Integer
-        Public Origin As OriginInformation
         Public RegistrationFee As GiftTransaction
         Public ExtraGift As GiftTransaction
     End Class

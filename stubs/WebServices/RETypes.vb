@@ -1,5 +1,6 @@
 ' Stand-in for the online service adapter's host-side DTOs (Eltelix.WebServices.DTO.RE, .RE.Events): the
-' attribute types and table entry mappings the merge sends, and the event prices of the batch code.
+' attribute types and table entry mappings the merge sends, and the event prices and registration fee
+' unit of the batch code.
 Namespace Eltelix.WebServices.DTO.RE
 
     ''' <summary>The host's AttributeTypes.TypeOfData.</summary>
@@ -34,6 +35,10 @@ Namespace Eltelix.WebServices.DTO.RE
 End Namespace
 
 Namespace Eltelix.WebServices.DTO.RE.Events
+
+    Public Class RegistrationFee
+        Public Unit As String
+    End Class
 
     Public Class EventPrice
         Public EntryID As Integer?
