@@ -3,6 +3,8 @@
 ' the options in the XML form of DataContractSerializer.
 Imports System.IO
 Imports System.Runtime.Serialization
+Imports Eltelix.PIA.RE7.BBInterfaces
+Imports Eltelix.PIA.RE7.RELibB
 
 Namespace Eltelix.WebServices.Adapter.RE.LO
 
@@ -12,19 +14,19 @@ Namespace Eltelix.WebServices.Adapter.RE.LO
         Public ManualReviewQueryID As Integer
     End Class
 
-    ''' <summary>A currency's country of the host's country table.</summary>
+    ''' <summary>A currency's country (the host's country object).</summary>
     Public Class CountryWrapper
         Public ID As Integer
         Public CountryDescription As String
         Public Symbol As String
         Public Rate As Double
 
-        Public Shared Function LoadFromByID(lookupId As Integer, sessionContext As Object) As CountryWrapper
-            Dim t = HostDatabase.Database.Current.Query("SELECT * FROM dbo.COUNTRY_CODES WHERE ID = @p0", lookupId)
-            If t.Rows.Count = 0 Then Return Nothing
-            Dim r = t.Rows(0)
-            Return New CountryWrapper With {.ID = lookupId, .CountryDescription = CStr(If(t.Columns.Contains("DESCRIPTION"), r("DESCRIPTION"), "")),
-                                            .Symbol = If(t.Columns.Contains("CURRENCYSYMBOL"), r("CURRENCYSYMBOL").ToString(), "")}
+        Public Shared Function LoadFromByID(lookupId As Integer, sessionContext As IBBSessionContext) As CountryWrapper
+            Dim country As New CCountry
+            country.Init(sessionContext)
+            country.Load(lookupId)
+            Return New CountryWrapper With {.ID = lookupId, .CountryDescription = CStr(country.Fields(ECOUNTRY_CODESFields.DESCRIPTION)),
+                                            .Symbol = CStr(country.Fields(ECOUNTRY_CODESFields.CURRENCYSYMBOL))}
         End Function
     End Class
 
