@@ -96,7 +96,8 @@ Namespace Eltelix.WebServices.Adapter.RE.LO
             Try
                 Using cmd As New SqlCommand("UPDATE dbo.LuminateTransaction SET RecordID = @LinkRecordID, LuminateID = @LinkLuminateID " &
                                             "WHERE RecordID = @RecordID AND LuminateID = @LuminateID AND ProcessedDate IS NULL AND IsDeleted = 0 " &
-                                            "AND TransactionType = 'DCEAFCC7-0290-488e-A194-953DE66D6AAB'", connection)
+                                            "AND TransactionType = @Type", connection)
+                    cmd.Parameters.AddWithValue("@Type", "DCEAFCC7-0290-488e-A194-953DE66D6AAB")
                     cmd.Parameters.AddWithValue("@LinkRecordID", linkRecordID)
                     cmd.Parameters.AddWithValue("@LinkLuminateID", linkLuminateID)
                     cmd.Parameters.AddWithValue("@RecordID", transactionRecordID)
