@@ -1,5 +1,5 @@
 ' Stand-in for the online service adapter's REDataBaseAccess: runs the plug-in's own T-SQL, as given, on the
-' host's database through SqlClient (HostDb.Database.Current.ConnectionString, the host database's
+' host's database through SqlClient (HostDatabase.Database.Current.ConnectionString, the host database's
 ' TDS listener on 127.0.0.1).
 Imports System.Data.SqlClient
 
@@ -37,7 +37,7 @@ Namespace Eltelix.WebServices.Adapter.RE
 
         ''' <summary>A new open connection that the caller owns.</summary>
         Public Function OpenSqlConnection() As SqlConnection
-            Dim conn As New SqlConnection(HostDb.Database.Current.ConnectionString)
+            Dim conn As New SqlConnection(HostDatabase.Database.Current.ConnectionString)
             conn.Open()
             Return conn
         End Function
