@@ -59,7 +59,7 @@ Class MainForm
             .Dock = DockStyle.Fill : .Columns.Caption = "Options" : .Columns.CaptionAlign = StringAlignment.Center
             .FullRowSelect = True : .ShowRootLines = False : .ShowLines = False : .MinItemHeight = 20
             Dim root As New BBTreeView.BBTreeNode
-            For Each page In {"Tree view", "Dual list", "Dialogs", "Export"}
+            For Each page In {"Tree view", "Dual list", "Dialogs", "Export", "Browser"}
                 Dim n = root.Nodes.Add(page)
                 If page = "Tree view" Then
                     For Each s In {"Checked item", "Unchecked item"}
@@ -89,7 +89,13 @@ Class MainForm
                                                      svr.Connect("127.0.0.1")
                                                      Call New SQLFolderBrowser With {.SQLServer = svr}.ShowDialog(Me)
                                                  End Sub)
+        AddButton(buttons, "Report viewer...", Sub() Call New Eltelix.CoreUI.CrystalViewer.frm_CrystalViewer With {.ReportFile = "Gifts.rpt"}.ShowDialog(Me))
         mPages("Dialogs") = buttons
+        Dim htm As String = Path.Combine(Path.GetTempPath(), "coreexample.htm")
+        File.WriteAllText(htm, "<html><head><title>Example page</title></head><body>This page is shown by the browser stand-in.</body></html>")
+        Dim browser As New BBBrowser With {.Dock = DockStyle.Fill}
+        browser.Navigate2(New Uri(htm).AbsoluteUri)
+        mPages("Browser") = browser
         Dim export As New Eltelix.CoreUI.Export.ctlExport With {.Dock = DockStyle.Top, .PathName = Path.GetTempPath(), .FileName = "gifts", .Separator = ",", .CreateHeader = True}
         export.LoadExportFormats()
         Dim pnl As New Panel With {.Dock = DockStyle.Fill}
