@@ -47,8 +47,8 @@ Namespace Eltelix.WebServices.Adapter.RE
             Return New SqlCommand(sql, _connection)
         End Function
 
-        Public Function ExecuteScalar(sql As String) As Object
-            Return Run(sql, False, 30, Function(cmd) cmd.ExecuteScalar())
+        Public Function ExecuteScalar(sql As String, Optional useOpenConnection As Boolean = False) As Object
+            Return Run(sql, useOpenConnection, 30, Function(cmd) cmd.ExecuteScalar())
         End Function
 
         ''' <summary>useOpenConnection: run on the connection OpenConnection opened, else on a connection of its own.</summary>
