@@ -67,6 +67,7 @@ Namespace Eltelix.PIA.RE7.BBInterfaces
     Public Interface IBBAttributesAPI
         Inherits IBBAttributes
         Function Add() As IBBAttribute
+        Sub Remove(attribute As IBBAttribute)
     End Interface
 
     Public Interface IBBSearchScreen
@@ -265,6 +266,7 @@ Namespace Eltelix.PIA.RE7.BBInterfaces
     Public Enum bbDataObjConstants
         eRecord = 1
         dataObjBatchHeader = 2
+        eBank = 3
     End Enum
 
     Public Enum bbKeyIndicator

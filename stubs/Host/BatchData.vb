@@ -1,7 +1,8 @@
 ' Stand-in for the host program's COM API, namespace Eltelix.PIA.RE7.BatchData: gift batches.
 ' A batch is a header (BATCHHEADER), its columns (BATCHFIELD: meta object, field number,
 ' object ID, in SEQUENCE order) and its cells (BATCHDATA: ROWNUM, COL = the column's SEQUENCE,
-' OBJECTID, DATA). Rows are edited as temp records and written when the header is saved.
+' OBJECTID, DATA). Rows are edited as temp records and written when the header is saved; a row's
+' gift splits and tributes are GIFTSPLIT/GIFTTRIBUTE rows with its BATCHHEADERID and ROWNUM.
 Imports Eltelix.PIA.RE7.BBInterfaces
 Imports HostStandIn
 
@@ -131,12 +132,20 @@ Namespace Eltelix.PIA.RE7.BatchData
                 End If
                 row.Cells(CInt(r(1))) = If(IsDBNull(r(2)), Nothing, CStr(r(2)))
             Next
+            For Each r As DataRow In Host.Db.Query("SELECT * FROM GIFTSPLIT WHERE BATCHHEADERID = @p0", _header.RowID).Rows
+                Records.Items(CInt(r("ROWNUM")) - 1).GiftSplits.Add().LoadRow(r)
+            Next
+            For Each r As DataRow In Host.Db.Query("SELECT * FROM GIFTTRIBUTE WHERE BATCHHEADERID = @p0", _header.RowID).Rows
+                Records.Items(CInt(r("ROWNUM")) - 1).Tributes.Add().LoadRow(r)
+            Next
             Records.Items.Add(New CTempRecord)
         End Sub
 
-        ''' <summary>Writes every row with data as the batch's cells.</summary>
+        ''' <summary>Writes every row with data as the batch's cells, with its splits and tributes.</summary>
         Friend Sub SaveRows(batchId As Integer, fields As CBatchFields)
-            Host.Db.Execute("DELETE FROM BATCHDATA WHERE BATCHHEADERID = @p0", batchId)
+            For Each t In {"BATCHDATA", "GIFTSPLIT", "GIFTTRIBUTE"}
+                Host.Db.Execute("DELETE FROM " & t & " WHERE BATCHHEADERID = @p0", batchId)
+            Next
             Dim rowNum = 0, id = CInt(Host.Db.Scalar("SELECT COALESCE(MAX(BATCHDATAID), 0) FROM BATCHDATA"))
             For Each rec In Records.Items.Where(Function(x) x.Cells.Count > 0)
                 rowNum += 1
@@ -145,6 +154,11 @@ Namespace Eltelix.PIA.RE7.BatchData
                     id += 1
                     Host.Db.Execute("INSERT INTO BATCHDATA (BATCHDATAID, BATCHHEADERID, ROWNUM, COL, OBJECTID, DATA) VALUES (@p0, @p1, @p2, @p3, @p4, @p5)",
                                     id, batchId, rowNum, cell.Key, If(objectId, 0), cell.Value)
+                Next
+                For Each child As DataObject In rec.GiftSplits.Cast(Of DataObject).Concat(rec.Tributes.Cast(Of DataObject))
+                    child.ValuesOf("BATCHHEADERID") = batchId
+                    child.ValuesOf("ROWNUM") = rowNum
+                    child.Save()
                 Next
             Next
         End Sub
@@ -184,6 +198,8 @@ Namespace Eltelix.PIA.RE7.BatchData
     ''' header's BatchFields).</summary>
     Public Class CTempRecord
         Friend ReadOnly Cells As New SortedDictionary(Of Integer, String)
+        Public ReadOnly Property GiftSplits As New GiftData.CGiftSplits
+        Public ReadOnly Property Tributes As New GiftData.CGiftTributes
 
         Default Public Property Fields(column As Integer) As Object
             Get

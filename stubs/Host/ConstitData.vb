@@ -404,6 +404,13 @@ Namespace Eltelix.PIA.RE7.ConstitData
             Return 0
         End Function
 
+        ''' <summary>Deletes the relationship; with deleteNonConstituent also the related record when it
+        ''' is no constituent (such a record exists only for this relationship).</summary>
+        Public Overloads Sub Delete(deleteNonConstituent As Boolean)
+            If deleteNonConstituent AndAlso CInt(If(GetValue("RELATION_ID"), 0)) > 0 AndAlso CInt(Related.ValuesOf("IS_CONSTITUENT")) = 0 Then Related.Delete()
+            Delete()
+        End Sub
+
         ''' <summary>Relationships to constituents are kept as they are: the flag is the host's own check.</summary>
         Public Property OverrideMembershipCheck As Boolean
     End Class

@@ -373,7 +373,7 @@ Namespace HostStandIn
             End Get
         End Property
 
-        Public Overloads Sub Remove(attribute As IBBAttribute)
+        Public Overloads Sub Remove(attribute As IBBAttribute) Implements IBBAttributesAPI.Remove
             Remove(Items.IndexOf(CType(attribute, T)) + 1)
         End Sub
 

@@ -1,5 +1,5 @@
 ' Stand-in for the host program's COM API, namespace Eltelix.PIA.RE7.GiftData: committed gifts
-' (GIFT) with their splits and soft credits (see HostStandIn.vb).
+' (GIFT) with their splits, tributes and soft credits (see HostStandIn.vb).
 Imports HostStandIn
 
 Namespace Eltelix.PIA.RE7.GiftData
@@ -53,6 +53,30 @@ Namespace Eltelix.PIA.RE7.GiftData
         End Sub
     End Class
 
+    Public Class CGiftSplits
+        Inherits DataObjectList(Of CGiftSplit)
+
+        Public Sub New()
+            MyBase.New("GIFTID")
+        End Sub
+    End Class
+
+    Public Class CGiftTribute
+        Inherits DataObject
+
+        Public Sub New()
+            MyBase.New("GIFTTRIBUTE", GetType(EGiftTributeFields))
+        End Sub
+    End Class
+
+    Public Class CGiftTributes
+        Inherits DataObjectList(Of CGiftTribute)
+
+        Public Sub New()
+            MyBase.New("GIFTID")
+        End Sub
+    End Class
+
     Public Enum EGiftFields
         ID = 1
         CONSTIT_ID = 2
@@ -82,5 +106,12 @@ Namespace Eltelix.PIA.RE7.GiftData
         CAMPAIGN = 5
         Campaign_Lookup_ID = 5
         AMOUNT = 6
+    End Enum
+
+    Public Enum EGiftTributeFields
+        ID = 1
+        GIFTID = 2
+        Tribute_ID = 3
+        Tribute_Type = 4
     End Enum
 End Namespace

@@ -344,6 +344,13 @@ Namespace Eltelix.PIA.RE7.RELibB
             Return Nothing
         End Function
 
+        ''' <summary>The event's name (SPECIAL_EVENT) into eventName; returns it, with its ID after it
+        ''' when includeId ("" when there is no such event).</summary>
+        Public Function GetEventNameAndID(eventId As Integer, ByRef eventName As String, Optional includeId As Boolean = False) As String
+            eventName = Convert.ToString(Host.Db.Scalar("SELECT NAME FROM SPECIAL_EVENT WHERE ID = @p0", eventId))
+            Return If(includeId AndAlso eventName <> "", eventName & " (" & eventId & ")", eventName)
+        End Function
+
         Public Function GetBatchNumber(batchId As Integer) As String
             Return CStr(If(Host.Db.Scalar("SELECT BATCH_NUMBER FROM BATCHHEADER WHERE BATCHID = @p0", batchId), ""))
         End Function

@@ -1,6 +1,6 @@
 ' Stand-in for the host program's COM API, namespace Eltelix.PIA.RE7.RELibUI: the host's screens
 ' the plug-in opens - the search screen (find a record, batch, event or query in the data and
-' hand back its ID and object) and the record/batch screens (here a plain view of the rows).
+' hand back its ID and object) and the record/batch screens (here a plain view of the rows; the bank screen edits the bank).
 Imports System.Windows.Forms
 Imports Eltelix.PIA.RE7.BBInterfaces
 Imports HostStandIn
@@ -27,7 +27,27 @@ Namespace Eltelix.PIA.RE7.RELibUI
         End Function
 
         Public Function ShowUIForDataObjectO(dataObjectType As bbDataObjConstants, dataObject As IBBDataObject, Optional modal As Boolean = True, Optional parentHwnd As Integer = 0, Optional moveServer As IBBMoveServer = Nothing, Optional moveClient As IBBMoveClient = Nothing) As Boolean Implements IBBMiscUI.ShowUIForDataObjectO
-            Return ShowUIForDataObject(dataObjectType, CType(dataObject, HostStandIn.DataObject).RowID)
+            Dim o = CType(dataObject, HostStandIn.DataObject)
+            If dataObjectType <> bbDataObjConstants.eBank Then Return ShowUIForDataObject(dataObjectType, o.RowID)
+            ' The bank screen: its columns to edit; OK saves the bank.
+            Dim cols = HostStandIn.DataObject.Columns(o.TableName).Where(Function(c) Not c.Equals(o.KeyColumn, StringComparison.OrdinalIgnoreCase)).ToList()
+            Dim boxes = cols.Select(Function(c) New TextBox With {.Text = CStr(o.ValuesOf(c)), .Width = 250}).ToList()
+            Using f As New Form With {.Text = o.TableName, .StartPosition = FormStartPosition.CenterParent, .AutoSize = True},
+                  panel As New TableLayoutPanel With {.Dock = DockStyle.Fill, .ColumnCount = 2, .AutoSize = True}
+                For i = 0 To cols.Count - 1
+                    panel.Controls.Add(New Label With {.Text = cols(i), .AutoSize = True})
+                    panel.Controls.Add(boxes(i))
+                Next
+                f.AcceptButton = New Button With {.Text = "OK", .DialogResult = DialogResult.OK}
+                panel.Controls.Add(CType(f.AcceptButton, Button))
+                f.Controls.Add(panel)
+                If f.ShowDialog() <> DialogResult.OK Then Return False
+                For i = 0 To cols.Count - 1
+                    o.ValuesOf(cols(i)) = If(boxes(i).Text = "", Nothing, boxes(i).Text)
+                Next
+            End Using
+            o.Save()
+            Return True
         End Function
     End Class
 

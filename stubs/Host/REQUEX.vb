@@ -86,6 +86,8 @@ Namespace Eltelix.PIA.RE7.REQUEX
         End Function
 
         Private Shared Function SelectExpression(f As CSelectField, expr As Func(Of Integer, String)) As String
+            If f.PhoneType <> 0 Then Return "(select MIN(P.NUMBER1) from DBO.CONSTIT_ADDRESS_PHONES AS P inner join DBO.CONSTIT_ADDRESS AS CA on CA.ID = P.CONSTIT_ADDRESS_ID" &
+                " inner join DBO.TABLEENTRIES AS T on T.LONGDESCRIPTION = P.PHONE_TYPE where CA.CONSTIT_ID = RECORDS.ID and CA.PREFERRED <> 0 and T.TABLEENTRIESID = " & f.PhoneType & ")"
             If f.AttributeType = 0 Then Return expr(f.FieldID)
             Return "(select MIN(A.TEXT) from DBO.CONSTITUENTATTRIBUTES AS A where A.PARENTID = RECORDS.ID and A.ATTRIBUTETYPESID = " & CInt(f.AttributeType) & ")"
         End Function
@@ -171,6 +173,8 @@ Namespace Eltelix.PIA.RE7.REQUEX
         Public Property FieldID As Integer
         ''' <summary>For an attribute column: the attribute type whose value it shows.</summary>
         Public Property AttributeType As Integer
+        ''' <summary>For a phone column: the phone type (TABLEENTRIESID) whose number it shows.</summary>
+        Public Property PhoneType As Integer
     End Class
 
     Public Class _CSelectFields
