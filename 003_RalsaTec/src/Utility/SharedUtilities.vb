@@ -73,8 +73,8 @@ Public Class SharedUtilities
     End Function
     Private Shared Function GetBinFolderPath() As String
         ' CodeBase is a URI, so LocalPath turns it back into a file system path.
-        Dim uri As New Uri(Path.GetDirectoryName(Assembly.GetExecutingAssembly.CodeBase))
-        Dim sResult As String = uri.LocalPath
+        Dim uri As New Uri(Assembly.GetExecutingAssembly.CodeBase)
+        Dim sResult As String = Path.GetDirectoryName(uri.LocalPath)
         Return sResult
     End Function
     ''' <summary>
@@ -118,9 +118,9 @@ Public Class SharedUtilities
             If result Is Nothing Then
                 Dim dirPath As String
                 If (isBBAppFx) Then
-                    dirPath = GetBinFolderPath() + "\"
+                    dirPath = GetBinFolderPath() + Path.DirectorySeparatorChar
                 Else
-                    dirPath = GetCustomFolderPath() + "\"
+                    dirPath = GetCustomFolderPath() + Path.DirectorySeparatorChar
                 End If
 
                 Dim dir As New DirectoryInfo(dirPath)
@@ -194,7 +194,7 @@ Public Class SharedUtilities
             Dim bFoundType As Boolean
             Dim fileCustomAssembly As Assembly = Nothing     'Iterate through custom assemblies
 
-            Dim dirPath As String = GetCustomFolderPath() + "\"
+            Dim dirPath As String = GetCustomFolderPath() + Path.DirectorySeparatorChar
             Dim dir As New DirectoryInfo(dirPath)
 
             For Each file As FileInfo In dir.GetFiles(ALL_DLLS)

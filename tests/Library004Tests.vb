@@ -1,0 +1,57 @@
+Imports System.IO
+Imports System.Data
+Imports Eltelix.Core.BBCommands
+Imports Eltelix.Core.Exceptions
+Imports Eltelix.Core.Export
+Imports Eltelix.Core.UtilityCode
+Imports Xunit
+
+Public Class Library004Tests
+    Private Shared Function CsvWriter() As ExportImplementor_CharacterDelimited
+        Return CType(New ExportWriter(ExportFormats.CharacterDelimited).FormatImplementor, ExportImplementor_CharacterDelimited)
+    End Function
+
+    <Fact>
+    Public Sub ExportsADataTableAsCsv()
+        Dim table As New DataTable("Gift")
+        table.Columns.Add("Donor", GetType(String))
+        table.Columns.Add("Amount", GetType(Decimal))
+        table.Rows.Add("Ann Lee", 25D)
+        table.Rows.Add("Bo Chan", DBNull.Value)
+        Dim file = Path.GetTempFileName()
+        Dim csv = CsvWriter()
+        csv.CreateHeader = True
+        csv.ExportData(table, file)
+        Assert.Equal({"""Donor"",""Amount""", """Ann Lee"",""25""", """Bo Chan"","""""}, IO.File.ReadAllLines(file))
+        Assert.Equal(2, csv.NumberOfRecordsExported)
+        IO.File.Delete(file)
+    End Sub
+
+    <Fact>
+    Public Sub CsvExportRefusesAnExistingFileAndABadSeparator()
+        Dim file = Path.GetTempFileName()
+        Assert.Throws(Of EltelixException)(Sub() CsvWriter().ExportData(New DataTable(), file, False))
+        Assert.Equal("Invalid separator character", Assert.ThrowsAny(Of Exception)(Sub() CsvWriter().Separator = "#").Message)
+        IO.File.Delete(file)
+    End Sub
+
+    <Fact>
+    Public Sub CryptoRoundTripsAndRefusesAnEmptyKey()
+        Dim crypto As New Crypto(Crypto.Providers.TripleDES)
+        Dim encrypted = crypto.Encrypt("account 12345", "site key")
+        Assert.NotEqual("account 12345", encrypted)
+        Assert.Equal("account 12345", New Crypto(Crypto.Providers.TripleDES).Decrypt(encrypted, "site key"))
+        Assert.Equal("Invalid key specified", Assert.ThrowsAny(Of Exception)(Function() crypto.Encrypt("x", "")).Message)
+    End Sub
+
+    <Fact>
+    Public Sub CommandSavesAndLoadsAsSoap()
+        Dim soap = New BBCommand("SAVE", "Save", True, True, True, "File", Nothing).Serialize()
+        Assert.Contains("SOAP-ENV:Envelope", soap)
+        Dim loaded = BBCommand.Deserialize(soap)
+        Assert.Equal("SAVE", loaded.ID)
+        Assert.Equal("Save", loaded.Text)
+        Assert.True(loaded.Checked)
+        Assert.Throws(Of EltelixException)(Function() BBCommand.Deserialize("not a saved command"))
+    End Sub
+End Class
