@@ -16,13 +16,6 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
 
 #Region "Properties"
 
-    Public Property DataProvider As ConstituentDataProvider
-
-    ''' <summary>
-    ''' Get the RE constituent associated with this control
-    ''' </summary>
-    Public Property Constituent As CRecord
-
 #End Region
 
 #Region "Form Level Variables"
@@ -255,7 +248,7 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
 
     End Sub 'DoUpdateSpouseRecord
 
-    Private ReadOnly Property SharedPhoneStatus(ByVal x As BBInterfaces.EST_PhoneShareStatus) As String
+    Default Friend ReadOnly Property SharedPhoneStatus(ByVal x As BBInterfaces.EST_PhoneShareStatus) As String
         Get
             ' Turns a phone share status into its display text from the static code table.
             Return Me.Plugin.CodeTableServer.StaticTableTranslation(BBInterfaces.EStaticTableNumbers.ESTPhoneShareStatus, CInt(x))
