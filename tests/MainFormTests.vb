@@ -1,5 +1,3 @@
-Imports System.Reflection
-Imports Eltelix.WebServices.Adapter.RE.LO.Data
 Imports LuminateOnlineREPluginUI
 Imports Xunit
 
@@ -9,13 +7,7 @@ Imports Xunit
 ''' grids as a user would. The dialogs it opens are answered as a user would answer them.
 ''' </summary>
 Public Class MainFormTests
-    Private Const CONSTITUENTS As String = "DCEAFCC7-0290-488e-A194-953DE66D6AAB"
-    Private Const GIFTS As String = "9DC7AD6E-BDAD-4704-A719-4610D665B33A"
-
-    Private _plugin As Plugin
-    Private _form As Form
-    ''' <summary>What to do with the next dialog that opens over the form.</summary>
-    Private ReadOnly _answers As New Queue(Of Action(Of Form))
+    Inherits PluginUi
 
     <Fact>
     Public Sub ListsTheTransactionsOnTheirTabsAndSelectsAllAndRefreshes()
@@ -144,115 +136,4 @@ Public Class MainFormTests
             End Sub)
     End Sub
 
-#Region "Helpers"
-    ''' <summary>A fresh host database with the plug-in's tables, a supervisor and the given numbers of
-    ''' constituent updates (online IDs 1001...) and gifts (2001...).</summary>
-    Private Function OpenDatabase(constituentCount As Integer, giftCount As Integer) As HostDatabase.Database
-        Dim path = IO.Path.Combine(IO.Path.GetTempPath(), "mainform-" & Guid.NewGuid().ToString("N") & ".db")
-        HostStandIn.Host.Open(path, "INSERT INTO USERS (ID, NAME, SUPERVISOR) VALUES (1, 'Supervisor', 1)")
-        Dim sc = New HostStandIn.ShellHost("Supervisor").SessionContext
-        _plugin = New Plugin(sc)
-        Call New Revisions(_plugin).RunLatestRevisions()
-        For i = 1 To constituentCount
-            AddTransaction(CONSTITUENTS, Constituent("Ann" & i, "Lee"), CStr(1000 + i))
-        Next
-        For i = 1 To giftCount
-            Dim gift As New GiftTransaction With {.Origin = New OriginInformation With {.TransactionDate = Now}, .Gift = New GiftInformation With {.Amount = 10 * i},
-                                                  .Donor = New DonorInformation With {.FirstName = "Bo" & i, .LastName = "Kim", .Address = New AddressInformation With {.StreetAddress = "1 Main St", .City = "Town"}}}
-            AddTransaction(GIFTS, gift, CStr(2000 + i))
-        Next
-        _plugin.Init(sc)
-        Return HostDatabase.Database.Current
-    End Function
-
-    Private Shared Function Constituent(first As String, last As String) As ConstituentTransaction
-        Return New ConstituentTransaction With {.Origin = New OriginInformation With {.TransactionDate = Now},
-            .Data = New ConstitData With {.Biographical = New BioData With {.First_Name = New FieldData With {.Value = first}, .Last_Name = New FieldData With {.Value = last}}}}
-    End Function
-
-    ''' <summary>A pending transaction as the online service leaves it: its data encrypted with the database's key.</summary>
-    Private Sub AddTransaction(type As String, data As Object, luminateID As String)
-        Dim key = New CyneVik.RELOEncryption().GetEncryptionKey(_plugin.SessionContext)
-        Dim xml = Eltelix.WebServices.Adapter.RE.LO.Common.EncryptString(XData.ObjectToXML(data, Text.Encoding.Unicode), key)
-        HostDatabase.Database.Current.Execute("INSERT INTO LuminateTransaction (TransactionType, Data, DownloadDate, LuminateID, IsEncrypted) VALUES (@p0, @p1, @p2, @p3, 1)", type, xml, Now, luminateID)
-    End Sub
-
-    ''' <summary>Opens the list of the type as the dashboard does and runs the user's steps once it is
-    ''' on screen; then closes it. Dialogs opened meanwhile get the queued answers (a message box with
-    ''' no queued answer gets OK).</summary>
-    Private Sub Run(typeGuid As String, steps As Action, Optional closeAtEnd As Boolean = True)
-        Dim type As BuiltinTransactionType = If(typeGuid = GIFTS, CType(New GiftsAndRegistrationsTransactionType(_plugin), BuiltinTransactionType), New ConstituentTransactionType(_plugin))
-        Dim failure As Exception = Nothing
-        Using stepTimer As New Timer With {.Interval = 300}, dialogTimer As New Timer With {.Interval = 200}
-            AddHandler stepTimer.Tick,
-                Sub()
-                    _form = Application.OpenForms.OfType(Of frm_Transaction_Main)().SingleOrDefault()
-                    If _form Is Nothing OrElse Not Find(Of Object)("mbFormLoaded") Then Return
-                    stepTimer.Stop()
-                    Try
-                        steps()
-                    Catch ex As Exception
-                        failure = ex
-                    End Try
-                    If _form.Visible AndAlso (closeAtEnd OrElse failure IsNot Nothing) Then _form.Close()
-                End Sub
-            AddHandler dialogTimer.Tick,
-                Sub()
-                    Dim dialog = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.Visible AndAlso f IsNot _form AndAlso TypeOf f IsNot frm_Transaction_Main)
-                    If dialog Is Nothing Then Return
-                    If _answers.Count > 0 Then
-                        _answers.Dequeue()(dialog)
-                    Else
-                        ClickButton(dialog, "OK")
-                    End If
-                End Sub
-            stepTimer.Start()
-            dialogTimer.Start()
-            type.ProcessTransactions()
-        End Using
-        If failure IsNot Nothing Then Throw New Exception("A step failed", failure)
-    End Sub
-
-    Private Function Find(Of T As Class)(name As String) As T
-        Dim field = GetType(frm_Transaction_Main).GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
-        If field IsNot Nothing Then Return CType(field.GetValue(_form), T)
-        Return CType(GetType(frm_Transaction_Main).GetProperty(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(_form), T)
-    End Function
-
-    Private Function Grid(name As String) As AxEltelix.PIA.RE7.LO_SCWrap.AxGridWrapper
-        Return Find(Of AxEltelix.PIA.RE7.LO_SCWrap.AxGridWrapper)(name)
-    End Function
-
-    Private Shared Sub Click(control As Control)
-        GetType(Control).GetMethod("OnClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(control, {EventArgs.Empty})
-    End Sub
-
-    ''' <summary>Clicks the button of the dialog with that name or text (a message box's buttons have no name).</summary>
-    Private Shared Sub ClickButton(dialog As Form, nameOrText As String)
-        Dim button = GetAll(dialog).OfType(Of Button)().First(Function(b) b.Name = nameOrText OrElse b.Text.Replace("&", "") = nameOrText)
-        button.PerformClick()
-    End Sub
-
-    Private Shared Function GetAll(control As Control) As IEnumerable(Of Control)
-        Return control.Controls.Cast(Of Control)().SelectMany(Function(c) {c}.Concat(GetAll(c)))
-    End Function
-
-    Private Shared Sub CheckRow(grid As AxEltelix.PIA.RE7.LO_SCWrap.AxGridWrapper, row As Integer)
-        ClickCell(grid, 1, row, 1)
-    End Sub
-
-    Private Shared Sub DoubleClickRow(grid As AxEltelix.PIA.RE7.LO_SCWrap.AxGridWrapper, row As Integer)
-        ClickCell(grid, 2, row, 2)
-    End Sub
-
-    ''' <summary>A mouse click on the cell of the grid stand-in's view, as GridTests does.</summary>
-    Private Shared Sub ClickCell(grid As AxEltelix.PIA.RE7.LO_SCWrap.AxGridWrapper, col As Integer, row As Integer, clicks As Integer)
-        Dim view = CType(CType(grid.GetOcx(), Control).Controls(0), DataGridView)
-        Dim cell = view.GetCellDisplayRectangle(col - 1, row - 1, False)
-        Dim e As New MouseEventArgs(MouseButtons.Left, clicks, cell.X + cell.Width \ 2, cell.Y + cell.Height \ 2, 0)
-        For Each name In If(clicks = 2, {"OnMouseDown", "OnMouseUp", "OnMouseDoubleClick"}, {"OnMouseDown", "OnMouseUp", "OnMouseClick"})
-            GetType(DataGridView).GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(view, {e})
-        Next
-    End Sub
-#End Region
 End Class
