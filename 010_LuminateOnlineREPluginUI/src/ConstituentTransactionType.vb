@@ -259,7 +259,6 @@ Public Class ConstituentTransactionType
         Return pFieldMeta
     End Function
 
-    Private miCount As Integer
     Private linkedCount, matchedCount, unmatchedCount As Integer
 
     Public Overrides Function GetTransactionCount() As Integer

@@ -32,7 +32,7 @@ Namespace Eltelix.WebServices.Adapter.RE.LO
                         "DownloadDate datetime, ProcessedDate datetime, ProcessedUserID int, IsDeleted bit NOT NULL DEFAULT 0, IsDirty bit NOT NULL DEFAULT 0, " &
                         "DirtyUserID int, CheckedOutDate datetime, CheckedOutUserID int, RecordID int NOT NULL DEFAULT 0, ProfileInfoProcessed bit NOT NULL DEFAULT 0, " &
                         "BatchHeaderID int, LuminateID nvarchar(50), LuminateGiftID nvarchar(50), LuminateLinkedRecurringGiftID nvarchar(50), " &
-                        "LuminateRegistrationID nvarchar(50), UniversalVersion int NOT NULL DEFAULT 0, LocalVersion int NOT NULL DEFAULT 0, " &
+                        "LuminateRegistrationID nvarchar(50), UniversalVersion int NOT NULL DEFAULT 0, LocalVersion int NOT NULL DEFAULT 0, MatchID int NOT NULL DEFAULT 0, " &
                         "OriginalLuminateID nvarchar(50), OriginalRecordID int NOT NULL DEFAULT 0, OriginalUniversalVersion int NOT NULL DEFAULT 0, " &
                         "OriginalLocalVersion int NOT NULL DEFAULT 0, Online bit NOT NULL DEFAULT 0, IsEncrypted bit NOT NULL DEFAULT 0")
                 Case 5
