@@ -51,6 +51,10 @@ Namespace Eltelix.PIA.RE7.ConstitData
             If _attributes IsNot Nothing Then _attributes.SaveFor(RowID)
         End Sub
 
+        Protected Overrides Function ChildrenChanged() As Boolean
+            Return AnyChanged(_addresses, _relations, _codes, _tributes, _attributes)
+        End Function
+
         Public Overrides Sub Delete()
             Host.Db.Execute("DELETE FROM CONSTIT_ADDRESS_PHONES WHERE CONSTIT_ADDRESS_ID IN (SELECT ID FROM CONSTIT_ADDRESS WHERE CONSTIT_ID = @p0)", RowID)
             For Each t In {"CONSTIT_ADDRESS", "CONSTIT_RELATIONSHIPS", "CONSTITUENT_CODES", "TRIBUTE", "CONSTITUENTATTRIBUTES"}
@@ -630,6 +634,10 @@ Namespace Eltelix.PIA.RE7.ConstitData
             MyBase.Save()
             If _acknowledgees IsNot Nothing Then _acknowledgees.SaveFor(RowID)
         End Sub
+
+        Protected Overrides Function ChildrenChanged() As Boolean
+            Return AnyChanged(_acknowledgees)
+        End Function
 
         Protected Overrides Function CodeTableOf(column As String) As Integer
             Return If(column.Equals("TRIBUTE_TYPE", StringComparison.OrdinalIgnoreCase), ECodeTableNumbers.ETRIBUTE_TYPE, 0)

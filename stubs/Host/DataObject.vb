@@ -43,12 +43,21 @@ Namespace HostStandIn
 
         Public Property Dirty As Boolean Implements IBBDataObject.Dirty
             Get
-                Return _dirty
+                Return _dirty OrElse ChildrenChanged()
             End Get
             Set(value As Boolean)
                 _dirty = value
             End Set
         End Property
+
+        ''' <summary>Whether a child row was added or changed (the host counts that as a change of its parent).</summary>
+        Protected Overridable Function ChildrenChanged() As Boolean
+            Return False
+        End Function
+
+        Protected Shared Function AnyChanged(ParamArray lists() As IEnumerable) As Boolean
+            Return lists.Any(Function(l) l IsNot Nothing AndAlso l.Cast(Of DataObject)().Any(Function(o) o.Dirty OrElse o.RowID <= 0))
+        End Function
 
         ''' <summary>The row's ID (0 while the object is not saved).</summary>
         Public ReadOnly Property RowID As Integer
