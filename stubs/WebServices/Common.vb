@@ -31,7 +31,7 @@ Namespace Eltelix.WebServices.Adapter.Common
                 Year = d.Year : Month = d.Month : Day = d.Day
                 Return
             End If
-            Dim s = CStr(value).Trim()
+            Dim s = Convert.ToString(value).Trim()
             If s.Length = 8 AndAlso IsNumeric(s) Then
                 Year = CInt(s.Substring(0, 4)) : Month = CInt(s.Substring(4, 2)) : Day = CInt(s.Substring(6, 2))
             Else
