@@ -42,9 +42,10 @@ Namespace Eltelix.PIA.RE7.SuperData7_2
             End Get
         End Property
 
-        ''' <summary>The value of a column of the current row (Nothing for NULL).</summary>
+        ''' <summary>The value of a column of the current row (Nothing for NULL, or past the last row).</summary>
         Public ReadOnly Property FastFields(column As Integer) As Object
             Get
+                If Eof Then Return Nothing
                 Dim v = _rows.Rows(_row)(column)
                 Return If(IsDBNull(v), Nothing, v)
             End Get
