@@ -248,15 +248,15 @@ Partial Friend NotInheritable Class MergeConstituentHelper
             mergeConstituentFields.Add(New OpenAPI.Proxy.V1_0.DTO.MergeConstituentsField With {.UniversalAttrId = "Salutation", .Value = Utility.ConvertDatabaseValue(Of String)(dataSet.FastFields(7))})
 
             Dim casOut As String = Nothing
-            ' The casual salutation is sent only when field 8 is positive or flag 55 is set;
+            ' The casual salutation is sent only when field 8 is positive or flag 54 is set;
             ' otherwise the field goes out with a Nothing value.
-            If Utility.ConvertDatabaseValue(Of Integer)(dataSet.FastFields(8)) > 0 OrElse Utility.ConvertDatabaseValue(Of BBBoolean)(dataSet.FastFields(55)).Value Then
+            If Utility.ConvertDatabaseValue(Of Integer)(dataSet.FastFields(8)) > 0 OrElse Utility.ConvertDatabaseValue(Of BBBoolean)(dataSet.FastFields(54)).Value Then
                 casOut = Utility.ConvertDatabaseValue(Of String)(dataSet.FastFields(9))
             End If
             mergeConstituentFields.Add(New OpenAPI.Proxy.V1_0.DTO.MergeConstituentsField With {.UniversalAttrId = "SalutationCasual", .Value = casOut})
 
             Dim formalSalOut As String = Nothing
-            If Utility.ConvertDatabaseValue(Of Integer)(dataSet.FastFields(10)) > 0 OrElse Utility.ConvertDatabaseValue(Of BBBoolean)(dataSet.FastFields(56)).Value Then
+            If Utility.ConvertDatabaseValue(Of Integer)(dataSet.FastFields(10)) > 0 OrElse Utility.ConvertDatabaseValue(Of BBBoolean)(dataSet.FastFields(55)).Value Then
                 formalSalOut = Utility.ConvertDatabaseValue(Of String)(dataSet.FastFields(11))
             End If
             mergeConstituentFields.Add(New OpenAPI.Proxy.V1_0.DTO.MergeConstituentsField With {.UniversalAttrId = "SalutationFormal", .Value = formalSalOut})
