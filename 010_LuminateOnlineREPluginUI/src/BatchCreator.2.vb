@@ -1,8 +1,11 @@
 Imports Eltelix.PIA.RE7.BatchData
+Imports Eltelix.PIA.RE7.EventData
 Imports Eltelix.PIA.RE7.GiftData
 Imports Eltelix.WebServices.Adapter.RE.LO.Data
 
 Partial Friend NotInheritable Class BatchCreator
+
+    Private WithEvents moParticipant As CParticipant
 
     ''' <summary>
     ''' Writes one temp record per gift: a registration's fee and its extra gift are separate
@@ -14,6 +17,7 @@ Partial Friend NotInheritable Class BatchCreator
     Private Sub PutGiftsInBatch()
         For Each oTran As GiftAndRegistrationTransactionData In SeparateFeesRegGift(moTrans)
             System.Windows.Forms.Application.DoEvents()
+            If Not oTran.Donation.onlyReg Then AddEventParticipant(oTran)
 
             If oTran.Gift Is Nothing OrElse oTran.Gift.Amount <= 0 Then
                 If oTran.Registration IsNot Nothing OrElse oTran.CalendarRegistration IsNot Nothing Then mbFreeRegistrations = True
@@ -58,6 +62,44 @@ Partial Friend NotInheritable Class BatchCreator
         Next
     End Sub
 
+    ''' <summary>
+    ''' Registers the donor of a registration (or of an event ticket gift) for the host event it
+    ''' is linked to: a participant with the fee, the calendar price unit and the participant
+    ''' attributes of the registration and its surveys (the Registration ID among them, which
+    ''' TransactionCleanup reads to drop repeated free registrations).
+    ''' </summary>
+    Private Sub AddEventParticipant(ByVal oTran As GiftAndRegistrationTransactionData)
+        Dim eventID As Integer = If(oTran.REEventID > 0, oTran.REEventID, oTran.Donation.Data.EEREEventID)
+        If eventID <= 0 OrElse ConstituentIDOf(oTran) <= 0 Then Return
+
+        Dim attributes As List(Of AttributeInformation)
+        If oTran.Registration IsNot Nothing Then
+            attributes = GetParticipantAttributes(oTran.Registration)
+            attributes.AddRange(GetParticipantSurveyAttributesByRegistration(oTran.Registration))
+        ElseIf oTran.CalendarRegistration IsNot Nothing Then
+            attributes = GetParticipantSurveyAttributesByCal(oTran.CalendarRegistration)
+        Else
+            attributes = GetParticipantSurveyAttributesByDonation(oTran.Donation)
+        End If
+
+        moParticipant = New CParticipant
+        Try
+            moParticipant.Init(Plugin.SessionContext)
+            moParticipant.Fields(EParticipantFields.EVENTID) = eventID
+            moParticipant.Fields(EParticipantFields.RECORDSID) = ConstituentIDOf(oTran)
+            If oTran.Gift IsNot Nothing Then moParticipant.Fields(EParticipantFields.FEE) = oTran.Gift.Amount
+            If oTran.CalendarRegistration IsNot Nothing AndAlso Not String.IsNullOrEmpty(oTran.CalendarRegistration.PriceUnitID) Then
+                Dim price As Eltelix.WebServices.DTO.RE.Events.EventPrice = MatchRegFeeToEventPrice(oTran.CalendarRegistration.PriceUnitID, RetrieveEventPriceByEvent(eventID))
+                If price IsNot Nothing Then moParticipant.Fields(EParticipantFields.UNIT) = price.EntryID
+            End If
+            AddParticipantAttributes(moParticipant.Attributes, Now, attributes)
+            moParticipant.Save()
+        Finally
+            moParticipant.CloseDown()
+            moParticipant = Nothing
+        End Try
+    End Sub
+
     ''' <summary>The donor's record: the donor link first, then the gift's, then the registration fee's.</summary>
     Private Shared Function ConstituentIDOf(ByVal oTran As GiftAndRegistrationTransactionData) As Integer
         If oTran.Donor IsNot Nothing AndAlso oTran.Donor.BackOfficeID > 0 Then Return oTran.Donor.BackOfficeID
@@ -67,10 +109,12 @@ Partial Friend NotInheritable Class BatchCreator
         Return 0
     End Function
 
-    ''' <summary>A payment toward an existing pledge or recurring gift, else a cash gift.</summary>
+    ''' <summary>A payment toward an existing pledge or recurring gift, a pledge, a recurring gift, else a cash gift.</summary>
     Private Shared Function GiftType(ByVal gift As GiftInformation) As String
         If gift.IsPaymentTowardsExistingPledge Then Return "Pay-Cash"
         If gift.IsPaymentTowardsExistingRecurringGift Then Return "Recurring Gift Pay-Cash"
+        If gift.PaymentMethod = GiftInformation.EPaymentMethod.Pledge Then Return "Pledge"
+        If gift.Recurrence IsNot Nothing Then Return "Recurring Gift"
         Return "Cash"
     End Function
 

@@ -1705,11 +1705,11 @@ Partial Friend NotInheritable Class BatchCreator
     ''' <summary>
     ''' Lets the participant save go on without asking the user.
     ''' </summary>
-    Private Sub moParticipant_PromptToContinueSave(ByVal sMsg As String, ByRef bContinueSave As Boolean)
+    Private Sub moParticipant_PromptToContinueSave(ByVal sMsg As String, ByRef bContinueSave As Boolean) Handles moParticipant.PromptToContinueSave
         bContinueSave = True
     End Sub
 
-    Private Sub moParticipant_RequestPermissionToCreateGift(ByRef bContinue As Boolean)
+    Private Sub moParticipant_RequestPermissionToCreateGift(ByRef bContinue As Boolean) Handles moParticipant.RequestPermissionToCreateGift
         bContinue = False 'design team decision 9/22/11 - don't make reg gifts in banner
     End Sub
 

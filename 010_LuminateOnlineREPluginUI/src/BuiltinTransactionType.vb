@@ -150,7 +150,8 @@ Public Class BuiltinTransactionType
     End Function
 
     Public Overridable Function GetTabTransactionCount(Optional ByVal transactionTab As EBuiltinTransactionTab = EBuiltinTransactionTab.NotSpecified) As Integer
-        Return 0
+        ' A type without the linked, matched and unmatched tabs shows all its transactions on one tab.
+        Return If(transactionTab > EBuiltinTransactionTab.All, 0, miCount)
     End Function
 
     Public ReadOnly Property Guid() As String Implements RalsaTec.TransactionProcessing.ITransactionType.Guid

@@ -123,7 +123,9 @@ Public MustInherit Class TransactionProcessor
                 editor.DataProvider = oProvider
                 editor.PreProfileUpdateDataProvider = oProvider
             End If
-            editor.IsFirstClassTransaction = True
+            editor.IsFirstClassTransaction = oTransaction IsNot Nothing
+            ' A donor with no constituent transaction gets its new record here, as the gift editor's create does.
+            If oTransaction Is Nothing Then editor.Constituent = New ConstituentHelper(Plugin).GetOrCreateConstituent(oProvider, True)
             editor.IsBulkProcessing = True
             editor.ControlWillBeHidden = True
             editor.BypassRequiredFields = Options.BypassRequiredFields
@@ -231,7 +233,20 @@ Public Class GiftAndRegTransactionProcessor
         End If
 
         Dim helper As GiftAndRegInformationHelper = If(GiftHelper, New GiftAndRegInformationHelper(Plugin, oTransaction, True))
+        If helper.HasTribute AndAlso helper.PendingCreateNewTribute Then
+            ' A tribute marked for creation: a new honor/memorial record holding the online tribute.
+            Dim oRecord As Eltelix.PIA.RE7.ConstitData.CRecord = helper.CreateTributeRecord(helper.TributeInformation, Nothing)
+            helper.SetTributeInformation(oRecord)
+            helper.TributeRecordID = CInt(oRecord.Fields(Eltelix.PIA.RE7.BBInterfaces.ERECORDSFields.eRecordsRecordID))
+            helper.PendingCreateNewTribute = False
+            oRecord.CloseDown()
+        End If
         If helper.HasTribute AndAlso helper.TributeRecordID > 0 Then helper.ProcessAcknowledgeeInformation()
+        If helper.HasConstitBankInfo Then
+            ' A direct debit from a bank the host knows: the donor's account with it, added when missing.
+            helper.LookupBankRelationships()
+            If helper.BankID > 0 AndAlso helper.ConstituentBankID <= 0 Then helper.ConstituentBankID = helper.AddConstituentBankRelationship(helper.BankID, oTransaction.RecordID, helper.DirectDebitInformation)
+        End If
     End Sub
 
     ''' <summary>The donor of a gift, or of a registration's fee.</summary>
