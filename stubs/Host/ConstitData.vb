@@ -650,6 +650,13 @@ Namespace Eltelix.PIA.RE7.ConstitData
         Public Sub New()
             MyBase.New("CONSTIT_ID")
         End Sub
+
+        ''' <summary>A new tribute has a temporary (negative) ID until its record is saved.</summary>
+        Public Overrides Function Add() As CTribute
+            Dim t = MyBase.Add()
+            t.ValuesOf("ID") = -Count
+            Return t
+        End Function
     End Class
 
     Public Class CTributeAcknowledgee
@@ -869,7 +876,7 @@ Namespace Eltelix.PIA.RE7.ConstitData
         CONSTIT_ID = 2
         TRIBUTE_TYPE = 3
         DESCRIPTION = 4
-        eTributeDataFormDesc = 4
+        eTributeDataFormDesc = 3
         MESSAGE = 5
         eTributeMessage = 5
         FORM_ID = 6

@@ -133,7 +133,7 @@ Namespace Eltelix.PIA.RE7.RELibUI
         Public Function ShowSearchForm() As Boolean Implements IBBSearchScreen.ShowSearchForm
             _selectedId = 0
             _option = bbSearchScreenOption.bbSearchScreenOptionCancel
-            Using f As New TableForm("Search", AddressOf Find, True, AllowAddNew(SearchType) OrElse AllowAddNew(), CStr(CustomProperty("KEY_NAME")))
+            Using f As New TableForm("Search", AddressOf Find, True, AllowAddNew(SearchType) OrElse AllowAddNew() OrElse (SearchType = bbSearchTypes.bbSTindividual AndAlso AllowAddNew(bbSearchTypes.bbSTconstituent)), CStr(CustomProperty("KEY_NAME")))
                 If SearchOnLoad Then f.Search()
                 If f.ShowDialog() <> DialogResult.OK Then Return False
                 If f.AddNewChosen Then
