@@ -5,6 +5,9 @@
 -- TransactionCleanup soft-deletes the older. Runs after the plug-in's revision scripts.
 INSERT INTO USERS (ID, NAME, SUPERVISOR) VALUES (1, 'Supervisor', 1), (2, 'Clerk', 0)
 GO
+-- The users' colours (OLE) for text boxes (white) and required fields (light yellow)
+INSERT INTO USER_PREFS (USER_ID, PREF, VALUE) VALUES (1, 1, 16777215), (2, 1, 16777215), (1, 2, 12648447), (2, 2, 12648447)
+GO
 INSERT INTO PRODUCTS (ID, NAME, INSTALLED) VALUES (1, 'Constituent experience', 1), (2, 'Events', 1), (3, 'Tribute', 1), (4, 'EFT', 1)
 GO
 INSERT INTO GENERAL_INFORMATION (ID, COUNTRY, INSTALLED_COUNTRY) VALUES (1, 1, 0)
