@@ -142,12 +142,15 @@ Public Class GiftJobTests
     End Sub
 
     <Fact>
-    Public Sub BulkProcessingBatchesTheSelectedGiftsAndRegistrationAndCountsTheUnlinkedGiftAsUnsuccessful()
+    Public Sub BulkProcessingBatchesTheSelectedGiftsAndRegistrationAndCountsTheUnlinkedAndUnmappedGiftsAsUnsuccessful()
         Dim db = Seed()
         Add(GIFTS, Gift(40))
         Add(REGISTRATIONS, Registration(25))
         Add(GIFTS, Gift(30))
         Add(GIFTS, Gift(15), linked:=False)
+        Dim split = Gift(50)
+        split.Gift.Designations = {New GiftInformation.DesignationInformation With {.BackOfficeID = 5, .Amount = 30}, New GiftInformation.DesignationInformation With {.WriteInName = "Library", .Amount = 20}}
+        Add(GIFTS, split)
         Dim counts As String() = Nothing, log As String = Nothing
         Run(GIFTS,
             Sub()
@@ -165,8 +168,10 @@ Public Class GiftJobTests
                 AnswerNo(3)
                 Find(Of ToolStripButton)("ToolStripButton_BulkProcess").PerformClick()
             End Sub)
-        Assert.Equal({"4", "3", "1"}, counts)
+        Assert.Equal({"5", "3", "2"}, counts)
         Assert.Contains("Transaction 4: not processed. Luminate Online user must be matched to a Raiser's Edge constituent.", log)
+        ' A split gift waits until its write-in is linked to a fund.
+        Assert.Contains("Transaction 5: not processed. Its write-in fund donations need to be linked to the appropriate fund.", log)
         Assert.Equal({"40.00", "25.00", "30.00"}, {1, 2, 3}.Select(Function(r) BatchRow(db, r)("722.4")))
         Assert.Equal("B-7", CStr(db.Scalar("SELECT BATCH_NUMBER FROM BATCHHEADER WHERE BATCHID = 1")))
         Assert.Equal(0L, CLng(db.Scalar("SELECT COUNT(*) FROM LuminateTransaction WHERE CheckedOutUserID > 0")))

@@ -7,6 +7,9 @@ Partial Friend NotInheritable Class BatchCreator
 
     Private WithEvents moParticipant As CParticipant
 
+    ''' <summary>The donations left out of the batch (split gifts with unlinked write-ins).</summary>
+    Friend ReadOnly UnbatchedIDs As New List(Of Integer)
+
     ''' <summary>
     ''' Writes one temp record per gift: a registration's fee and its extra gift are separate
     ''' rows (SeparateFeesRegGift), and a registration without a fee or extra gift gets no row
@@ -21,6 +24,13 @@ Partial Friend NotInheritable Class BatchCreator
 
             If oTran.Gift Is Nothing OrElse oTran.Gift.Amount <= 0 Then
                 If oTran.Registration IsNot Nothing OrElse oTran.CalendarRegistration IsNot Nothing Then mbFreeRegistrations = True
+                Continue For
+            End If
+
+            ' A split gift with a write-in not yet linked to a fund waits for the link (counted for the prompt).
+            If oTran.Gift.Designations IsNot Nothing AndAlso oTran.Gift.Designations.Length > 1 AndAlso oTran.Gift.Designations.Any(Function(d) d.BackOfficeID <= 0) Then
+                GiftUnmappedWriteInCount += 1
+                UnbatchedIDs.Add(oTran.Donation.ID)
                 Continue For
             End If
 
@@ -137,17 +147,13 @@ Partial Friend NotInheritable Class BatchCreator
     End Sub
 
     ''' <summary>
-    ''' A gift designated to several funds: the first designation fills the gift's fund
-    ''' columns, and each designation becomes a split with its fund, amount and the fund's
-    ''' default campaign and appeal. Write-ins not mapped to a fund are counted for the prompt.
+    ''' A gift designated to several funds (all linked): the first designation fills the gift's
+    ''' fund columns, and each designation becomes a split with its fund, amount and the fund's
+    ''' default campaign and appeal.
     ''' </summary>
     Private Sub HandleSplitDesignationFromDesignations(ByVal cTempRecord As CTempRecord, ByVal oTran As GiftAndRegistrationTransactionData)
         HandleSingleDesignationFromDesignations(cTempRecord, oTran)
         For Each oDesignation As GiftInformation.DesignationInformation In oTran.Gift.Designations
-            If oDesignation.BackOfficeID <= 0 Then
-                GiftUnmappedWriteInCount += 1
-                Continue For
-            End If
             Dim oSplit As CGiftSplit = cTempRecord.GiftSplits.Add()
             oSplit.Fields(EGiftSplitFields.Fund) = oDesignation.BackOfficeID
             oSplit.Fields(EGiftSplitFields.Amount) = oDesignation.Amount

@@ -204,6 +204,10 @@ Public Class GiftAndRegTransactionProcessor
                 creator.LoadDefaults = Options.LoadDefaults
                 If Not creator.CreateBatch() Then Throw New ApplicationException("No gifts were added to the batch.")
                 For Each oTransaction As Transaction In ready
+                    If creator.UnbatchedIDs.Contains(oTransaction.ID) Then
+                        Failed(oTransaction, New ApplicationException("Its write-in fund donations need to be linked to the appropriate fund."))
+                        Continue For
+                    End If
                     oTransaction.BatchHeaderID = creator.BatchHeaderID
                     oTransaction.MarkProcessed()
                     Succeeded(oTransaction)
