@@ -31,6 +31,8 @@ Friend Class GiftFilterControl
             AddHandler f.ReCount, AddressOf ReCount
         Next
         Controls.Add(LabelCount)
+        ' Sized here as on the panel's designer: the event filter's own size leaves no room for its list.
+        EventFilterControl.Size = AppealFilterControl.Size
     End Sub
 
     Public ReadOnly Property EventID As Integer
