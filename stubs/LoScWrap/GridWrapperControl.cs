@@ -339,10 +339,10 @@ namespace LoScWrap
             }
         }
 
-        /// <summary>The item data of the item the cell shows; Nothing when it shows none.</summary>
+        /// <summary>The item data of the item the cell shows; Nothing when it shows none or is no combo cell.</summary>
         public object get_ComboItemData(int lRow, int lCol)
         {
-            DataGridViewComboBoxCell cell = (DataGridViewComboBoxCell)Cell(lRow, lCol);
+            if (!(Cell(lRow, lCol) is DataGridViewComboBoxCell cell)) return null;
             int index = cell.Items.IndexOf(CellText(cell));
             return index >= 0 ? State(cell).ItemData[index] : null;
         }
