@@ -76,10 +76,10 @@ Namespace Eltelix.PIA.RE7.REQUEX
             Dim where As New Text.StringBuilder
             For i = 1 To FilterFields.Count
                 Dim f = FilterFields(i)
+                If i > 1 Then where.Append(If(f.Connector = ESQLCompare.ESQAndOr, " OR ", " AND "))
                 where.Append(If(f.AddExtraParenL2, "(", "")).Append(If(f.LeftParen, "(", ""))
                 where.Append(expr(f.FieldID)).Append(If(f.Operator = bbSQLOperators.EQEQStartsWithString, " LIKE " & Literal(CStr(f.Value) & "%"), " = " & Literal(f.Value)))
                 where.Append(If(f.RightParen, ")", "")).Append(If(f.AddExtraParenR2, ")", ""))
-                If i < FilterFields.Count Then where.Append(If(f.Connector = ESQLCompare.ESQEqualTo, " OR ", " AND "))
             Next
             Return "SELECT " & cols & " FROM DBO.RECORDS AS RECORDS" & String.Concat(joins.Select(Function(j) " " & j)) &
                    " WHERE " & If(where.Length = 0, "1 = 1", where.ToString()) & " ORDER BY RECORDS.ID"
@@ -141,7 +141,7 @@ Namespace Eltelix.PIA.RE7.REQUEX
         Public Property AddExtraParenR2 As Boolean
     End Class
 
-    ''' <summary>The filters of a statement: field, comparison, the AND/OR that joins it to the next
+    ''' <summary>The filters of a statement: field, comparison, the AND/OR that joins it to the previous
     ''' filter, parentheses and the value.</summary>
     Public Class CFilterFields
         Private ReadOnly _items As New List(Of CFilterField)
@@ -321,11 +321,12 @@ Namespace Eltelix.PIA.RE7.REQUEX
         EFldOPXDonationOrgRecordID = 4
     End Enum
 
-    ''' <summary>The connector that joins a filter to the next one (AND or OR).</summary>
+    ''' <summary>The connector that joins a filter to the one before it: OR for ESQAndOr (the
+    ''' further values of a group in parentheses), AND otherwise.</summary>
     Public Enum ESQLCompare
         SC_AND = 1
         eEquals = 1
-        ESQAndOr = 1
+        ESQAndOr = 3
         ESQEqualTo = 2
     End Enum
 
