@@ -112,7 +112,7 @@ Namespace Eltelix.WebServices.Adapter.RE.LO.Data
     End Class
 
     Public Class MainAddressData
-        Public Preferred_Address As AddressData
+        Public Preferred_Address As New AddressData
     End Class
 
     Public Class BioData
@@ -147,7 +147,7 @@ Namespace Eltelix.WebServices.Adapter.RE.LO.Data
     End Class
 
     Public Class SpouseData
-        Public Biographical As BioData
+        Public Biographical As New BioData
     End Class
 
     Public Class PrimaryBusinessData
@@ -157,7 +157,7 @@ Namespace Eltelix.WebServices.Adapter.RE.LO.Data
         Public Industry As FieldData
         Public Position As FieldData
         Public Profession As FieldData
-        Public Address As AddressData
+        Public Address As New AddressData
     End Class
 
     Public Class AddresseeSalutationData
@@ -177,13 +177,14 @@ Namespace Eltelix.WebServices.Adapter.RE.LO.Data
         Public DuplicatesFound As Boolean
     End Class
 
+    ''' <summary>A constituent's online data; its sections are always there (empty when the service sent none).</summary>
     Public Class ConstitData
         Public EA7RecordsID As FieldData
-        Public Biographical As BioData
-        Public Address As MainAddressData
-        Public Addressee_Salutation As AddresseeSalutationData
-        Public Primary_Business_information As PrimaryBusinessData
-        Public Spouse As SpouseData
+        Public Biographical As New BioData
+        Public Address As New MainAddressData
+        Public Addressee_Salutation As New AddresseeSalutationData
+        Public Primary_Business_information As New PrimaryBusinessData
+        Public Spouse As New SpouseData
         Public Attributes As AttributeData()
         Public AutoMatchData As AutoMatchData
 
