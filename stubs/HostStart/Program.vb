@@ -97,6 +97,8 @@ Public Module Program
         recordTo.Load(toId)
         Dim deleteConstit As Boolean = True, cancelled As Boolean
         plugin.MergeConstituents_BeforeMergeRecord2(recordFrom, recordTo, deleteConstit, cancelled, Nothing)
+        ' The merged-away record is deleted before the host reports the merge done.
+        If Not cancelled AndAlso deleteConstit Then recordFrom.Delete()
         If Not cancelled Then plugin.MergeConstituents_AfterMergeRecord2(recordTo, recordFrom, cancelled)
         Console.WriteLine("Merge " & fromId & " into " & toId & If(cancelled, ": cancelled", ": done"))
         Return Not cancelled
