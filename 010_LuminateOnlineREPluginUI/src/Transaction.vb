@@ -879,8 +879,9 @@ Imports RalsaTec.Interfaces.Transactions
        End Sub
 
        ''' <summary>
-       ''' Records the processed constituent's link in LuminateRecord: a new link sets the online
-       ''' ID (USP_LUMINATE_SETLUMINATEID) and this transaction's versions, the online account
+       ''' Records the processed constituent's link in LuminateRecord: a new link, or a record that
+       ''' holds no online ID yet (one just linked), gets the online ID (USP_LUMINATE_SETLUMINATEID)
+       ''' and this transaction's versions, the online account
        ''' (ui/up) is stored when given, and an updated username marks the record to be sent
        ''' online. The transaction then points at the record.
        ''' </summary>
@@ -888,7 +889,7 @@ Imports RalsaTec.Interfaces.Transactions
            If recordID <= 0 Then Return
            Try
                REDBAccess.OpenConnection(REDataBaseAccess.EConnectionType.User)
-               If isNewLink AndAlso Not String.IsNullOrEmpty(luminateID) Then
+               If (isNewLink OrElse GetConsID(recordID, Plugin) = 0) AndAlso Not String.IsNullOrEmpty(luminateID) Then
                    Run("exec dbo.USP_LUMINATE_SETLUMINATEID @RECORDID = @RecordID, @LUMINATEID = @LuminateID; " &
                        "update dbo.LuminateRecord set REVersion = @REVersion, LOVersion = @LOVersion where RecordID = @RecordID",
                        recordID, luminateID)

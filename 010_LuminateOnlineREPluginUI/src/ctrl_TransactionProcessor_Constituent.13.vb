@@ -600,13 +600,15 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
     ''' <summary>
     ''' Adds one update row: process check, caption, online and RE value (formatted for display),
     ''' the phone's sharing status, the search-field check, then the field ID, category and
-    ''' attribute (as XML) that the processing reads back from columns 7 to 9.
+    ''' attribute (as XML) that the processing reads back from columns 7 to 9. A field whose online
+    ''' value the record already holds is no change and gets no row.
     ''' </summary>
     Private Sub AddRow(ByVal grid As AxGridWrapper, ByVal info As UpdateInfo, ByVal bSearchField As Boolean)
         Dim oMeta As IBBMetaField = MetaObjectForCategory(ConstituentDataProvider.GetDorrivoCategoryForDorrivoFieldID(info.MIVOTRAFieldID))
-        grid.AddRow(New Object() {CInt(info.MIVOTRAIsInSelection), info.Caption,
-                                  FormatToGridValue(oMeta, info.MIVOTRAChangedToValue, info.MIVOTRAFieldID, info.MIVOTRAAttribute),
-                                  FormatToGridValue(oMeta, info.SystemCurrentValue, info.MIVOTRAFieldID, info.MIVOTRAAttribute),
+        Dim sNew As String = FormatToGridValue(oMeta, info.MIVOTRAChangedToValue, info.MIVOTRAFieldID, info.MIVOTRAAttribute)
+        Dim sCurrent As String = FormatToGridValue(oMeta, info.SystemCurrentValue, info.MIVOTRAFieldID, info.MIVOTRAAttribute)
+        If String.Equals(If(sNew, ""), If(sCurrent, "")) Then Return
+        grid.AddRow(New Object() {CInt(info.MIVOTRAIsInSelection), info.Caption, sNew, sCurrent,
                                   info.SharedPhoneStatus, CInt(bSearchField), CInt(info.MIVOTRAFieldID), info.MIVOTRAFieldCategory,
                                   If(info.MIVOTRAAttribute Is Nothing, "", ToXML(info.MIVOTRAAttribute))})
     End Sub

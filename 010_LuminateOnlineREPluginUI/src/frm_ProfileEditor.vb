@@ -124,7 +124,7 @@ Friend Class frm_ProfileEditor
 
 		' When the user closes the window, DataProvider is rebuilt from the editor's old
 		' constituent data, so the caller receives the data as it was before editing.
-		If e.CloseReason = CloseReason.UserClosing Then
+		If e.CloseReason = CloseReason.UserClosing AndAlso Not mbControlClosed Then
 
 		Dim reloenc = New RELOEncryption()
 		Dim EncryptionKey As String = reloenc.GetEncryptionKey(Me.Plugin.SessionContext)
