@@ -57,7 +57,7 @@ Public MustInherit Class PluginUi
 
     ''' <summary>Runs open (which shows a form of type T modally, as the program does) and the user's
     ''' steps once that form is on screen and ready; then closes it. Dialogs opened over it meanwhile
-    ''' get the queued answers (one with no queued answer gets OK).</summary>
+    ''' get the queued answers (one with no queued answer gets OK); progress forms are left to close.</summary>
     Protected Sub RunOn(Of T As Form)(open As Action, steps As Action, Optional ready As Func(Of Boolean) = Nothing, Optional closeAtEnd As Boolean = True)
         Dim failure As Exception = Nothing
         Using stepTimer As New Timer With {.Interval = 300}, dialogTimer As New Timer With {.Interval = 200}
@@ -75,7 +75,8 @@ Public MustInherit Class PluginUi
                 End Sub
             AddHandler dialogTimer.Tick,
                 Sub()
-                    Dim dialog = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.Visible AndAlso f IsNot _form AndAlso TypeOf f IsNot T)
+                    ' Progress forms close themselves when their work is done.
+                    Dim dialog = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.Visible AndAlso f IsNot _form AndAlso TypeOf f IsNot T AndAlso Not f.GetType().Name.StartsWith("ProgressForm"))
                     If dialog Is Nothing Then Return
                     If _answers.Count > 0 Then
                         _answers.Dequeue()(dialog)
