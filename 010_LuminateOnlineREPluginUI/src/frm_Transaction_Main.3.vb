@@ -628,7 +628,9 @@ Partial Public Class frm_Transaction_Main
             ClearTransactionPanel(ETransactionWindowMode.ShowNone)
 
             SplitContainer1.Panel2.Controls.Add(moCurrentTransactionEditor)
-            Return True
+            ' An editor that completed and closed itself while loading (nothing to update) leaves
+            ' no row to mark.
+            Return moCurrentTransactionEditor IsNot Nothing
         Else
             Throw New Exception("The transaction form is invalid.")
         End If
