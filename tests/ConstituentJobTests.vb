@@ -46,7 +46,7 @@ Public Class ConstituentJobTests
     End Function
 
     ''' <summary>A constituent update the online service left for a host record (0: none); with
-    ''' details an address, an e-mail, a spouse and a business.</summary>
+    ''' details an address, an e-mail, a spouse, a business and an attribute (type 1).</summary>
     Private Sub AddUpdate(recordId As Integer, luminateId As String, first As String, last As String, Optional details As Boolean = True)
         Dim t = Constituent(first, last)
         t.Data.Biographical.System_ID = CStr(recordId)
@@ -56,6 +56,7 @@ Public Class ConstituentJobTests
                 .Phones = {New PhoneData With {.Phone_type = "Email", .Phone_number = first.ToLower() & "@example.com"}}}
             t.Data.Spouse.Biographical = New BioData With {.First_Name = "Tom", .Last_Name = last}
             t.Data.Primary_Business_information = New PrimaryBusinessData With {.Org_Name = "Acme Ltd", .Position = "Clerk"}
+            t.Data.Attributes = {New AttributeData With {.AttributeTypeID = 1, .AttributeDataType = "1", .Value = "Gardening"}}
         End If
         AddTransaction(CONSTITUENTS, t, luminateId)
         ' As the download leaves it: linked updates one version ahead of the host's record.
@@ -91,6 +92,7 @@ Public Class ConstituentJobTests
     <Fact>
     Public Sub Complete_ShowsTheOnlineChangesBesideTheRecordAndWritesThemToIt()
         Dim db = StartHost()
+        db.Execute("INSERT INTO ATTRIBUTETYPES (ATTRIBUTETYPESID, DESCRIPTION, RECORDTYPE, TYPEOFDATA) VALUES (1, 'Interest', 1, 1)")
         AddUpdate(3, "1003", "Ann", "Smith-Jones")
         Run(CONSTITUENTS,
             Sub()
@@ -99,12 +101,14 @@ Public Class ConstituentJobTests
                 ' Only what differs from the record: the first name is the same.
                 Dim bio = grids("grd_BioBefore")
                 Assert.Equal({"Last name|Smith-Jones|Smith", "Phone type: Email|ann@example.com|"}, Enumerable.Range(1, bio.RowCount).Select(Function(r) bio.getText(r, 2) & "|" & bio.getText(r, 3) & "|" & bio.getText(r, 4)))
-                Assert.Equal({"Biographical", "Preferred Address", "Spouse", "Primary Business"}, GetAll(Editor).OfType(Of TabControl)().Single(Function(t) t.Name = "TabControl1").TabPages.Cast(Of TabPage)().Select(Function(t) t.Text))
+                Assert.Equal({"Biographical", "Preferred Address", "Spouse", "Primary Business", "Constituent Attributes"}, GetAll(Editor).OfType(Of TabControl)().Single(Function(t) t.Name = "TabControl1").TabPages.Cast(Of TabPage)().Select(Function(t) t.Text))
                 Assert.Equal("Springfield", grids("grd_Address").getText(2, 3))
+                Assert.Equal("Gardening", grids("grd_Attributes").getText(1, 3))
                 Process()
             End Sub)
         Assert.Equal("Smith-Jones", db.Scalar("SELECT LAST_NAME FROM RECORDS WHERE ID = 3"))
         Assert.Equal(1L, CLng(db.Scalar("SELECT COUNT(*) FROM RECORDS WHERE FIRST_NAME = 'Tom' AND LAST_NAME = 'Smith-Jones'")))
+        Assert.Equal("Gardening", db.Scalar("SELECT TEXT FROM CONSTITUENTATTRIBUTES WHERE PARENTID = 3 AND ATTRIBUTETYPESID = 1"))
         Assert.Equal(1L, CLng(db.Scalar("SELECT COUNT(*) FROM LuminateTransaction WHERE ProcessedDate IS NOT NULL AND RecordID = 3")))
     End Sub
 
