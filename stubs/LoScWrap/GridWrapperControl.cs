@@ -339,10 +339,11 @@ namespace LoScWrap
             }
         }
 
-        /// <summary>The item data of the item the cell shows; Nothing when it shows none or is no combo cell.</summary>
+        /// <summary>The item data of the item the cell shows; Nothing when it shows none (or is no combo).</summary>
         public object get_ComboItemData(int lRow, int lCol)
         {
-            if (!(Cell(lRow, lCol) is DataGridViewComboBoxCell cell)) return null;
+            DataGridViewComboBoxCell cell = Cell(lRow, lCol) as DataGridViewComboBoxCell;
+            if (cell == null) return null;
             int index = cell.Items.IndexOf(CellText(cell));
             return index >= 0 ? State(cell).ItemData[index] : null;
         }
