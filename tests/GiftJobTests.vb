@@ -141,40 +141,57 @@ Public Class GiftJobTests
         Assert.Equal(0L, CLng(db.Scalar("SELECT COUNT(*) FROM GIFT")))
     End Sub
 
-    <Fact>
-    Public Sub BulkProcessingBatchesTheSelectedGiftsAndRegistrationAndCountsTheUnlinkedAndUnmappedGiftsAsUnsuccessful()
-        Dim db = Seed()
-        Add(GIFTS, Gift(40))
-        Add(REGISTRATIONS, Registration(25))
-        Add(GIFTS, Gift(30))
-        Add(GIFTS, Gift(15), linked:=False)
-        Dim split = Gift(50)
-        split.Gift.Designations = {New GiftInformation.DesignationInformation With {.BackOfficeID = 5, .Amount = 30}, New GiftInformation.DesignationInformation With {.WriteInName = "Library", .Amount = 20}}
-        Add(GIFTS, split)
-        Dim counts As String() = Nothing, log As String = Nothing
-        Run(GIFTS,
+    ''' <summary>Selects all listed transactions, processes them in the bulk dialog (after the
+    ''' option steps) and returns its counts (selected, successful, unsuccessful) and log.</summary>
+    Private Function BulkProcess(type As String, Optional options As Action(Of Form) = Nothing) As String()
+        Dim result As String() = Nothing
+        Run(type,
             Sub()
                 Click(Find(Of CheckBox)("CheckBoxSelectAll"))
                 _answers.Enqueue(Sub(d) d.BeginInvoke(New Action(
                     Sub()
-                        Click(d.Controls.Find("RadioButtonSpecifyBatch", True)(0))
-                        CType(d.Controls.Find("TextBatchNumber", True)(0), AxEltelix.PIA.RE7.LO_SCWrap.AxSEditWrapper).TextBoxObject.text = "B-7"
-                        CType(d.Controls.Find("CheckBoxCreateNewRecords", True)(0), CheckBox).Checked = False
+                        If options IsNot Nothing Then options(d)
                         ClickButton(d, "ButtonProcess")
-                        counts = {"LabelTranSelected", "LabelSuccessfulCount", "LabelIgnoredCount"}.Select(Function(n) d.Controls.Find(n, True)(0).Text).ToArray()
-                        log = d.Controls.Find("TextBoxSummary", True)(0).Text
+                        result = {"LabelTranSelected", "LabelSuccessfulCount", "LabelIgnoredCount", "TextBoxSummary"}.Select(Function(n) d.Controls.Find(n, True)(0).Text).ToArray()
                         ClickButton(d, "ButtonCancel")
                     End Sub)))
                 AnswerNo(3)
                 Find(Of ToolStripButton)("ToolStripButton_BulkProcess").PerformClick()
             End Sub)
-        Assert.Equal({"5", "3", "2"}, counts)
-        Assert.Contains("Transaction 4: not processed. Luminate Online user must be matched to a Raiser's Edge constituent.", log)
+        Return result
+    End Function
+
+    <Fact>
+    Public Sub BulkProcessingBatchesTheSelectedGiftsAndRegistrationCreatingTheUnlinkedDonorAndLeavesTheUnmappedGift()
+        Dim db = Seed()
+        Add(GIFTS, Gift(40))
+        Add(REGISTRATIONS, Registration(25))
+        Dim unlinked = Gift(30)
+        unlinked.RERecordID = 0 : unlinked.Donor.BackOfficeID = 0 : unlinked.Donor.FirstName = "Amy" : unlinked.Donor.LastName = "New"
+        Add(GIFTS, unlinked, linked:=False)
+        Dim split = Gift(50)
+        split.Gift.Designations = {New GiftInformation.DesignationInformation With {.BackOfficeID = 5, .Amount = 30}, New GiftInformation.DesignationInformation With {.WriteInName = "Library", .Amount = 20}}
+        Add(GIFTS, split)
+        Dim result = BulkProcess(GIFTS, Sub(d)
+                                            Click(d.Controls.Find("RadioButtonSpecifyBatch", True)(0))
+                                            CType(d.Controls.Find("TextBatchNumber", True)(0), AxEltelix.PIA.RE7.LO_SCWrap.AxSEditWrapper).TextBoxObject.text = "B-7"
+                                        End Sub)
+        Assert.Equal({"4", "3", "1"}, result.Take(3))
         ' A split gift waits until its write-in is linked to a fund.
-        Assert.Contains("Transaction 5: not processed. Its write-in fund donations need to be linked to the appropriate fund.", log)
-        Assert.Equal({"40.00", "25.00", "30.00"}, {1, 2, 3}.Select(Function(r) BatchRow(db, r)("722.4")))
+        Assert.Contains("Transaction 4: not processed. Its write-in fund donations need to be linked to the appropriate fund.", result(3))
+        Dim amy = CStr(db.Scalar("SELECT ID FROM RECORDS WHERE FIRST_NAME = 'Amy' AND LAST_NAME = 'New'"))
+        Assert.Equal({"1 40.00", "1 25.00", amy & " 30.00"}, {1, 2, 3}.Select(Function(r) BatchRow(db, r)("722.22") & " " & BatchRow(db, r)("722.4")))
         Assert.Equal("B-7", CStr(db.Scalar("SELECT BATCH_NUMBER FROM BATCHHEADER WHERE BATCHID = 1")))
         Assert.Equal(0L, CLng(db.Scalar("SELECT COUNT(*) FROM LuminateTransaction WHERE CheckedOutUserID > 0")))
+    End Sub
+
+    <Fact>
+    Public Sub BulkProcessingOfConstituentUpdatesCreatesTheirRecords()
+        Dim db = Seed()
+        AddTransaction(CONSTITUENTS, Constituent("Ann", "Lee"), "1007")
+        AddTransaction(CONSTITUENTS, Constituent("Ben", "Lee"), "1008")
+        Assert.Equal({"2", "2", "0"}, BulkProcess(CONSTITUENTS).Take(3))
+        Assert.Equal(2L, CLng(db.Scalar("SELECT COUNT(*) FROM LuminateTransaction T JOIN RECORDS R ON R.ID = T.RecordID AND R.LAST_NAME = 'Lee' WHERE T.ProcessedDate IS NOT NULL")))
     End Sub
 
     <Fact>

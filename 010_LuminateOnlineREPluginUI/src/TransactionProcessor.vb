@@ -232,6 +232,7 @@ Public Class GiftAndRegTransactionProcessor
             End If
             Dim key As String = New RELOEncryption().GetEncryptionKey(Plugin.SessionContext)
             oTransaction.RecordID = CompleteConstituent(Nothing, New ConstituentDataProvider(ConstituentHelper.CreateConstitDataFromDonorData(Plugin, Donor(oTransaction)), key))
+            Donor(oTransaction).BackOfficeID = oTransaction.RecordID
             oTransaction.LuminateID = Nothing
             oTransaction.Save()
         End If
