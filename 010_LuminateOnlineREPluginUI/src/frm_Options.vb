@@ -328,6 +328,7 @@ Imports System.Reflection
          Me.Plugin.ShowOptionsLockedMessage()
          Me.btn_Cancel.Text = "Close"
          btn_OK.Visible = False
+         mCurrentLink.DisplayControl(True, mbOptionsLocked)
       End If
    End Sub
 #End Region
