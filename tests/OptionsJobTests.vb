@@ -180,6 +180,48 @@ Public Class OptionsJobTests
     End Sub
 
     <Fact>
+    Public Sub HiddenCommandsCheckInAllShowTheRawDataAndTheTransactionGrids()
+        Dim db = OpenDatabase(2, 0)
+        db.Execute("UPDATE LuminateTransaction SET CheckedOutUserID = 3, CheckedOutDate = GETDATE() WHERE LuminateID = '1001'")
+        db.Execute("INSERT INTO LuminateTransaction (TransactionType, Data, DownloadDate, LuminateID, IsDeleted) VALUES (@p0, '', GETDATE(), '1009', 1)", CONSTITUENTS)
+        Dim messages As New List(Of String)
+        Dim rawData As String = Nothing, deletedRows = -1
+        Run(CONSTITUENTS,
+            Sub()
+                Dim press = Sub(keys As Keys) GetType(Control).GetMethod("OnKeyUp", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(_form, {New KeyEventArgs(keys)})
+                AnswerMessage(messages)
+                AnswerMessage(messages)
+                press(Keys.Control Or Keys.Alt Or Keys.F6)
+                Assert.Contains("Not Checked Out", Grid("GridTransactions").getText(1, 3))
+                AnswerMessage(messages)
+                press(Keys.Control Or Keys.Alt Or Keys.F8)
+                Assert.True(Find(Of ToolStripMenuItem)("TransactionDataToolStripMenuItem").Available)
+                DoubleClickRow(Grid("GridTransactions"), 1)
+                _answers.Enqueue(Sub(d)
+                                     rawData = Field(Of RichTextBox)(d, "RichTextBoxNotes").Text
+                                     d.DialogResult = DialogResult.Cancel
+                                 End Sub)
+                Find(Of ToolStripMenuItem)("TransactionDataToolStripMenuItem").PerformClick()
+                _answers.Enqueue(Sub(d)
+                                     deletedRows = Field(Of DataGridView)(d, "DataGridView1").Rows.Cast(Of DataGridViewRow)().Count(Function(r) Not r.IsNewRow)
+                                     ClickButton(d, "ButtonOk")
+                                 End Sub)
+                Find(Of ToolStripMenuItem)("DeletedToolStripMenuItem").PerformClick()
+                Dim until = Now.AddSeconds(5)
+                Do While deletedRows < 0 AndAlso Now < until
+                    Application.DoEvents()
+                Loop
+                AnswerMessage(messages)
+                press(Keys.Control Or Keys.Alt Or Keys.F12)
+            End Sub)
+        Assert.Equal("Are you sure you want to check in all unprocessed transactions?", messages(0))
+        Assert.Equal("2 unprocessed transactions have been checked in.", messages(1))
+        Assert.Contains("<First_Name", rawData)
+        Assert.Equal(1, deletedRows)
+        Assert.Equal("Initialize Console", messages(3))
+    End Sub
+
+    <Fact>
     Public Sub TransactionLogListsTheNewestMessagesFirstAndExportsThem()
         Dim db = OpenDatabase(0, 0)
         db.Execute("INSERT INTO LuminateLog (DateModified, Message, Type) VALUES (GETDATE(), 'Dirtied in LO: 1001', 6), (GETDATE(), 'Merged 1002 into 1001', 6)")

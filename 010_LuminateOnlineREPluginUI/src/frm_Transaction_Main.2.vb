@@ -125,8 +125,8 @@ Partial Public Class frm_Transaction_Main
         ElseIf e.Alt AndAlso e.Control AndAlso e.KeyCode = Keys.F12 Then
             MsgBox("Initialize Console")
             ' AllocConsole gives the process a console window, so later Console.WriteLine output
-            ' has somewhere to go.
-            AllocConsole()
+            ' has somewhere to go; elsewhere than Windows the standard output is the console.
+            If Environment.OSVersion.Platform = PlatformID.Win32NT Then AllocConsole()
             Console.WriteLine("Console Initialized")
         ElseIf e.KeyCode = Keys.F5 Then
             RefreshForm()
