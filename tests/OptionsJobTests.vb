@@ -131,6 +131,29 @@ Public Class OptionsJobTests
     End Sub
 
     <Fact>
+    Public Sub AboutShowsThePluginVersionAndTheWebServiceVersionOfTheSavedURL()
+        OpenDatabase(0, 0)
+        Dim about As String = Nothing
+        EditOptions(Sub()
+                        SetConnection(Page("Constituent Merge Connection"), ServiceUrl(), "test-api-key")
+                        ClickButton(_form, "btn_OK")
+                    End Sub, closeAtEnd:=False)
+        Dim answer As Action(Of Form) = Nothing
+        answer = Sub(d)
+                     If Not Field(Of TextBox)(d, "txtInfo").Text.Contains("Web service version") Then
+                         _answers.Enqueue(answer)
+                         Return
+                     End If
+                     about = Field(Of TextBox)(d, "txtInfo").Text
+                     ClickButton(d, "OK")
+                 End Sub
+        _answers.Enqueue(answer)
+        EditOptions(Sub() Click(Find(Of LinkLabel)("lnk_About")))
+        Assert.Contains("Plug-in version: " & GetType(Plugin).Assembly.GetName().Version.ToString(), about)
+        Assert.Contains("Web service version: 2.1.0", about)
+    End Sub
+
+    <Fact>
     Public Sub WithAnotherUserSignedInThePagesAreReadOnlyAndANonSupervisorGetsNoTools()
         Dim db = OpenDatabase(0, 0)
         db.Execute("INSERT INTO USERS (ID, NAME, SUPERVISOR) VALUES (3, 'Editor', 0)")
@@ -203,7 +226,8 @@ Public Class OptionsJobTests
                                  End Sub)
                 Find(Of ToolStripMenuItem)("TransactionDataToolStripMenuItem").PerformClick()
                 _answers.Enqueue(Sub(d)
-                                     deletedRows = Field(Of DataGridView)(d, "DataGridView1").Rows.Cast(Of DataGridViewRow)().Count(Function(r) Not r.IsNewRow)
+                                     Dim rows = Field(Of DataGridView)(d, "DataGridView1")
+                                     deletedRows = If(rows.Visible, rows.Rows.Cast(Of DataGridViewRow)().Count(Function(r) Not r.IsNewRow), 0)
                                      ClickButton(d, "ButtonOk")
                                  End Sub)
                 Find(Of ToolStripMenuItem)("DeletedToolStripMenuItem").PerformClick()

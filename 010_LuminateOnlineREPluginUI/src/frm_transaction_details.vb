@@ -51,6 +51,7 @@ Public Class frm_transaction_details
                 Me.TabControl1.TabPages.Remove(TabPage2)
             Case EDetailsMode.AllTransactions, EDetailsMode.ProcessedTransactions, EDetailsMode.DeletedTransactions
                 Me.BuildTransactionGrid()
+                Me.TabControl1.SelectedTab = TabPage2 ' (under Mono removing the selected page leaves the next one hidden)
                 Me.TabControl1.TabPages.Remove(TabPage1)
             ' Any other mode keeps both tabs and fills neither.
             Case Else
