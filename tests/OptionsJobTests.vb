@@ -203,7 +203,7 @@ Public Class OptionsJobTests
     End Sub
 
     <Fact>
-    Public Sub HiddenCommandsCheckInAllShowTheRawDataAndTheTransactionGrids()
+    Public Sub HiddenCommandsRefreshCheckInAllShowTheRawDataAndTheTransactionGrids()
         Dim db = OpenDatabase(2, 0)
         db.Execute("UPDATE LuminateTransaction SET CheckedOutUserID = 3, CheckedOutDate = GETDATE() WHERE LuminateID = '1001'")
         db.Execute("INSERT INTO LuminateTransaction (TransactionType, Data, DownloadDate, LuminateID, IsDeleted) VALUES (@p0, '', GETDATE(), '1009', 1)", CONSTITUENTS)
@@ -216,6 +216,9 @@ Public Class OptionsJobTests
                 AnswerMessage(messages)
                 press(Keys.Control Or Keys.Alt Or Keys.F6)
                 Assert.Contains("Not Checked Out", Grid("GridTransactions").getText(1, 3))
+                AddTransaction(CONSTITUENTS, Constituent("Dan", "New"), "1010")
+                press(Keys.F5)
+                Assert.Equal(3, Grid("GridTransactions").RowCount)
                 AnswerMessage(messages)
                 press(Keys.Control Or Keys.Alt Or Keys.F8)
                 Assert.True(Find(Of ToolStripMenuItem)("TransactionDataToolStripMenuItem").Available)
@@ -228,7 +231,7 @@ Public Class OptionsJobTests
                 _answers.Enqueue(Sub(d)
                                      Dim rows = Field(Of DataGridView)(d, "DataGridView1")
                                      deletedRows = If(rows.Visible, rows.Rows.Cast(Of DataGridViewRow)().Count(Function(r) Not r.IsNewRow), 0)
-                                     ClickButton(d, "ButtonOk")
+                                     d.Close()
                                  End Sub)
                 Find(Of ToolStripMenuItem)("DeletedToolStripMenuItem").PerformClick()
                 Dim until = Now.AddSeconds(5)
