@@ -34,3 +34,9 @@ GO
 -- As the download leaves them, the transactions also keep the link and versions they came with.
 UPDATE LuminateTransaction SET OriginalRecordID = RecordID, OriginalLuminateID = LuminateID, OriginalUniversalVersion = UniversalVersion, OriginalLocalVersion = LocalVersion
 GO
+-- Phone types (code table 5014; PHONETYPE 1 phone, 3 e-mail), which the export template and the editors list
+INSERT INTO CODETABLES (CODETABLESID, NAME) VALUES (5014, 'Phone Types')
+GO
+INSERT INTO TABLEENTRIES (TABLEENTRIESID, CODETABLESID, LONGDESCRIPTION, SHORTDESCRIPTION, SEQUENCE, PHONETYPE) VALUES
+  (501401, 5014, 'Home', 'Home', 1, 1), (501402, 5014, 'Business', 'Business', 2, 1), (501403, 5014, 'Email', 'Email', 3, 3)
+GO
