@@ -59,4 +59,29 @@ Public Class CoreUITests
         Assert.Equal(Path.Combine(dir, "gifts.csv"), ctl.FileNameandPath)
         Assert.Equal({"Donor;Amount", "Ann Lee;25", "Bob Ray;7.5"}, File.ReadAllLines(ctl.FileNameandPath))
     End Sub
+
+    Private Class ProcessClient
+        Implements Eltelix.CoreUI.ProcessForm.IBBProcessClient
+        Public RanOnShownForm As Boolean
+        Public Sub StartProcessing() Implements Eltelix.CoreUI.ProcessForm.IBBProcessClient.StartProcessing
+            RanOnShownForm = Application.OpenForms.OfType(Of Eltelix.CoreUI.ProcessForm.frm_Processing)().Single().Visible
+        End Sub
+    End Class
+
+    <Fact>
+    Public Sub ProcessingFormRunsTheClientAndCloses()
+        Dim client As New ProcessClient
+        Using activator As New Timer With {.Interval = 300, .Enabled = True}
+            ' The form starts the work when activated, which Xvfb (no window manager) never does.
+            AddHandler activator.Tick,
+                Sub()
+                    activator.Stop()
+                    Dim shown = Application.OpenForms.OfType(Of Eltelix.CoreUI.ProcessForm.frm_Processing)().Single()
+                    GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(shown, {EventArgs.Empty})
+                End Sub
+            Assert.True(Eltelix.CoreUI.ProcessForm.frm_Processing.Process("Processing", "Working...", client))
+        End Using
+        Assert.True(client.RanOnShownForm)
+        Assert.Empty(Application.OpenForms.OfType(Of Eltelix.CoreUI.ProcessForm.frm_Processing)())
+    End Sub
 End Class

@@ -15,15 +15,15 @@ namespace AxMicrosoft.PIA.MSComCtl2
     /// </summary>
     [AxHost.ClsidAttribute("{b09de715-87c1-11d1-8be3-0000f8754da1}")]
     [DesignTimeVisibleAttribute(true)]
-    public class AxAnimation : AxHost
+    public class AxAnimation : ManagedAxHost
     {
         /// <summary>
-        /// Creates the host for the animation control. The control itself is not created until
-        /// AxHost creates its handle, so ocx is null until then.
+        /// Creates the host for the animation control, which ManagedAxHost creates at once from
+        /// its ProgId.
         /// </summary>
         public AxAnimation()
             // class id for component
-            : base("b09de715-87c1-11d1-8be3-0000f8754da1")
+            : base("b09de715-87c1-11d1-8be3-0000f8754da1", "MSComCtl2.Animation.2")
         {
             // Lets the AxHost designer About command call AboutBox below.
             SetAboutBoxDelegate(new AboutBoxDelegate(AboutBox));
