@@ -75,8 +75,9 @@ Public Class CoreUITests
             ' The form starts the work when activated, which Xvfb (no window manager) never does.
             AddHandler activator.Tick,
                 Sub()
+                    Dim shown = Application.OpenForms.OfType(Of Eltelix.CoreUI.ProcessForm.frm_Processing)().SingleOrDefault()
+                    If shown Is Nothing OrElse Not shown.Visible Then Return
                     activator.Stop()
-                    Dim shown = Application.OpenForms.OfType(Of Eltelix.CoreUI.ProcessForm.frm_Processing)().Single()
                     GetType(Form).GetMethod("OnActivated", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(shown, {EventArgs.Empty})
                 End Sub
             Assert.True(Eltelix.CoreUI.ProcessForm.frm_Processing.Process("Processing", "Working...", client))

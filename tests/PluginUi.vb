@@ -73,16 +73,23 @@ Public MustInherit Class PluginUi
                     End Try
                     If _form.Visible AndAlso (closeAtEnd OrElse failure IsNot Nothing) Then _form.Close()
                 End Sub
+            Dim deadline = Now.AddMinutes(2)
             AddHandler dialogTimer.Tick,
                 Sub()
+                    If Now > deadline Then
+                        ' A screen left waiting on something no answer gives fails the test instead of hanging it.
+                        failure = If(failure, New TimeoutException("The screen was still open after two minutes"))
+                        For Each f In Application.OpenForms.Cast(Of Form)().Reverse().ToList()
+                            f.Close()
+                        Next
+                        Return
+                    End If
                     ' Progress forms close themselves when their work is done.
                     Dim dialog = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.Visible AndAlso f IsNot _form AndAlso TypeOf f IsNot T AndAlso Not f.GetType().Name.StartsWith("ProgressForm"))
                     If dialog Is Nothing Then Return
-                    If _answers.Count > 0 Then
-                        _answers.Dequeue()(dialog)
-                    Else
-                        ClickButton(dialog, "OK")
-                    End If
+                    ' Answered after this tick, so that a dialog which the answer opens gets its own.
+                    Dim answer = If(_answers.Count > 0, _answers.Dequeue(), Sub(d As Form) ClickButton(d, "OK"))
+                    dialog.BeginInvoke(Sub() answer(dialog))
                 End Sub
             stepTimer.Start()
             dialogTimer.Start()

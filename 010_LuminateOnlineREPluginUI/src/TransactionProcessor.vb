@@ -256,13 +256,6 @@ Public Class GiftAndRegTransactionProcessor
 
     ''' <summary>The donor of a gift, or of a registration's fee.</summary>
     Private Shared Function Donor(ByVal oTransaction As Transaction) As Eltelix.WebServices.Adapter.RE.LO.Data.DonorInformation
-        Select Case oTransaction.TransactionType.ToUpperInvariant()
-            Case "F15C00B4-E4AA-45CB-BF13-BF3B58D340F1"
-                Return oTransaction.GetDorrivoTransactionObject(Of Eltelix.WebServices.Adapter.RE.LO.Data.TeamRaiserRegistrationTransaction)().RegistrationFee.Donor
-            Case "C35B3AFF-E7F3-4940-9F22-914A61982D6F"
-                Return oTransaction.GetDorrivoTransactionObject(Of Eltelix.WebServices.Adapter.RE.LO.Data.LOCalendarEventRegistrationTransaction)().RegistrationFee.Donor
-            Case Else
-                Return oTransaction.GetDorrivoTransactionObject(Of Eltelix.WebServices.Adapter.RE.LO.Data.GiftTransaction)().Donor
-        End Select
+        Return CType(oTransaction.DorrivoUnprocessedTransactionObject, Eltelix.WebServices.Adapter.RE.LO.Data.UnprocessedDonationOrReg).Data.Donor
     End Function
 End Class

@@ -864,14 +864,8 @@ Partial Public Class frm_Transaction_Main
     ''' </summary>
     Private Sub FindConstituent(ByVal sender As Object, ByVal e As EventArgs)
         Try
-            Dim oGift As Eltelix.WebServices.Adapter.RE.LO.Data.GiftTransaction
-            If String.Equals(moCurrentNetComTransaction.TransactionType, "C35B3AFF-E7F3-4940-9F22-914A61982D6F", StringComparison.OrdinalIgnoreCase) Then
-                oGift = moCurrentNetComTransaction.GetDorrivoTransactionObject(Of Eltelix.WebServices.Adapter.RE.LO.Data.LOCalendarEventRegistrationTransaction)().RegistrationFee
-            ElseIf String.Equals(moCurrentNetComTransaction.TransactionType, "F15C00B4-E4AA-45cb-BF13-BF3B58D340F1", StringComparison.OrdinalIgnoreCase) Then
-                oGift = moCurrentNetComTransaction.GetDorrivoTransactionObject(Of Eltelix.WebServices.Adapter.RE.LO.Data.TeamRaiserRegistrationTransaction)().RegistrationFee
-            Else
-                oGift = moCurrentNetComTransaction.GetDorrivoTransactionObject(Of Eltelix.WebServices.Adapter.RE.LO.Data.GiftTransaction)()
-            End If
+            ' The gift itself, or a registration's fee.
+            Dim oGift As Eltelix.WebServices.Adapter.RE.LO.Data.GiftTransaction = CType(moCurrentNetComTransaction.DorrivoUnprocessedTransactionObject, Eltelix.WebServices.Adapter.RE.LO.Data.UnprocessedDonationOrReg).Data
             moGiftInformation = oGift.Gift
             mOriginInfo = oGift.Origin
             Constituent = New ConstituentDataProvider(ConstituentHelper.CreateConstitDataFromDonorData(Plugin, oGift.Donor), New CyneVik.RELOEncryption().GetEncryptionKey(Plugin.SessionContext))
