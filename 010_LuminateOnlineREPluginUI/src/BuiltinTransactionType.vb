@@ -16,25 +16,8 @@ Imports RalsaTec.TransactionProcessing
 <Serializable()>
 <CLSCompliant(False)>
 Public Class BuiltinTransactionType
+    Inherits LuminatePluginBase.BuiltinTransactionTypeBase
     Implements ITransactionType
-
-#Region "Built-in Types"
-
-    Public Enum EBuiltinTransactionType
-        NotSpecified
-        Constituent
-        Gift
-        [Event]
-    End Enum
-
-    Public Enum EBuiltinTransactionTab
-        NotSpecified
-        All
-        Linked
-        Matched
-        Unmatched
-    End Enum
-#End Region
 
 #Region " Class members "
     Protected miCount As Integer = 0

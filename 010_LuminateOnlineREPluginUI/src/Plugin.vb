@@ -843,7 +843,7 @@ Public Class Plugin
     ''' </summary>
     ''' <param name="transactionType">The transaction type to run the automation against.</param>
     ''' <returns>Returns whether the processing completed successfully.</returns>
-    Public Function ProcessBulkTransactions(ByVal transactionType As BuiltinTransactionType.EBuiltinTransactionType) As Boolean Implements IAutomatablePlugin.ProcessBulkTransactions
+    Public Function ProcessBulkTransactions(ByVal transactionType As BuiltinTransactionType.EBuiltinTransactionType) As Boolean Implements LuminatePluginBase.IBBLuminatePluginMain.ProcessBulkTransactions, IAutomatablePlugin.ProcessBulkTransactions
         Dim transType As BuiltinTransactionType = Nothing
 
         Select Case transactionType
