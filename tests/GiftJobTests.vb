@@ -4,9 +4,8 @@ Imports LuminateOnlineREPluginUI
 Imports Xunit
 
 ''' <summary>
-''' Gifts and registrations as the user (or an automation caller) processes them: the gift editor's
-''' Complete, bulk processing from the list and the automation interface, read back from the host's
-''' batch, tribute, bank and event tables.
+''' Gifts and registrations as the user processes them: the gift editor's Complete and bulk
+''' processing from the list, read back from the host's batch, tribute, bank and event tables.
 ''' </summary>
 Public Class GiftJobTests
     Inherits PluginUi
@@ -192,21 +191,6 @@ Public Class GiftJobTests
         AddTransaction(CONSTITUENTS, Constituent("Ben", "Lee"), "1008")
         Assert.Equal({"2", "2", "0"}, BulkProcess(CONSTITUENTS).Take(3))
         Assert.Equal(2L, CLng(db.Scalar("SELECT COUNT(*) FROM LuminateTransaction T JOIN RECORDS R ON R.ID = T.RecordID AND R.LAST_NAME = 'Lee' WHERE T.ProcessedDate IS NOT NULL")))
-    End Sub
-
-    <Fact>
-    Public Sub AutomationCountsAndProcessesTheGiftsThroughThePluginLoaderWithoutUi()
-        Dim db = Seed()
-        Add(GIFTS, Gift(40))
-        Add(GIFTS, Gift(30))
-        Add(REGISTRATIONS, Registration(25))
-        Dim automation = CType(New LuminatePluginBase.PluginLoader().LoadPlugin(_plugin.SessionContext), IAutomatablePlugin)
-        Assert.Equal(3, automation.GetTransactionCount(BuiltinTransactionType.EBuiltinTransactionType.Gift, BuiltinTransactionType.EBuiltinTransactionTab.All))
-        Assert.Equal(0, automation.GetTransactionCount(BuiltinTransactionType.EBuiltinTransactionType.Gift, BuiltinTransactionType.EBuiltinTransactionTab.Linked))
-        Assert.True(automation.ProcessBulkTransactions(BuiltinTransactionType.EBuiltinTransactionType.Gift))
-        Assert.Equal({"40.00", "30.00"}, {1, 2}.Select(Function(r) BatchRow(db, r)("722.4")))
-        ' The registration is no gift: it is left for the list.
-        Assert.Equal(1, automation.GetTransactionCount(BuiltinTransactionType.EBuiltinTransactionType.Gift, BuiltinTransactionType.EBuiltinTransactionTab.All))
     End Sub
 
     <Fact>

@@ -62,6 +62,28 @@ Public Class StartTests
     End Sub
 
     <Fact>
+    Public Sub Automation_ProcessesTheSeededUpdatesAndGiftsThroughThePluginLoaderWithoutUi()
+        Dim dbPath As String = Path.Combine(Path.GetTempPath(), "StartTests_" & Guid.NewGuid().ToString("N") & ".db")
+        Dim out = Console.Out, printed As New StringWriter()
+        Console.SetOut(printed)
+        Try
+            Program.Main({"--db", dbPath, "--automate", "Constituent"})
+            Program.Main({"--db", dbPath, "--automate", "Gift"})
+        Finally
+            Console.SetOut(out)
+        End Try
+        Assert.Equal({"Constituent before: All 3, Linked 2, Matched 0, Unmatched 1", "ProcessBulkTransactions: True", "Constituent after: All 0, Linked 0, Matched 0, Unmatched 0",
+                      "Gift before: All 2, Linked 0, Matched 0, Unmatched 0", "ProcessBulkTransactions: True", "Gift after: All 0, Linked 0, Matched 0, Unmatched 0"},
+                     printed.ToString().Split({Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries).Where(Function(l) Not l.StartsWith("Front-end item")))
+        Dim db = HostDatabase.Database.Current
+        ' Ann Smith's new last name, and Mary Major (online 1004, no host record) created and linked.
+        Assert.Equal("Smith-Jones", db.Scalar("SELECT LAST_NAME FROM RECORDS WHERE ID = 3"))
+        Assert.Equal("1004", db.Scalar("SELECT L.LuminateID FROM LuminateRecord L JOIN RECORDS R ON R.ID = L.RecordID WHERE R.LAST_NAME = 'Major'"))
+        ' The two gifts (25.00 each) in one batch.
+        Assert.Equal({2D, 50D}, db.Query("SELECT PROJECTED_ITEM_QTY, PROJECTED_TOTAL_AMOUNT FROM BATCHHEADER").Rows(0).ItemArray.Select(Function(v) CDec(v)))
+    End Sub
+
+    <Fact>
     Public Sub UserWithoutPluginRight_GetsTheRefusal()
         Dim plugin = Start("Clerk")
 

@@ -1,9 +1,11 @@
 ' Stands in for the host program (the CRM's shell): it creates the plug-in by its ProgID, asks for
 ' its front-end item, hands it a shell host over the seeded host database, shows its dashboard page
-' in a plain window, passes clicks and merges to it and unloads it on exit.
-' Start: HostStart.exe [--user NAME] [--db PATH] [--merge FROMID TOID]
+' in a plain window, passes clicks and merges to it, or runs its automation, and unloads it on exit.
+' Start: HostStart.exe [--user NAME] [--db PATH] [--merge FROMID TOID] [--automate Constituent|Gift]
 Imports System.IO
 Imports Eltelix.PIA.RE7.BBInterfaces
+Imports LuminatePluginBase
+Imports LuminatePluginBase.BuiltinTransactionTypeBase
 
 Public Module Program
     Public Const PluginProgId As String = "LuminateOnlineREPlugin.PluginHost"
@@ -21,18 +23,19 @@ Public Module Program
         StartOnlineService()
 
         Dim plugin As IBBPlugIn = LoadPlugin(Arg(args, "--user", 1, "Supervisor"))
-        Dim window As HostWindow
+        Dim window As HostWindow = Nothing
+        Dim automateType As String = Arg(args, "--automate", 1, Nothing)
         Try
             Dim doc As mshtml.HTMLDocument = LoadDocument(plugin)
-            window = New HostWindow(doc, CType(plugin, IBBPlugInInfo).HeaderCaption)
+            If automateType IsNot Nothing Then Automate(automateType) Else window = New HostWindow(doc, CType(plugin, IBBPlugInInfo).HeaderCaption)
             If Arg(args, "--merge", 2, Nothing) IsNot Nothing Then
                 RaiseMerge(plugin, CInt(Arg(args, "--merge", 1, Nothing)), CInt(Arg(args, "--merge", 2, Nothing)))
             End If
         Catch ex As ApplicationException
             ' The host shows the plug-in's refusal in place of its page.
-            window = New HostWindow(Nothing, ex.Message)
+            If automateType IsNot Nothing Then Console.WriteLine(ex.Message) Else window = New HostWindow(Nothing, ex.Message)
         End Try
-        Application.Run(window)
+        If window IsNot Nothing Then Application.Run(window)
 
         Dim cancel As Boolean
         plugin.OnQueryUnload(cancel, True)
@@ -102,6 +105,24 @@ Public Module Program
         If Not cancelled Then plugin.MergeConstituents_AfterMergeRecord2(recordTo, recordFrom, cancelled)
         Console.WriteLine("Merge " & fromId & " into " & toId & If(cancelled, ": cancelled", ": done"))
         Return Not cancelled
+    End Function
+
+    ''' <summary>The host's automation of one transaction type, through the plug-in that PluginLoader
+    ''' loads (as PluginHost reaches it): the count of each tab, the bulk processing, its result and the
+    ''' counts after it; then the plug-in is closed down.</summary>
+    Public Function Automate(typeName As String) As Boolean
+        Dim type = CType([Enum].Parse(GetType(EBuiltinTransactionType), typeName, True), EBuiltinTransactionType)
+        Dim main As IBBLuminatePluginMain = New PluginLoader().LoadPlugin(ShellHost.SessionContext)
+        Dim automation = CType(main, LuminateOnlineREPluginUI.IAutomatablePlugin)
+        Dim writeCounts = Sub(label As String) Console.WriteLine(type.ToString() & " " & label & ": " & String.Join(", ",
+            From tab In {EBuiltinTransactionTab.All, EBuiltinTransactionTab.Linked, EBuiltinTransactionTab.Matched, EBuiltinTransactionTab.Unmatched}
+            Select tab.ToString() & " " & automation.GetTransactionCount(type, tab)))
+        writeCounts("before")
+        Dim result As Boolean = main.ProcessBulkTransactions(type)
+        Console.WriteLine("ProcessBulkTransactions: " & result)
+        writeCounts("after")
+        automation.CloseDown()
+        Return result
     End Function
 
     Private Function Arg(args As String(), name As String, offset As Integer, defaultValue As String) As String
