@@ -96,10 +96,18 @@ Class MainForm
         Dim browser As New BBBrowser With {.Dock = DockStyle.Fill}
         browser.Navigate2(New Uri(htm).AbsoluteUri)
         mPages("Browser") = browser
-        Dim export As New Eltelix.CoreUI.Export.ctlExport With {.Dock = DockStyle.Top, .PathName = Path.GetTempPath(), .FileName = "gifts", .Separator = ",", .CreateHeader = True}
+        ' The control checks a Windows path (rooted at a drive or a backslash); MONO_IOMAP=all maps \tmp to /tmp.
+        Dim tempPath As String = Path.GetTempPath().TrimEnd("/"c, "\"c).Replace("/"c, "\"c)
+        Dim export As New Eltelix.CoreUI.Export.ctlExport With {.Dock = DockStyle.Top, .PathName = tempPath, .FileName = "gifts", .Separator = ",", .CreateHeader = True}
         export.LoadExportFormats()
         Dim pnl As New Panel With {.Dock = DockStyle.Fill}
         AddButton(pnl, "Export", Sub()
+                                     Try
+                                         export.ValidateFileName()
+                                     Catch ex As Exception
+                                         MsgBox(ex.Message & vbCrLf & ex.InnerException.Message, MsgBoxStyle.Exclamation)
+                                         Return
+                                     End Try
                                      export.SelectedExportFormat.FormatImplementor.ExportData(SampleTable(), export.FileNameandPath)
                                      MessageBox.Show(Me, "Wrote " & export.FileNameandPath)
                                  End Sub)
