@@ -60,6 +60,23 @@ Public Class CoreUITests
         Assert.Equal({"Donor;Amount", "Ann Lee;25", "Bob Ray;7.5"}, File.ReadAllLines(ctl.FileNameandPath))
     End Sub
 
+    <Fact>
+    Public Sub ServerFolderPickerGivesTheServersPath()
+        Dim svr As New SQLDMO.SQLServer With {.Name = "FolderSrv"}
+        svr.Folders.Add("C:\Backup\Daily")
+        Dim browse As New SQLDirBrowse With {.SQLServer = svr}
+        Dim picked As String = Nothing
+        AddHandler browse.PathSelected, Sub(s, e) picked = e.Path
+        browse.RefreshList()
+        Dim tree = CType(GetType(SQLDirBrowse).GetProperty("tvBrowse", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(browse), TreeView)
+        tree.Nodes(0).Expand()
+        tree.Nodes(0).Nodes(0).Expand()
+
+        tree.SelectedNode = tree.Nodes(0).Nodes(0).Nodes(0)
+
+        Assert.Equal({"C:\Backup\Daily", "C:\Backup\Daily"}, {picked, browse.Path})
+    End Sub
+
     Private Class ProcessClient
         Implements Eltelix.CoreUI.ProcessForm.IBBProcessClient
         Public RanOnShownForm As Boolean

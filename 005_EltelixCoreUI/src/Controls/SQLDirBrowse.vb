@@ -51,7 +51,7 @@ Public Class SQLDirBrowse
 
     Public Property Path() As String
         Get
-            Return System.IO.Path.GetFullPath(Me.tvBrowse.SelectedNode.FullPath)
+            Return ServerPath(Me.tvBrowse.SelectedNode.FullPath)
         End Get
         Set(ByVal Value As String)
             _Path = Value
@@ -143,7 +143,7 @@ Public Class SQLDirBrowse
         Dim oArgs As New SQLDirBrowseEventArgs
         If Not Me.tvBrowse.SelectedNode Is Nothing Then
             oArgs.Drive = System.IO.Path.GetPathRoot(Me.tvBrowse.SelectedNode.FullPath)
-            oArgs.Path = System.IO.Path.GetFullPath(Me.tvBrowse.SelectedNode.FullPath)
+            oArgs.Path = ServerPath(Me.tvBrowse.SelectedNode.FullPath)
         End If
         RaiseEvent PathSelected(Me, oArgs)
     End Sub
@@ -166,9 +166,9 @@ Public Class SQLDirBrowse
             Dim oNode As TreeNode = findDrive()    'Start with the drive node
             If Not oNode Is Nothing Then
                 'Get full path from this node
-                Dim s As String = System.IO.Path.GetFullPath(oNode.FullPath)
+                Dim s As String = ServerPath(oNode.FullPath)
 
-                If StrComp(s, System.IO.Path.GetFullPath(_Path), CompareMethod.Text) = 0 Then
+                If StrComp(s, ServerPath(_Path), CompareMethod.Text) = 0 Then
                     Return oNode
                 Else
                     'Otherwise parse out rest of path
@@ -181,7 +181,7 @@ Public Class SQLDirBrowse
                         Dim oChild As TreeNode = oNode
                         For i = 1 To UBound(asDirs)
                             oChild = findPath(CType(oChild, PathNode), asDirs(i))
-                            If Not oChild Is Nothing AndAlso StrComp(System.IO.Path.GetFullPath(oChild.FullPath), System.IO.Path.GetFullPath(_Path), CompareMethod.Text) = 0 Then
+                            If Not oChild Is Nothing AndAlso StrComp(ServerPath(oChild.FullPath), ServerPath(_Path), CompareMethod.Text) = 0 Then
                                 Return oChild
                             End If
                         Next i
@@ -190,6 +190,13 @@ Public Class SQLDirBrowse
             End If
         Catch
         End Try
+    End Function
+#End Region
+#Region "ServerPath(Path)"
+    'The server's path as GetFullPath gives it on Windows ("C:\\Backup" -> "C:\Backup"); under Mono
+    'GetFullPath takes a Windows path for a relative local one
+    Private Shared Function ServerPath(ByVal sPath As String) As String
+        Return System.Text.RegularExpressions.Regex.Replace(sPath, "(?<!^)\\+", "\")
     End Function
 #End Region
 #Region "findDrive()"
