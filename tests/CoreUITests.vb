@@ -77,6 +77,22 @@ Public Class CoreUITests
         Assert.Equal({"C:\Backup\Daily", "C:\Backup\Daily"}, {picked, browse.Path})
     End Sub
 
+    <Fact>
+    Public Sub ScheduleWizardStopsAtItsLastPageAndFinishes()
+        Using wizard As New Eltelix.CoreUI.Wizards.ScheduleForm With {.ButtonStyle = Eltelix.CoreUI.Dialogs.BBDialog.BBDialogButtons.BackNextFinishCancel}
+            wizard.Show()
+            Dim button = Function(name As String) CType(GetType(Eltelix.CoreUI.Dialogs.BBDialog).GetProperty(name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(wizard), Button)
+            For i = 1 To 8
+                If button("NextBtn").Enabled Then button("NextBtn").PerformClick()
+            Next
+            Assert.Equal("FinishPanel", wizard.SelectedPanel().Name)
+
+            button("FinishBtn").PerformClick()
+
+            Assert.True(wizard.Finished)
+        End Using
+    End Sub
+
     Private Class ProcessClient
         Implements Eltelix.CoreUI.ProcessForm.IBBProcessClient
         Public RanOnShownForm As Boolean

@@ -254,6 +254,7 @@ Public Class BBDialog
         Dim eArgs As New BBDialogClickEventArgs
         RaiseEvent FinishClick(Me, eArgs)
         If Not eArgs.Cancel Then
+            Me.Finished = True
             Me.Cancelled = False
             If Not Me.Disposing AndAlso Not Me.IsDisposed Then Me.Close()
         End If

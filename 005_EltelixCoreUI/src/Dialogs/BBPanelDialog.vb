@@ -148,6 +148,7 @@ Public Class BBPanelDialog
         ' Does nothing until some panel is visible (SelectedIndex is 1-based, 0 means none).
         If SelectedIndex() > 0 Then
             BackBtn.Enabled = Not (SelectedPanel() Is firstPanel())
+            NextBtn.Enabled = Not (SelectedPanel() Is lastPanel())
 
             Select Case ButtonStyle
                 Case BBDialog.BBDialogButtons.BackNextCancel, BBDialog.BBDialogButtons.BackNext
