@@ -54,4 +54,22 @@ Public Class Library004Tests
         Assert.True(loaded.Checked)
         Assert.Throws(Of EltelixException)(Function() BBCommand.Deserialize("not a saved command"))
     End Sub
+
+    <Fact>
+    Public Sub PortableObjectsAreReadBack()
+        Dim bag As New Eltelix.Core.Serialization.PortableObjects("Ann Lee")
+        bag.AddObject(42)
+        Dim formatter As New Runtime.Serialization.Formatters.Binary.BinaryFormatter()
+        Dim stream As New MemoryStream()
+        formatter.Serialize(stream, bag)
+        stream.Position = 0
+        Dim back = CType(formatter.Deserialize(stream), Eltelix.Core.Serialization.PortableObjects)
+        Assert.Equal(New Object() {"Ann Lee", 42}, back.Objects.ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub AsaConnectionStringLinksTheHostOnce()
+        Dim asa As New Eltelix.Core.ASA.ASAConnectionString With {.ServerName = "re7srv", .DBName = "re7", .HostName = "10.0.0.5", .UserName = "dba"}
+        Assert.Contains("ENG=re7srv;DBN=re7;LINKS=tcpip(10.0.0.5);User ID=dba;", asa.ToString())
+    End Sub
 End Class

@@ -111,10 +111,6 @@ Namespace ASA
                         sbConnection.Append("LINKS=")
                         sbConnection.Append(m_sCommLinks)
                         sbConnection.Append(";")
-                    ElseIf Len(m_sHostname) > 0 Then
-                        sbConnection.Append("LINKS=tcpip(")
-                        sbConnection.Append(m_sHostname)
-                        sbConnection.Append(");")
                     End If
                 End If
             End If

@@ -31,6 +31,10 @@ Public Class PortableObjects : Inherits BBSerializableObject
     Me.AddObject(ObjectToSerialize)
   End Sub
 
+  Protected Sub New(ByVal info As System.Runtime.Serialization.SerializationInfo, ByVal context As System.Runtime.Serialization.StreamingContext)
+    MyBase.New(info, context)
+  End Sub
+
 #End Region
 
 #Region "Properties"
