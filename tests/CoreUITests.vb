@@ -1,5 +1,7 @@
 Imports System.IO
 Imports System.Windows.Forms
+Imports Eltelix.Core.BBCommands
+Imports Eltelix.CoreUI.BBComHandlers
 Imports Eltelix.CoreUI.Controls
 Imports Xunit
 Imports Node = Eltelix.CoreUI.Controls.BBTreeView.BBTreeNode
@@ -84,5 +86,46 @@ Public Class CoreUITests
         End Using
         Assert.True(client.RanOnShownForm)
         Assert.Empty(Application.OpenForms.OfType(Of Eltelix.CoreUI.ProcessForm.frm_Processing)())
+    End Sub
+    ''' <summary>Opens a command menu as Windows Forms does before it shows one; returns the item texts.</summary>
+    Private Shared Function Popup(menu As ContextMenu) As String()
+        GetType(ContextMenu).GetMethod("OnPopup", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(menu, {EventArgs.Empty})
+        Return menu.MenuItems.Cast(Of MenuItem)().Select(Function(m) m.Text).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub ToolbarAndContextMenuRunTheProvidersCommands()
+        Dim prov As New BBCommandProvider("")
+        Dim clicks As New List(Of String)
+        With prov.Category("TOOLBAR")
+            .CreateCommand("NEW", "New gift", "EDIT", Sub() clicks.Add("new"))
+            .CreateCommand("SAVE", "Save", "EDIT", Sub() clicks.Add("save"))
+            .CreateCommand("DELETE", "Delete", "DANGER", False, Sub() clicks.Add("delete"))
+        End With
+        Dim bar As New BBComToolbar(prov, "TOOLBAR", True)
+        bar.ForceRebuild()
+        Dim buttons = bar.Buttons.Cast(Of BBComTBItem)().ToArray()
+        Assert.Equal({"New gift", "Save", "-", "Delete"}, buttons.Select(Function(b) If(b.BBCommand Is Nothing, "-", b.Text)))
+        Assert.False(buttons(3).Enabled)
+        buttons(1).BBCommand.InvokeClick()
+
+        Dim menu As New BBComContextMenu(prov, "TOOLBAR")
+        Assert.Equal({"New gift", "Save", "-", "Delete"}, Popup(menu))
+        menu.MenuItems(0).PerformClick()
+        Assert.Equal({"save", "new"}, clicks)
+    End Sub
+
+    <Fact>
+    Public Sub ColumnHeaderMenuShowsAndHidesColumns()
+        Dim tv As New BBTreeView
+        For Each c In {"Name", "Amount", "Fund"}
+            tv.Columns.Add(c)
+        Next
+        Dim cols = tv.Columns.ColumnsMenuProvider
+        Dim menu As New BBComContextMenu(cols, cols.ColumnsCategoryName)
+        Assert.Equal({"Name", "Amount", "Fund", "-", "Reset to defaults", "More options..."}, Popup(menu))
+        Assert.True(menu.MenuItems(1).Checked)
+        menu.MenuItems(1).PerformClick()
+        Assert.False(tv.Columns.Item(1).Visible)
     End Sub
 End Class

@@ -537,9 +537,9 @@ Public Class BBCommandProvider
             Dim CategoryName, ID As String
             ID = BBComHelper.SplitIDFromCategory(CategoryPlusID, CategoryName)
             Dim MergeCats As New Eltelix.Core.Collections.OrderedHash(mCategories.Count)
-            ' SplitIDFromCategory found no category part.
+            ' A top-level name (no category part) stands for that category, as ImplementRoot does.
             If CategoryName Is Nothing Then
-                Return Nothing
+                Return New ImplementedCommand(Nothing, ID, Me)
             Else
                 MergeCategories(MergeCats, CategoryName, ID, CategoryName, ID)
                 If MergeCats.ContainsKey(CategoryName) Then

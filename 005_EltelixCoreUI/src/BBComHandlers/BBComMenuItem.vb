@@ -957,6 +957,12 @@ Public Class BBComMenuItem
 #End Region
 
     ''' <summary>
+    ''' Mono measures an owner-drawn item (OnMeasureItem) only when a MeasureItem handler is attached.
+    ''' </summary>
+    Private Sub BBComMenuItem_MeasureItem(ByVal sender As Object, ByVal e As MeasureItemEventArgs) Handles MyBase.MeasureItem
+    End Sub
+
+    ''' <summary>
     ''' Unsubscribing stops the command from calling back into a disposed item. Errors while
     ''' clearing children are ignored.
     ''' </summary>
