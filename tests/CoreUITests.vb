@@ -116,6 +116,22 @@ Public Class CoreUITests
     End Sub
 
     <Fact>
+    Public Sub TabBarMeasuresItsTabsAndSelectsTheOneClicked()
+        Using f As New Form
+            Dim bar As New BBTabBar With {.Dock = DockStyle.Top}
+            For Each s In {"Gifts", "Events"}
+                bar.AddTab(s)
+            Next
+            f.Controls.Add(bar)
+            f.Show()
+            Dim r = bar.Item(1).Rect()
+            Assert.True(r.Width > 12)
+            bar.SetActiveTab(bar.HitTest(New Drawing.Point(r.X + r.Width \ 2, r.Y + r.Height \ 2)))
+            Assert.Equal("Events", bar.SelectedItem.Value)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ColumnHeaderMenuShowsAndHidesColumns()
         Dim tv As New BBTreeView
         For Each c In {"Name", "Amount", "Fund"}

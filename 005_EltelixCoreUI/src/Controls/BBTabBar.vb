@@ -80,7 +80,7 @@ Namespace Controls
             Friend Property Size() As Size
                 Get
                     ''This takes care of the default font currently
-                    If mSize.IsEmpty AndAlso Parent IsNot Nothing AndAlso Parent.Created Then
+                    If mSize.IsEmpty AndAlso Parent IsNot Nothing AndAlso Parent.IsHandleCreated Then
                         'Calculate the size and cache it
                         Dim f As Font
                         ' Measuring happens only when no size is cached and the bar's handle

@@ -27,7 +27,10 @@ Namespace DrawingResources
 			If Not gr Is Nothing Then
 				Dim ptaClient(0) As Point
 				ptaClient(0) = New Point(0, 0)
-				gr.TransformPoints(CoordinateSpace.Device, CoordinateSpace.World, ptaClient)
+				' The world transform itself (paint graphics are in pixels): Mono's libgdiplus lacks Graphics.TransformPoints.
+				Using m As Matrix = gr.Transform
+					m.TransformPoints(ptaClient)
+				End Using
 				Return ptaClient(0)
 			End If
 		End Function
