@@ -437,7 +437,9 @@ Namespace Controls
                 End If
 
                 'now handle expand operation
-                If Not Columns.HandleTVMouseDown(e) AndAlso e.Button = MouseButtons.Left Then
+                ' Asked once: a right click in the heading opens the column menu in this call.
+                Dim bHeaderHandled As Boolean = Columns.HandleTVMouseDown(e)
+                If Not bHeaderHandled AndAlso e.Button = MouseButtons.Left Then
 
                     ' Exit Try continues after the Finally block, so the base MouseDown is still
                     ' raised.
@@ -464,7 +466,7 @@ Namespace Controls
                     'EVENT HOWEVER NO SORT OCCURED RATHER A RIGHT CLICK OCCURED OVER REGULAR BELOW HEADER
                     'SPACE THEREFORE MAKE A CALL TO MY BASE TO FIRE MOUSE DOWN EVENT
                     If e.Button = MouseButtons.Right AndAlso _
-                            Not Columns.HandleTVMouseDown(e) Then
+                            Not bHeaderHandled Then
                         MyBase.OnMouseDown(e)
                     End If
 

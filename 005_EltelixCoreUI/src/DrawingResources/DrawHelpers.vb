@@ -538,6 +538,8 @@ Namespace DrawingResources
             ' The bitmap takes its resolution from gr; the caller owns and disposes it.
             Dim Bmp As Bitmap = New Bitmap(cx, cy, gr)
             Dim bmpGr As Graphics = Graphics.FromImage(Bmp)
+            ' Windows draws the glyph on white; Mono leaves the ground transparent, and MakeTransparent below then cleared the glyph too.
+            bmpGr.Clear(Color.White)
             ControlPaint.DrawMenuGlyph(bmpGr, New Rectangle(0, 0, cx, cy), glyph)
             bmpGr.Dispose()
             ' Bmp and bmp are the same variable, as VB names ignore case.
