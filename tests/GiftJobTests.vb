@@ -25,11 +25,12 @@ Public Class GiftJobTests
         Return db
     End Function
 
-    ''' <summary>A cash gift of John Doe (online ID 1001) to fund 5 and appeal 7, online gift ID G-amount.</summary>
+    ''' <summary>A cash gift of John Doe (online ID 1001) to fund 5 and appeal 7, online gift ID G-amount;
+    ''' like the start's seeded gifts, its donor comes with no address.</summary>
     Private Shared Function Gift(amount As Decimal, Optional tribute As GiftInformation.TributeInformation = Nothing) As GiftTransaction
         Return New GiftTransaction With {.Origin = New OriginInformation With {.TransactionDate = Now}, .RERecordID = 1, .LuminateID = "1001",
             .Gift = New GiftInformation With {.Amount = amount, .GiftDate = New Date(2025, 3, 2), .FundID = 5, .AppealID = 7, .LuminateGiftID = "G-" & amount, .PaymentMethod = GiftInformation.EPaymentMethod.Cash, .Tribute = tribute},
-            .Donor = New DonorInformation With {.BackOfficeID = 1, .FirstName = "John", .LastName = "Doe", .Address = New AddressInformation With {.StreetAddress = "1 Main St", .City = "Town"}}}
+            .Donor = New DonorInformation With {.BackOfficeID = 1, .FirstName = "John", .LastName = "Doe"}}
     End Function
 
     Private Shared Function Registration(fee As Decimal) As TeamRaiserRegistrationTransaction

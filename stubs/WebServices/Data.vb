@@ -213,6 +213,7 @@ Namespace Eltelix.WebServices.Adapter.RE.LO.Data
         Public Data As String
     End Class
 
+    ''' <summary>A gift's donor; its address and phone types are always there (empty when the service sent none).</summary>
     Public Class DonorInformation
         Public BackOfficeID As Integer
         Public ConstituentCodeID As Integer
@@ -224,8 +225,8 @@ Namespace Eltelix.WebServices.Adapter.RE.LO.Data
         Public Fax As String
         Public CompanyName As String
         Public CompanyRelationID As Integer
-        Public Address As AddressInformation
-        Public PhoneTypes As PhoneTypeInformation
+        Public Address As New AddressInformation
+        Public PhoneTypes As New PhoneTypeInformation
     End Class
 
     Public Class SolicitorInformation
