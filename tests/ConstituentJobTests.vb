@@ -154,6 +154,8 @@ Public Class ConstituentJobTests
     Public Sub Find_LinksTheRecordChosenOnTheSearchScreen_LinkingNoChoiceIsRefused()
         Dim db = StartHost()
         db.Execute("INSERT INTO RECORDS (ID, CONSTITUENT_ID, FIRST_NAME, LAST_NAME, FULL_NAME, SORT_NAME) VALUES (4, '4', 'Marie', 'Major', 'Marie Major', 'Major, Marie'), (5, '5', 'Mary', 'Major', 'Mary Major', 'Major, Mary')")
+        ' A relationship's record (a spouse, say) is no constituent: the search does not offer it.
+        db.Execute("INSERT INTO RECORDS (ID, IS_CONSTITUENT, FIRST_NAME, LAST_NAME, FULL_NAME, SORT_NAME) VALUES (6, 0, 'Mark', 'Major', 'Mark Major', 'Major, Mark')")
         AddUpdate(0, "1004", "Maryann", "Major", details:=False)
         Dim refusal As String = Nothing, found As String() = Nothing
         Run(CONSTITUENTS,
@@ -165,7 +167,7 @@ Public Class ConstituentJobTests
                         Dim search = GetAll(d).OfType(Of ctrl_TransactionProcessor_Constituent)().Single()
                         Dim matches = GetAll(search).OfType(Of AxEltelix.PIA.RE7.LO_SCWrap.AxGridWrapper)().Single(Function(g) g.Name = "Grid_Matching")
                         GetAll(search).OfType(Of Button)().Single(Function(b) b.Name = "ButtonSearch").PerformClick()
-                        found = {matches.getText(1, 1), matches.getText(2, 1)}
+                        found = Enumerable.Range(1, matches.RowCount).Select(Function(r) matches.getText(r, 1)).ToArray()
                         _answers.Enqueue(Sub(m)
                                              refusal = MessageText(m)
                                              ClickButton(m, "OK")
@@ -175,6 +177,8 @@ Public Class ConstituentJobTests
                         Item(search, "ToolStripButton_LinkSelected").PerformClick()
                     End Sub)))
                 Item(Editor, "ToolStripMenuItem_Profile_Find").PerformClick()
+                ' The editor shows the chosen record linked: it offers Unlink.
+                Assert.True(Item(Editor, "ToolStripMenuItem_Profile_Unlink").Enabled)
                 Process()
             End Sub)
         Assert.Equal({"Major, Marie", "Major, Mary"}, found)

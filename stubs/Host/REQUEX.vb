@@ -58,8 +58,10 @@ Namespace Eltelix.PIA.RE7.REQUEX
         End Sub
 
         ''' <summary>The SELECT of the select fields (the record ID when there are none) with the
-        ''' joins they and the filter fields need, the filters as WHERE, in record order. The
-        ''' upper-case WHERE appears once only: callers find the filter by it.</summary>
+        ''' joins they and the filter fields need, over constituent records only (a relationship's
+        ''' non-constituent record is no query's result, as in the host's search screen), the
+        ''' filters as WHERE, in record order. The upper-case WHERE appears once only: callers find
+        ''' the filter by it.</summary>
         Friend Function BuildSql() As String
             Dim joins As New List(Of String)
             Dim aliases As New Dictionary(Of String, String)
@@ -82,7 +84,7 @@ Namespace Eltelix.PIA.RE7.REQUEX
                 where.Append(If(f.RightParen, ")", "")).Append(If(f.AddExtraParenR2, ")", ""))
             Next
             Return "SELECT " & cols & " FROM DBO.RECORDS AS RECORDS" & String.Concat(joins.Select(Function(j) " " & j)) &
-                   " WHERE " & If(where.Length = 0, "1 = 1", where.ToString()) & " ORDER BY RECORDS.ID"
+                   " WHERE RECORDS.IS_CONSTITUENT <> 0 AND (" & If(where.Length = 0, "1 = 1", where.ToString()) & ") ORDER BY RECORDS.ID"
         End Function
 
         Private Shared Function SelectExpression(f As CSelectField, expr As Func(Of Integer, String)) As String
