@@ -46,7 +46,7 @@ Public Class ConstituentJobTests
     End Function
 
     ''' <summary>A constituent update the online service left for a host record (0: none); with
-    ''' details an address, an e-mail, a spouse, a business and an attribute (type 1).</summary>
+    ''' details an address, an e-mail, a spouse, a business and an attribute (type 1) with a comment.</summary>
     Private Sub AddUpdate(recordId As Integer, luminateId As String, first As String, last As String, Optional details As Boolean = True)
         Dim t = Constituent(first, last)
         t.Data.Biographical.System_ID = CStr(recordId)
@@ -56,7 +56,7 @@ Public Class ConstituentJobTests
                 .Phones = {New PhoneData With {.Phone_type = "Email", .Phone_number = first.ToLower() & "@example.com"}}}
             t.Data.Spouse.Biographical = New BioData With {.First_Name = "Tom", .Last_Name = last}
             t.Data.Primary_Business_information = New PrimaryBusinessData With {.Org_Name = "Acme Ltd", .Position = "Clerk"}
-            t.Data.Attributes = {New AttributeData With {.AttributeTypeID = 1, .AttributeDataType = "1", .Value = "Gardening"}}
+            t.Data.Attributes = {New AttributeData With {.AttributeTypeID = 1, .AttributeDataType = "1", .Value = "Gardening", .Comments = "Roses"}}
         End If
         AddTransaction(CONSTITUENTS, t, luminateId)
         ' As the download leaves it: linked updates one version ahead of the host's record.
@@ -107,8 +107,9 @@ Public Class ConstituentJobTests
                 Process()
             End Sub)
         Assert.Equal("Smith-Jones", db.Scalar("SELECT LAST_NAME FROM RECORDS WHERE ID = 3"))
-        Assert.Equal(1L, CLng(db.Scalar("SELECT COUNT(*) FROM RECORDS WHERE FIRST_NAME = 'Tom' AND LAST_NAME = 'Smith-Jones'")))
-        Assert.Equal("Gardening", db.Scalar("SELECT TEXT FROM CONSTITUENTATTRIBUTES WHERE PARENTID = 3 AND ATTRIBUTETYPESID = 1"))
+        ' The new spouse is joined to the record: its relationship is the record's spouse.
+        Assert.Equal("Tom Smith-Jones", db.Scalar("SELECT S.FULL_NAME FROM RECORDS R JOIN CONSTIT_RELATIONSHIPS C ON C.ID = R.SPOUSE_ID AND C.CONSTIT_ID = R.ID AND C.IS_SPOUSE <> 0 JOIN RECORDS S ON S.ID = C.RELATION_ID WHERE R.ID = 3"))
+        Assert.Equal({"Gardening", "Roses"}, db.Query("SELECT TEXT, COMMENTS FROM CONSTITUENTATTRIBUTES WHERE PARENTID = 3 AND ATTRIBUTETYPESID = 1").Rows(0).ItemArray)
         Assert.Equal(1L, CLng(db.Scalar("SELECT COUNT(*) FROM LuminateTransaction WHERE ProcessedDate IS NOT NULL AND RecordID = 3")))
     End Sub
 

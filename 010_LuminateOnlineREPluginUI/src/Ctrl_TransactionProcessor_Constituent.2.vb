@@ -403,6 +403,7 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
                                             End If
                                         End If
                                     End If
+                                    If oAttribute IsNot Nothing Then oAttribute.Fields(EattributeFields.COMMENTS) = oMIVOTRAAttributeData.Comments
                                 Next nValueCount
                             Case Else
                                 bDeleteOriginal = Me.Plugin.AttributeTypeServer.AttributeMustBeUnique(oMIVOTRAAttributeData.AttributeTypeID)
@@ -431,6 +432,8 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
                                     End If
                                 End If
                         End Select
+                        ' A new attribute keeps the online attribute's comment.
+                        If oAttribute IsNot Nothing Then oAttribute.Fields(EattributeFields.COMMENTS) = oMIVOTRAAttributeData.Comments
 
                         ' Applied rows are collected and removed after the loop, so the row
                         ' numbers used by getText stay valid while it runs.

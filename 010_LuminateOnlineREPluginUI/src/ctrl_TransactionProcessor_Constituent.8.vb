@@ -93,6 +93,9 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
                     moSpouse.Init(Me.Plugin.SessionContext)
 
                     moSpouse.Fields(EINDIVIDUAL2Fields.EFldINDIVIDUAL2FirstName) = Constituent.Fields(BBInterfaces.ERECORDSFields.EFldRECORDSFirstName)
+                    ' The new relationship is the constituent's, as its spouse.
+                    moSpouse.Fields(EINDIVIDUAL2Fields.eIndividual2RelatedrecordID) = Constituent.Fields(BBInterfaces.ERECORDSFields.RECORDS_ID)
+                    moSpouse.Fields(EINDIVIDUAL2Fields.IS_SPOUSE) = True
                     'New records should be added with no match to avoid duplicate prompts'
                     moSpouse.Fields(EINDIVIDUAL2Fields.EFldINDIVIDUAL2NoMatch) = True
                     ' These defaults are set before the grid copy, so any selected grid row for
@@ -102,6 +105,8 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
                     DoUpdateSpouseRecord(oCurrentGrid, moSpouse)
                     Try
                         moSpouse.Save()
+                        ' The constituent's spouse field names the saved relationship (Spouse() loads it from there).
+                        Constituent.Fields(BBInterfaces.ERECORDSFields.RECORDSSpouseCNH) = moSpouse.Fields(EINDIVIDUAL2Fields.INDIVIDUAL2Id)
                     Catch oEx As Exception
                         ' The Source marks which record failed for the exception handler, and
                         ' Throw keeps the original stack trace.
