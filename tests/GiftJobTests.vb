@@ -143,7 +143,8 @@ Public Class GiftJobTests
     End Sub
 
     ''' <summary>Selects all listed transactions, processes them in the bulk dialog (after the
-    ''' option steps) and returns its counts (selected, successful, unsuccessful) and log.</summary>
+    ''' option steps) and returns its counts (selected, successful, unsuccessful), log and whether the
+    ''' run left it open.</summary>
     Private Function BulkProcess(type As String, Optional options As Action(Of Form) = Nothing) As String()
         Dim result As String() = Nothing
         Run(type,
@@ -152,8 +153,10 @@ Public Class GiftJobTests
                 _answers.Enqueue(Sub(d) d.BeginInvoke(New Action(
                     Sub()
                         If options IsNot Nothing Then options(d)
+                        Dim closed As Boolean
+                        AddHandler d.FormClosed, Sub() closed = True
                         ClickButton(d, "ButtonProcess")
-                        result = {"LabelTranSelected", "LabelSuccessfulCount", "LabelIgnoredCount", "TextBoxSummary"}.Select(Function(n) d.Controls.Find(n, True)(0).Text).ToArray()
+                        result = {"LabelTranSelected", "LabelSuccessfulCount", "LabelIgnoredCount", "TextBoxSummary"}.Select(Function(n) d.Controls.Find(n, True)(0).Text).Concat({If(closed, "closed", "open")}).ToArray()
                         ClickButton(d, "ButtonCancel")
                     End Sub)))
                 AnswerNo(3)
@@ -161,6 +164,12 @@ Public Class GiftJobTests
             End Sub)
         Return result
     End Function
+
+    ''' <summary>The bulk dialog's option to add the records to the batch of that number.</summary>
+    Private Shared Sub SpecifyBatch(d As Form, number As String)
+        Click(d.Controls.Find("RadioButtonSpecifyBatch", True)(0))
+        CType(d.Controls.Find("TextBatchNumber", True)(0), AxEltelix.PIA.RE7.LO_SCWrap.AxSEditWrapper).TextBoxObject.text = number
+    End Sub
 
     <Fact>
     Public Sub BulkProcessingBatchesTheSelectedGiftsAndRegistrationCreatingTheUnlinkedDonorAndLeavesTheUnmappedGift()
@@ -173,10 +182,7 @@ Public Class GiftJobTests
         Dim split = Gift(50)
         split.Gift.Designations = {New GiftInformation.DesignationInformation With {.BackOfficeID = 5, .Amount = 30}, New GiftInformation.DesignationInformation With {.WriteInName = "Library", .Amount = 20}}
         Add(GIFTS, split)
-        Dim result = BulkProcess(GIFTS, Sub(d)
-                                            Click(d.Controls.Find("RadioButtonSpecifyBatch", True)(0))
-                                            CType(d.Controls.Find("TextBatchNumber", True)(0), AxEltelix.PIA.RE7.LO_SCWrap.AxSEditWrapper).TextBoxObject.text = "B-7"
-                                        End Sub)
+        Dim result = BulkProcess(GIFTS, Sub(d) SpecifyBatch(d, "B-7"))
         Assert.Equal({"4", "3", "1"}, result.Take(3))
         ' A split gift waits until its write-in is linked to a fund.
         Assert.Contains("Transaction 4: not processed. Its write-in fund donations need to be linked to the appropriate fund.", result(3))
@@ -184,6 +190,25 @@ Public Class GiftJobTests
         Assert.Equal({"1 40.00", "1 25.00", amy & " 30.00"}, {1, 2, 3}.Select(Function(r) BatchRow(db, r)("722.22") & " " & BatchRow(db, r)("722.4")))
         Assert.Equal("B-7", CStr(db.Scalar("SELECT BATCH_NUMBER FROM BATCHHEADER WHERE BATCHID = 1")))
         Assert.Equal(0L, CLng(db.Scalar("SELECT COUNT(*) FROM LuminateTransaction WHERE CheckedOutUserID > 0")))
+    End Sub
+
+    <Fact>
+    Public Sub BulkProcessingIntoACommittedBatchIsRefusedAndTheDialogStaysOpenWithItsSummary()
+        Dim db = Seed()
+        db.Execute("INSERT INTO BATCHHEADER (BATCHID, BATCH_NUMBER, STATUS) VALUES (1, 'B-1', 1)")
+        Add(GIFTS, Gift(40))
+        Dim fits As Boolean
+        Dim result = BulkProcess(GIFTS, Sub(d)
+                                            ' Process Now and the summary lie inside the dialog's page.
+                                            Dim group = d.Controls.Find("GroupBox2", True)(0)
+                                            fits = group.Right <= group.Parent.ClientSize.Width
+                                            SpecifyBatch(d, "B-1")
+                                        End Sub)
+        Assert.True(fits)
+        ' Its prompt to use the next batch number instead is answered No.
+        Assert.Equal({"1", "0", "1", "open"}, {result(0), result(1), result(2), result(4)})
+        Assert.Contains("Transaction 1: not processed. Batch number specified is invalid.", result(3))
+        Assert.Equal(0L, CLng(db.Scalar("SELECT COUNT(*) FROM LuminateTransaction WHERE ProcessedDate IS NOT NULL")))
     End Sub
 
     <Fact>

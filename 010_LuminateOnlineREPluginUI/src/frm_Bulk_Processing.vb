@@ -251,10 +251,6 @@ Friend Class frm_Bulk_Processing
                         .BatchNumber = ""
                     End If
                 End If
-                ' This requests the dialog close once the click handler returns, and is set only
-                ' when the batch option group is shown. After a failed run, FormClosing vetoes
-                ' that close.
-                DialogResult = Windows.Forms.DialogResult.OK
             End If
 
             If ContainsOption(EAdvancedOptions.RecordMatching) Then
@@ -308,6 +304,10 @@ Friend Class frm_Bulk_Processing
             ' one close attempt.
             mbFormIsGoodToClose = False 'The batch list form needed to fail, accept, delete everything 9/4/2008
         End If
+        ' This requests the dialog close, and is set only when the batch option group is shown.
+        ' It is set after the run, as Mono raises FormClosing at once: after a failed run,
+        ' FormClosing vetoes that close.
+        If ContainsOption(EAdvancedOptions.BatchNumber) Then DialogResult = Windows.Forms.DialogResult.OK
     End Sub
 
     Private Sub ButtonProcess_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ButtonProcess.Click
@@ -398,8 +398,8 @@ Friend Class frm_Bulk_Processing
     Private Sub ButtonCancel_Click(sender As System.Object, e As System.EventArgs) Handles ButtonCancel.Click
         ' On a modal form, setting DialogResult requests the close. Resetting the flag lets that
         ' close through even after a failed run.
-        DialogResult = DialogResult.Cancel
         mbFormIsGoodToClose = True
+        DialogResult = DialogResult.Cancel
     End Sub
 
     'Added to track whether form is loaded
