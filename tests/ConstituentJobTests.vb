@@ -46,7 +46,7 @@ Public Class ConstituentJobTests
     End Function
 
     ''' <summary>A constituent update the online service left for a host record (0: none); with
-    ''' details an address, an e-mail, a spouse, a business and an attribute (type 1).</summary>
+    ''' details an address, an e-mail, a spouse, a business and an attribute (type 1) with a comment.</summary>
     Private Sub AddUpdate(recordId As Integer, luminateId As String, first As String, last As String, Optional details As Boolean = True)
         Dim t = Constituent(first, last)
         t.Data.Biographical.System_ID = CStr(recordId)
@@ -56,7 +56,7 @@ Public Class ConstituentJobTests
                 .Phones = {New PhoneData With {.Phone_type = "Email", .Phone_number = first.ToLower() & "@example.com"}}}
             t.Data.Spouse.Biographical = New BioData With {.First_Name = "Tom", .Last_Name = last}
             t.Data.Primary_Business_information = New PrimaryBusinessData With {.Org_Name = "Acme Ltd", .Position = "Clerk"}
-            t.Data.Attributes = {New AttributeData With {.AttributeTypeID = 1, .AttributeDataType = "1", .Value = "Gardening"}}
+            t.Data.Attributes = {New AttributeData With {.AttributeTypeID = 1, .AttributeDataType = "1", .Value = "Gardening", .Comments = "Roses"}}
         End If
         AddTransaction(CONSTITUENTS, t, luminateId)
         ' As the download leaves it: linked updates one version ahead of the host's record.
@@ -107,8 +107,9 @@ Public Class ConstituentJobTests
                 Process()
             End Sub)
         Assert.Equal("Smith-Jones", db.Scalar("SELECT LAST_NAME FROM RECORDS WHERE ID = 3"))
-        Assert.Equal(1L, CLng(db.Scalar("SELECT COUNT(*) FROM RECORDS WHERE FIRST_NAME = 'Tom' AND LAST_NAME = 'Smith-Jones'")))
-        Assert.Equal("Gardening", db.Scalar("SELECT TEXT FROM CONSTITUENTATTRIBUTES WHERE PARENTID = 3 AND ATTRIBUTETYPESID = 1"))
+        ' The new spouse is joined to the record: its relationship is the record's spouse.
+        Assert.Equal("Tom Smith-Jones", db.Scalar("SELECT S.FULL_NAME FROM RECORDS R JOIN CONSTIT_RELATIONSHIPS C ON C.ID = R.SPOUSE_ID AND C.CONSTIT_ID = R.ID AND C.IS_SPOUSE <> 0 JOIN RECORDS S ON S.ID = C.RELATION_ID WHERE R.ID = 3"))
+        Assert.Equal({"Gardening", "Roses"}, db.Query("SELECT TEXT, COMMENTS FROM CONSTITUENTATTRIBUTES WHERE PARENTID = 3 AND ATTRIBUTETYPESID = 1").Rows(0).ItemArray)
         Assert.Equal(1L, CLng(db.Scalar("SELECT COUNT(*) FROM LuminateTransaction WHERE ProcessedDate IS NOT NULL AND RecordID = 3")))
     End Sub
 
@@ -154,6 +155,8 @@ Public Class ConstituentJobTests
     Public Sub Find_LinksTheRecordChosenOnTheSearchScreen_LinkingNoChoiceIsRefused()
         Dim db = StartHost()
         db.Execute("INSERT INTO RECORDS (ID, CONSTITUENT_ID, FIRST_NAME, LAST_NAME, FULL_NAME, SORT_NAME) VALUES (4, '4', 'Marie', 'Major', 'Marie Major', 'Major, Marie'), (5, '5', 'Mary', 'Major', 'Mary Major', 'Major, Mary')")
+        ' A relationship's record (a spouse, say) is no constituent: the search does not offer it.
+        db.Execute("INSERT INTO RECORDS (ID, IS_CONSTITUENT, FIRST_NAME, LAST_NAME, FULL_NAME, SORT_NAME) VALUES (6, 0, 'Mark', 'Major', 'Mark Major', 'Major, Mark')")
         AddUpdate(0, "1004", "Maryann", "Major", details:=False)
         Dim refusal As String = Nothing, found As String() = Nothing
         Run(CONSTITUENTS,
@@ -165,7 +168,7 @@ Public Class ConstituentJobTests
                         Dim search = GetAll(d).OfType(Of ctrl_TransactionProcessor_Constituent)().Single()
                         Dim matches = GetAll(search).OfType(Of AxEltelix.PIA.RE7.LO_SCWrap.AxGridWrapper)().Single(Function(g) g.Name = "Grid_Matching")
                         GetAll(search).OfType(Of Button)().Single(Function(b) b.Name = "ButtonSearch").PerformClick()
-                        found = {matches.getText(1, 1), matches.getText(2, 1)}
+                        found = Enumerable.Range(1, matches.RowCount).Select(Function(r) matches.getText(r, 1)).ToArray()
                         _answers.Enqueue(Sub(m)
                                              refusal = MessageText(m)
                                              ClickButton(m, "OK")
@@ -175,6 +178,8 @@ Public Class ConstituentJobTests
                         Item(search, "ToolStripButton_LinkSelected").PerformClick()
                     End Sub)))
                 Item(Editor, "ToolStripMenuItem_Profile_Find").PerformClick()
+                ' The editor shows the chosen record linked: it offers Unlink.
+                Assert.True(Item(Editor, "ToolStripMenuItem_Profile_Unlink").Enabled)
                 Process()
             End Sub)
         Assert.Equal({"Major, Marie", "Major, Mary"}, found)
