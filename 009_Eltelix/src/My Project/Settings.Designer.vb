@@ -21,7 +21,7 @@ Namespace My
         <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
          Global.System.Configuration.SpecialSettingAttribute(Global.System.Configuration.SpecialSetting.WebServiceUrl),  _
-         Global.System.Configuration.DefaultSettingValueAttribute("http://127.0.0.1:8471/PluginUpdateService/PluginUpdateService.svc")>  _
+         Global.System.Configuration.DefaultSettingValueAttribute("http://pluginupdate.example/PluginUpdateService/PluginUpdateService.svc")>  _
         Public ReadOnly Property LuminateOnlineREPlugin_PluginUpdateService_UpdateService() As String
             Get
                 Return CType(Me("LuminateOnlineREPlugin_PluginUpdateService_UpdateService"),String)
@@ -30,7 +30,7 @@ Namespace My
         
         <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
          Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
-         Global.System.Configuration.DefaultSettingValueAttribute("http://127.0.0.1:8471/re-luminate{0}/")>  _
+         Global.System.Configuration.DefaultSettingValueAttribute("https://re-luminate{0}.servicebus.windows.net/")>  _
         Public ReadOnly Property WebServicesVersionUrl() As String
             Get
                 Return CType(Me("WebServicesVersionUrl"),String)
