@@ -78,8 +78,7 @@ Partial Friend NotInheritable Class MergeConstituentHelper
     Public Function GetMergeConstituent(ByVal constituentID As Integer, ByVal getFields As Boolean) As OpenAPI.Proxy.V1_0.DTO.MergeConstituent
         Dim context As IBBSessionContext = If(_plugin.SessionContext, _pluginContext)
         Dim sud As CSuperData = CType(context.SuperData(_plugin.SDLK1), CSuperData)
-        Dim sql As String = GetSQL(getFields).Replace("RECORDS.ID = ?", "RECORDS.ID = " & CStr(constituentID))
-        Dim sd As CDataSet = sud.DataSets.Add(sql, CType(128 * 1024, sudRecordsetFlags), "", 0, Nothing)
+        Dim sd As CDataSet = sud.DataSets.Add(GetSQL(getFields), CType(128 * 1024, sudRecordsetFlags), "", 0, New Object() {constituentID})
         Try
             sd.OpenDataSet()
             If sd.Eof Then Return Nothing

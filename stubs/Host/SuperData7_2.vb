@@ -13,9 +13,10 @@ Namespace Eltelix.PIA.RE7.SuperData7_2
     End Class
 
     Public Class CDataSets
-        ''' <summary>A record set over the query; with the open-now flag (&amp;H1000) it is open at once.</summary>
-        Public Function Add(sql As String, Optional flags As sudRecordsetFlags = 0, Optional unused As String = "", Optional unused2 As Integer = 0, Optional unused3 As Object = Nothing) As CDataSet
-            Dim d As New CDataSet(sql)
+        ''' <summary>A record set over the query, its ? marks bound in order to the values given; with the
+        ''' open-now flag (&amp;H1000) it is open at once.</summary>
+        Public Function Add(sql As String, Optional flags As sudRecordsetFlags = 0, Optional unused As String = "", Optional unused2 As Integer = 0, Optional values() As Object = Nothing) As CDataSet
+            Dim d As New CDataSet(sql, If(values, {}))
             If (flags And sudRecordsetFlags.sudFlagOpenNow) <> 0 Then d.OpenDataSet()
             Return d
         End Function
@@ -24,15 +25,17 @@ Namespace Eltelix.PIA.RE7.SuperData7_2
     ''' <summary>The rows of a query, read forward from the first.</summary>
     Public Class CDataSet
         Private ReadOnly _sql As String
+        Private ReadOnly _values() As Object
         Private _rows As DataTable
         Private _row As Integer
 
-        Friend Sub New(sql As String)
+        Friend Sub New(sql As String, values() As Object)
             _sql = sql
+            _values = values
         End Sub
 
         Public Sub OpenDataSet()
-            _rows = Host.Db.Query(_sql)
+            _rows = Host.Db.Query(_sql, _values)
             _row = 0
         End Sub
 
