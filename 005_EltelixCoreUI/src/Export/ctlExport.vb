@@ -298,8 +298,8 @@ Public Class ctlExport
         ' Everything after the first dot is dropped. For example, "sales.2.txt" becomes "sales"
         ' followed by the new extension.
         Dim strArray() As String = Split(txt_FileName.Text, ".", , CompareMethod.Binary)
-        ' The XML formats never enable the options button, whatever SupportsOptions reports.
-        If m_oCurrentExportformat.ExportFormat = ExportFormats.XML Or m_oCurrentExportformat.ExportFormat = ExportFormats.XML_TextWriter Then
+        ' XML never enables the options button, whatever SupportsOptions reports.
+        If m_oCurrentExportformat.ExportFormat = ExportFormats.XML Then
             tbiShowDialog.Enabled = False
         Else
             tbiShowDialog.Enabled = m_oCurrentExportformat.FormatImplementor.SupportsOptions
