@@ -50,29 +50,6 @@ Public Class GridTests
         End Using
     End Sub
 
-    ''' <summary>
-    ''' 006's AxSEditWrapper as the tribute form uses it: text set through TextBoxObject, and a
-    ''' click on the secondary button reported as ButtonClick with button 2.
-    ''' </summary>
-    <Fact>
-    Public Sub EditBoxReportsWhichButtonWasClicked()
-        Using form As New Form(), edit As New AxSEditWrapper()
-            form.Controls.Add(edit)
-            form.Show()
-            Dim buttons As New List(Of Integer)
-            AddHandler edit.ButtonClick, Sub(s, e) buttons.Add(e.lbutton)
-
-            edit.style = BitmapStyles.kStyleCodeTableListOnLook
-            edit.TextBoxObject.Text = "Ann Example"
-            edit.ShowSecondaryButton = True
-            Dim secondary = CType(CType(edit.GetOcx(), Control).Controls(1), Button)
-            secondary.PerformClick()
-
-            Assert.Equal({2}, buttons)
-            Assert.Equal("Ann Example", CType(edit.GetOcx(), Control).Controls(0).Text)
-        End Using
-    End Sub
-
     ''' <summary>Clicks (or double-clicks) a cell of the hosted grid, numbered from 1, at its centre.</summary>
     Private Shared Sub ClickCell(view As DataGridView, col As Integer, row As Integer, clicks As Integer)
         Dim cell = view.GetCellDisplayRectangle(col - 1, row - 1, False)

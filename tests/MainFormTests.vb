@@ -62,7 +62,7 @@ Public Class MainFormTests
 
     <Fact>
     Public Sub OptionsAndTransactionOptionsOpenTheirDialogs()
-        OpenDatabase(0, 2)
+        OpenDatabase(0, 2).Execute("INSERT INTO BATCHHEADER (BATCHID, BATCH_NUMBER, BATCH_TYPE) VALUES (1, 'B-7', 'Gifts')")
         Dim optionsShown As Boolean
         Run(GIFTS,
             Sub()
@@ -73,7 +73,13 @@ Public Class MainFormTests
                 Find(Of ToolStripMenuItem)("OptionsToolStripMenuItem").PerformClick()
                 _answers.Enqueue(Sub(d)
                                      Click(CType(d.Controls.Find("RadioButtonSpecifyBatch", True)(0), RadioButton))
-                                     CType(d.Controls.Find("TextBatchNumber", True)(0), AxEltelix.PIA.RE7.LO_SCWrap.AxSEditWrapper).TextBoxObject.text = "B-7"
+                                     ' The batch number box's button opens the host's batch search; its batch is picked.
+                                     _answers.Enqueue(Sub(search)
+                                                          ClickButton(search, "Find")
+                                                          ClickButton(search, "OK")
+                                                      End Sub)
+                                     Dim edit = CType(d.Controls.Find("TextBatchNumber", True)(0), AxEltelix.PIA.RE7.LO_SCWrap.AxSEditWrapper)
+                                     GetAll(CType(edit.GetOcx(), Control)).OfType(Of Button)().First(Function(b) b.Visible).PerformClick()
                                      ClickButton(d, "ButtonOk")
                                  End Sub)
                 Find(Of ToolStripMenuItem)("TransactionOptionsToolStripMenuItem").PerformClick()
