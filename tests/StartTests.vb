@@ -8,13 +8,16 @@ Imports Xunit
 Public Class StartTests
     Private Const ConstituentsGuid As String = "DCEAFCC7-0290-488e-A194-953DE66D6AAB"
 
-    Private Shared Function Start(userName As String) As IBBPlugIn
+    Shared Sub New()
         ' 009's settings from this config, the start's (Tests.vbproj): Mono reads a library's application
         ' settings only from the entry assembly's config, and the tests' app domain has no entry assembly.
         Dim settings = CType(GetType(LuminateOnlineREPlugin.VersionManager).Assembly.GetType("My.MySettings").GetProperty("Default").GetValue(Nothing), Configuration.ApplicationSettingsBase)
         For Each setting In XDocument.Load(AppDomain.CurrentDomain.SetupInformation.ConfigurationFile).Descendants("My.MySettings").Elements("setting")
             settings(setting.@name) = setting.<value>.Value
         Next
+    End Sub
+
+    Private Shared Function Start(userName As String) As IBBPlugIn
         Program.OpenHostDatabase(Path.Combine(Path.GetTempPath(), "StartTests_" & Guid.NewGuid().ToString("N") & ".db"))
         Program.StartOnlineService()
         Return Program.LoadPlugin(userName)
