@@ -131,26 +131,35 @@ Public Class OptionsJobTests
     End Sub
 
     <Fact>
-    Public Sub AboutShowsThePluginVersionAndTheWebServiceVersionOfTheSavedURL()
+    Public Sub AboutShowsThePluginVersionAndTheWebServiceVersionOfTheSavedURLEachTimeItOpens()
         OpenDatabase(0, 0)
-        Dim about As String = Nothing
+        Dim abouts As New List(Of String)
         EditOptions(Sub()
                         SetConnection(Page("Constituent Merge Connection"), ServiceUrl(), "test-api-key")
                         ClickButton(_form, "btn_OK")
                     End Sub, closeAtEnd:=False)
         Dim answer As Action(Of Form) = Nothing
         answer = Sub(d)
-                     If Not Field(Of TextBox)(d, "txtInfo").Text.Contains("Web service version") Then
+                     Dim about = Field(Of TextBox)(d, "txtInfo").Text
+                     If Not (about.Contains("Plug-in version") AndAlso about.Contains("Web service version")) Then
                          _answers.Enqueue(answer)
                          Return
                      End If
-                     about = Field(Of TextBox)(d, "txtInfo").Text
+                     abouts.Add(about)
                      ClickButton(d, "OK")
                  End Sub
-        _answers.Enqueue(answer)
-        EditOptions(Sub() Click(Find(Of LinkLabel)("lnk_About")))
-        Assert.Contains("Plug-in version: " & GetType(Plugin).Assembly.GetName().Version.ToString(), about)
-        Assert.Contains("Web service version: 2.1.0", about)
+        EditOptions(Sub()
+                        For i = 1 To 5
+                            _answers.Enqueue(answer)
+                            Click(Find(Of LinkLabel)("lnk_About"))
+                        Next
+                    End Sub)
+        Assert.Equal(5, abouts.Count)
+        For Each about In abouts
+            Assert.Contains("Plug-in version: " & GetType(Plugin).Assembly.GetName().Version.ToString(), about)
+            Assert.Contains("Web service version: 2.1.0", about)
+            Assert.DoesNotContain("Error", about)
+        Next
     End Sub
 
     <Fact>

@@ -40,7 +40,8 @@ Public Class AboutForm
 
     End Class
 
-    Private Sub AboutForm_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    ' Shown, not Load: under Mono, Load runs inside CreateHandle, before InvokeRequired tells the lookups' threads from the UI thread.
+    Private Sub AboutForm_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Shown
         For Each kvp As KeyValuePair(Of String, AboutInfo) In Me._infos
             ' Entries set to Nothing are skipped. Entries that are not shown when client hosted
             ' are skipped when _clientHosted is True.
@@ -107,7 +108,9 @@ Public Class AboutForm
     End Sub
 
     Private Sub DoSomethingOnUIThread(ByVal thingToDo As Action)
-        If Me.InvokeRequired() Then
+        If Me.IsDisposed Then
+            ' A lookup that ends after the form was closed (and disposed by frm_Options) shows nothing.
+        ElseIf Me.InvokeRequired() Then
             ' Invoke blocks the worker until the UI thread has appended the text.
             Me.Invoke(thingToDo)
         Else
