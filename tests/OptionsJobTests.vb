@@ -212,6 +212,32 @@ Public Class OptionsJobTests
     End Sub
 
     <Fact>
+    Public Sub ToolsBuildTheExportTemplateOnceEveryPhoneTypeIsChosen()
+        Dim db = OpenDatabase(0, 0)
+        db.Execute("INSERT INTO TABLEENTRIES (TABLEENTRIESID, CODETABLESID, LONGDESCRIPTION, SHORTDESCRIPTION, PHONETYPE) VALUES (501402, 5014, 'Business', 'Business', 1), (501403, 5014, 'Email', 'Email', 3)")
+        Dim messages As New List(Of String)
+        Dim result As String = Nothing
+        _answers.Enqueue(Sub(d)
+                             ClickButton(d, "btnNext")
+                             AnswerMessage(messages)
+                             ClickButton(d, "btnNext")
+                             ' The refused Next leaves the focus in the grid, on the page that the next Next removes.
+                             Dim grid = CType(CType(Field(Of AxEltelix.PIA.RE7.LO_SCWrap.AxGridWrapper)(d, "AxSuperGrid70Ex1").GetOcx(), Control).Controls(0), DataGridView)
+                             For Each row As DataGridViewRow In grid.Rows
+                                 row.Cells(1).Value = If(row.Index < 2, "Email", "Business")
+                             Next
+                             ClickButton(d, "btnNext")
+                             result = Field(Of TabControl)(d, "TabControl2").SelectedTab.Controls.OfType(Of Label)().Single().Text
+                             ClickButton(d, "btnNext")
+                         End Sub)
+        EditOptions(Sub() Field(Of Button)(Page("Tools"), "Button2").PerformClick())
+        Assert.Equal("Required Field Missing: Primary Email", messages(0))
+        Assert.Equal("RELO export template created successfully.", result)
+        Assert.Equal("Luminate Online - RELO Export", db.Scalar("SELECT EXP_NAME FROM EXPORT"))
+        Assert.Equal({"501403", "501403", "501402", "501402", "501402", "501402"}, db.Query("SELECT VALUE FROM EXPORT_FILTERS ORDER BY GROUP_ID").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0))))
+    End Sub
+
+    <Fact>
     Public Sub HiddenCommandsRefreshCheckInAllShowTheRawDataAndTheTransactionGrids()
         Dim db = OpenDatabase(2, 0)
         db.Execute("UPDATE LuminateTransaction SET CheckedOutUserID = 3, CheckedOutDate = GETDATE() WHERE LuminateID = '1001'")

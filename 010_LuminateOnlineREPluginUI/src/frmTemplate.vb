@@ -47,6 +47,7 @@ Public Class frmTemplate
     ''' in btnNext_Click. Removing a page that is not present does nothing.
     ''' </summary>
     Private Sub HideAndDisplayTabs(tabPage As TabPage)
+        TabControl2.Focus() ' (under Mono removing the page that holds the focus hands it to the tab control while its selection names the removed page)
         TabControl2.TabPages.Remove(tpTemplate)
         TabControl2.TabPages.Remove(tpGrid)
         TabControl2.TabPages.Remove(tpResults)
