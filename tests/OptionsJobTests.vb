@@ -131,26 +131,35 @@ Public Class OptionsJobTests
     End Sub
 
     <Fact>
-    Public Sub AboutShowsThePluginVersionAndTheWebServiceVersionOfTheSavedURL()
+    Public Sub AboutShowsThePluginVersionAndTheWebServiceVersionOfTheSavedURLEachTimeItOpens()
         OpenDatabase(0, 0)
-        Dim about As String = Nothing
+        Dim abouts As New List(Of String)
         EditOptions(Sub()
                         SetConnection(Page("Constituent Merge Connection"), ServiceUrl(), "test-api-key")
                         ClickButton(_form, "btn_OK")
                     End Sub, closeAtEnd:=False)
         Dim answer As Action(Of Form) = Nothing
         answer = Sub(d)
-                     If Not Field(Of TextBox)(d, "txtInfo").Text.Contains("Web service version") Then
+                     Dim about = Field(Of TextBox)(d, "txtInfo").Text
+                     If Not (about.Contains("Plug-in version") AndAlso about.Contains("Web service version")) Then
                          _answers.Enqueue(answer)
                          Return
                      End If
-                     about = Field(Of TextBox)(d, "txtInfo").Text
+                     abouts.Add(about)
                      ClickButton(d, "OK")
                  End Sub
-        _answers.Enqueue(answer)
-        EditOptions(Sub() Click(Find(Of LinkLabel)("lnk_About")))
-        Assert.Contains("Plug-in version: " & GetType(Plugin).Assembly.GetName().Version.ToString(), about)
-        Assert.Contains("Web service version: 2.1.0", about)
+        EditOptions(Sub()
+                        For i = 1 To 5
+                            _answers.Enqueue(answer)
+                            Click(Find(Of LinkLabel)("lnk_About"))
+                        Next
+                    End Sub)
+        Assert.Equal(5, abouts.Count)
+        For Each about In abouts
+            Assert.Contains("Plug-in version: " & GetType(Plugin).Assembly.GetName().Version.ToString(), about)
+            Assert.Contains("Web service version: 2.1.0", about)
+            Assert.DoesNotContain("Error", about)
+        Next
     End Sub
 
     <Fact>
@@ -200,6 +209,32 @@ Public Class OptionsJobTests
         Assert.Equal("2 records were dirtied.", messages(1))
         Assert.Contains(" 1 records will be processed", messages(2))
         Assert.Equal({"1:True:2:1", "2:True:2:1", "3:True:2:2"}, db.Query("SELECT RecordID, Dirty, Action, REVersion FROM LuminateRecord ORDER BY RecordID").Rows.Cast(Of DataRow)().Select(Function(r) String.Join(":", r.ItemArray)))
+    End Sub
+
+    <Fact>
+    Public Sub ToolsBuildTheExportTemplateOnceEveryPhoneTypeIsChosen()
+        Dim db = OpenDatabase(0, 0)
+        db.Execute("INSERT INTO TABLEENTRIES (TABLEENTRIESID, CODETABLESID, LONGDESCRIPTION, SHORTDESCRIPTION, PHONETYPE) VALUES (501402, 5014, 'Business', 'Business', 1), (501403, 5014, 'Email', 'Email', 3)")
+        Dim messages As New List(Of String)
+        Dim result As String = Nothing
+        _answers.Enqueue(Sub(d)
+                             ClickButton(d, "btnNext")
+                             AnswerMessage(messages)
+                             ClickButton(d, "btnNext")
+                             ' The refused Next leaves the focus in the grid, on the page that the next Next removes.
+                             Dim grid = CType(CType(Field(Of AxEltelix.PIA.RE7.LO_SCWrap.AxGridWrapper)(d, "AxSuperGrid70Ex1").GetOcx(), Control).Controls(0), DataGridView)
+                             For Each row As DataGridViewRow In grid.Rows
+                                 row.Cells(1).Value = If(row.Index < 2, "Email", "Business")
+                             Next
+                             ClickButton(d, "btnNext")
+                             result = Field(Of TabControl)(d, "TabControl2").SelectedTab.Controls.OfType(Of Label)().Single().Text
+                             ClickButton(d, "btnNext")
+                         End Sub)
+        EditOptions(Sub() Field(Of Button)(Page("Tools"), "Button2").PerformClick())
+        Assert.Equal("Required Field Missing: Primary Email", messages(0))
+        Assert.Equal("RELO export template created successfully.", result)
+        Assert.Equal("Luminate Online - RELO Export", db.Scalar("SELECT EXP_NAME FROM EXPORT"))
+        Assert.Equal({"501403", "501403", "501402", "501402", "501402", "501402"}, db.Query("SELECT VALUE FROM EXPORT_FILTERS ORDER BY GROUP_ID").Rows.Cast(Of DataRow)().Select(Function(r) CStr(r(0))))
     End Sub
 
     <Fact>
