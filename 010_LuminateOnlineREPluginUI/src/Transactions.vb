@@ -14,7 +14,8 @@ Public Class Transactions
     Public Sub New(ByVal plugin As Plugin, ByVal transactionType As BuiltinTransactionType, ByVal transactionTypeGuids() As String, ByVal filters As FilterParameters)
         Dim pending As Tuple(Of String, SqlParameter()) = GetPendingTransactionsSQL(transactionTypeGuids)
         Dim sql As String = "SELECT "
-        If filters IsNot Nothing AndAlso filters.MaxTransactions > 0 Then sql &= "TOP (@MaxTransactions) "
+        Dim limited As Boolean = filters IsNot Nothing AndAlso filters.MaxTransactions > 0
+        If limited Then sql &= "TOP (@MaxTransactions) "
         sql &= Transaction.SELECT_ALL_COLUMNS & pending.Item1
         Dim byDate As Boolean = filters IsNot Nothing AndAlso Not filters.AllDates
         If byDate Then sql &= " AND DownloadDate >= @StartDate AND DownloadDate < @EndDate"
@@ -25,7 +26,7 @@ Public Class Transactions
             db.OpenConnection(REDataBaseAccess.EConnectionType.User)
             Dim cmd As SqlCommand = db.CreateSqlCommand(sql)
             cmd.Parameters.AddRange(pending.Item2)
-            If filters IsNot Nothing AndAlso filters.MaxTransactions > 0 Then cmd.Parameters.AddWithValue("@MaxTransactions", filters.MaxTransactions)
+            If limited Then cmd.Parameters.AddWithValue("@MaxTransactions", filters.MaxTransactions)
             If byDate Then
                 cmd.Parameters.AddWithValue("@StartDate", filters.StartDate.Date)
                 cmd.Parameters.AddWithValue("@EndDate", filters.EndDate.Date.AddDays(1))
