@@ -184,7 +184,9 @@ Public Class GiftJobTests
         Dim result = BulkProcess(GIFTS, Sub(d) SpecifyBatch(d, "B-7"))
         Assert.Equal({"4", "3", "1"}, result.Take(3))
         ' A split gift waits until its write-in is linked to a fund.
-        Assert.Contains("Transaction 4: not processed. Its write-in fund donations need to be linked to the appropriate fund.", result(3))
+        Dim summary = result(3).Split({vbCr, vbLf}, StringSplitOptions.RemoveEmptyEntries)
+        Assert.Equal("Processing Bulk Transactions. Please Wait...", summary(0))
+        Assert.Contains("Transaction 4: not processed. Its write-in fund donations need to be linked to the appropriate fund.", summary)
         Dim amy = CStr(db.Scalar("SELECT ID FROM RECORDS WHERE FIRST_NAME = 'Amy' AND LAST_NAME = 'New'"))
         Assert.Equal({"1 40.00", "1 25.00", amy & " 30.00"}, {1, 2, 3}.Select(Function(r) BatchRow(db, r)("722.22") & " " & BatchRow(db, r)("722.4")))
         Assert.Equal("B-7", CStr(db.Scalar("SELECT BATCH_NUMBER FROM BATCHHEADER WHERE BATCHID = 1")))

@@ -122,6 +122,8 @@ Public Class StartTests
             End Using
             Dim unpacked = Directory.GetDirectories(versionsDir, "7.0.2_*").Single()
             Assert.True(File.Exists(Path.Combine(unpacked, "LuminateOnlineREPluginUI.dll")))
+            ' The restarted start runs what PluginLoader picks there: it loads no plug-in assembly of its own.
+            Assert.DoesNotContain("LuminateOnlineREPluginUI", GetType(Program).Assembly.GetReferencedAssemblies().Select(Function(a) a.Name))
         Finally
             Program.OnlineServer.Stop()
             Program.OnlineServer = Nothing

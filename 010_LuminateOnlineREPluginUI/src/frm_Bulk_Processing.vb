@@ -275,7 +275,7 @@ Friend Class frm_Bulk_Processing
     Private Sub ProcessNow()
 
         ToolStripStatusLabelPleaseWait.Text = PLEASE_WAIT
-        TextBoxSummary.Text = PLEASE_WAIT
+        TextBoxSummary.Text = PLEASE_WAIT & Environment.NewLine
 
         'Determine which options the user selected.
         DetermineUserOptions()

@@ -109,11 +109,12 @@ Public Module Program
 
     ''' <summary>The host's automation of one transaction type, through the plug-in that PluginLoader
     ''' loads (as PluginHost reaches it): the count of each tab, the bulk processing, its result and the
-    ''' counts after it; then the plug-in is closed down.</summary>
+    ''' counts after it; then the plug-in is closed down. The plug-in's own members are called late, so
+    ''' this program loads no plug-in assembly of its own and the version PluginLoader picks is the one that runs.</summary>
     Public Function Automate(typeName As String) As Boolean
         Dim type = CType([Enum].Parse(GetType(EBuiltinTransactionType), typeName, True), EBuiltinTransactionType)
         Dim main As IBBLuminatePluginMain = New PluginLoader().LoadPlugin(ShellHost.SessionContext)
-        Dim automation = CType(main, LuminateOnlineREPluginUI.IAutomatablePlugin)
+        Dim automation As Object = main
         Dim writeCounts = Sub(label As String) Console.WriteLine(type.ToString() & " " & label & ": " & String.Join(", ",
             From tab In {EBuiltinTransactionTab.All, EBuiltinTransactionTab.Linked, EBuiltinTransactionTab.Matched, EBuiltinTransactionTab.Unmatched}
             Select tab.ToString() & " " & automation.GetTransactionCount(type, tab)))
