@@ -55,6 +55,7 @@ Public Class CoreUITests
         table.Rows.Add("Ann Lee", 25D) : table.Rows.Add("Bob Ray", 7.5D)
         Dim ctl As New Eltelix.CoreUI.Export.ctlExport With {.PathName = dir, .FileName = "gifts", .Separator = ";", .CreateHeader = True}
         ctl.LoadExportFormats()
+        ctl.ValidateFileName()
 
         ctl.SelectedExportFormat.FormatImplementor.ExportData(table, ctl.FileNameandPath)
 
@@ -65,18 +66,33 @@ Public Class CoreUITests
     <Fact>
     Public Sub ServerFolderPickerGivesTheServersPath()
         Dim svr As New SQLDMO.SQLServer With {.Name = "FolderSrv"}
-        svr.Folders.Add("C:\Backup\Daily")
-        Dim browse As New SQLDirBrowse With {.SQLServer = svr}
-        Dim picked As String = Nothing
-        AddHandler browse.PathSelected, Sub(s, e) picked = e.Path
-        browse.RefreshList()
-        Dim tree = CType(GetType(SQLDirBrowse).GetProperty("tvBrowse", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(browse), TreeView)
-        tree.Nodes(0).Expand()
-        tree.Nodes(0).Nodes(0).Expand()
+        svr.Folders.AddRange({"C:\Backup\Daily", "C:\Backup\Weekly"})
+        Dim browse As New SQLDirBrowse With {.SQLServer = svr, .Path = "C:\Backup\Weekly"}
+        Dim picked As New List(Of String)
+        AddHandler browse.PathSelected, Sub(s, e) picked.Add(e.Drive & " " & e.Path)
+        Using f As New Form
+            f.Controls.Add(browse)
+            f.Show()
+            browse.RefreshList()
+            Dim tree = CType(GetType(SQLDirBrowse).GetProperty("tvBrowse", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(browse), TreeView)
 
-        tree.SelectedNode = tree.Nodes(0).Nodes(0).Nodes(0)
+            tree.SelectedNode = tree.SelectedNode.PrevNode
+        End Using
 
-        Assert.Equal({"C:\Backup\Daily", "C:\Backup\Daily"}, {picked, browse.Path})
+        Assert.Equal({"C:\ C:\Backup\Weekly", "C:\ C:\Backup\Daily"}, picked)
+        Assert.Equal("C:\Backup\Daily", browse.Path)
+    End Sub
+
+    <Fact>
+    Public Sub FindInAllDirectionsWrapsToTheFirstNode()
+        Dim tv As New BBTreeView
+        For Each s In {"Ann Lee", "Bob Ray", "Cy Dunn"}
+            tv.Nodes.Add(s)
+        Next
+        tv.SelectedNode = tv.RootNode.LastNode
+
+        Assert.True(New Eltelix.CoreUI.Dialogs.TreeviewSearch(tv) With {.FindWhat = "Ann Lee"}.Find(True))
+        Assert.Equal("Ann Lee", tv.SelectedNode.Text)
     End Sub
 
     <Fact>

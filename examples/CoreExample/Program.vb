@@ -96,8 +96,7 @@ Class MainForm
         Dim browser As New BBBrowser With {.Dock = DockStyle.Fill}
         browser.Navigate2(New Uri(htm).AbsoluteUri)
         mPages("Browser") = browser
-        ' The control checks a Windows path (rooted at a drive or a backslash); MONO_IOMAP=all maps \tmp to /tmp.
-        Dim tempPath As String = Path.GetTempPath().TrimEnd("/"c, "\"c).Replace("/"c, "\"c)
+        Dim tempPath As String = Path.GetTempPath().TrimEnd("/"c, "\"c)
         Dim export As New Eltelix.CoreUI.Export.ctlExport With {.Dock = DockStyle.Top, .PathName = tempPath, .FileName = "gifts", .Separator = ",", .CreateHeader = True}
         export.LoadExportFormats()
         Dim pnl As New Panel With {.Dock = DockStyle.Fill}

@@ -175,11 +175,15 @@ Namespace UtilityCode
 
         ''' <summary>
         ''' Returns True when the path is not acceptable. A three-character path such as "C:\" skips
-        ''' the regex, because the regex needs a folder name after the root.
+        ''' the regex, because the regex needs a folder name after the root. The local folder
+        ''' separator counts as a backslash, so a local path under Mono ("/tmp/gui") is checked as
+        ''' "\tmp\gui".
         ''' </summary>
         Public Function IllegalCharsInPathName(ByVal sPathName As String) As Boolean
 
             Dim bIllegal As Boolean
+
+            sPathName = Replace(sPathName, DirectorySeparatorChar, "\")
 
             If Len(sPathName) <> 3 Then
                 bIllegal = Not RegExValidPathName(sPathName)

@@ -51,7 +51,7 @@ Public Class SQLDirBrowse
 
     Public Property Path() As String
         Get
-            Return ServerPath(Me.tvBrowse.SelectedNode.FullPath)
+            Return _Path
         End Get
         Set(ByVal Value As String)
             _Path = Value
@@ -142,8 +142,9 @@ Public Class SQLDirBrowse
     Private Sub tvBrowse_AfterSelect(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeViewEventArgs) Handles tvBrowse.AfterSelect
         Dim oArgs As New SQLDirBrowseEventArgs
         If Not Me.tvBrowse.SelectedNode Is Nothing Then
-            oArgs.Drive = System.IO.Path.GetPathRoot(Me.tvBrowse.SelectedNode.FullPath)
-            oArgs.Path = ServerPath(Me.tvBrowse.SelectedNode.FullPath)
+            oArgs.Drive = Microsoft.VisualBasic.Left(Me.tvBrowse.SelectedNode.FullPath, 3)
+            _Path = ServerPath(Me.tvBrowse.SelectedNode.FullPath)
+            oArgs.Path = _Path
         End If
         RaiseEvent PathSelected(Me, oArgs)
     End Sub
@@ -193,8 +194,9 @@ Public Class SQLDirBrowse
     End Function
 #End Region
 #Region "ServerPath(Path)"
-    'The server's path as GetFullPath gives it on Windows ("C:\\Backup" -> "C:\Backup"); under Mono
-    'GetFullPath takes a Windows path for a relative local one
+    'The server's path as GetFullPath gives it on Windows ("C:\\Backup" -> "C:\Backup"), and its drive
+    'is its first three characters ("C:\"); under Mono GetFullPath and GetPathRoot take a Windows
+    'path for a relative local one
     Private Shared Function ServerPath(ByVal sPath As String) As String
         Return System.Text.RegularExpressions.Regex.Replace(sPath, "(?<!^)\\+", "\")
     End Function
@@ -202,7 +204,7 @@ Public Class SQLDirBrowse
 #Region "findDrive()"
     'Find drive from current path
     Private Function findDrive() As PathNode
-        Dim sDrive As String = System.IO.Path.GetPathRoot(_Path)
+        Dim sDrive As String = Microsoft.VisualBasic.Left(_Path, 3)
         For Each oChild As PathNode In Me.tvBrowse.Nodes
             If StrComp(oChild.Text, sDrive, CompareMethod.Text) = 0 Then
                 Return oChild

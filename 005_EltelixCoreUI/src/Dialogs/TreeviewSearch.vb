@@ -78,6 +78,7 @@ Namespace Dialogs
 				End If
 
 				If Me.SearchDirection = EFindFieldDirection.SearchAll Then
+					If oCurrentRecord Is Nothing Then oCurrentRecord = moTreeView.RootNode.FirstNode
 					If oCurrentRecord Is moStartNode Then
 						oCurrentRecord = Nothing
 						bEndSearch = True
