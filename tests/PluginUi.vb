@@ -56,40 +56,56 @@ Public MustInherit Class PluginUi
     End Sub
 
     ''' <summary>Runs open (which shows a form of type T modally, as the program does) and the user's
-    ''' steps once that form is on screen and ready; then closes it. Dialogs opened over it meanwhile
-    ''' get the queued answers (one with no queued answer gets OK); progress forms are left to close.</summary>
+    ''' steps once that form is on screen and ready with no dialog over it; then closes it. Dialogs
+    ''' opened over it meanwhile get the queued answers (one with no queued answer gets OK); progress
+    ''' forms are left to close.</summary>
     Protected Sub RunOn(Of T As Form)(open As Action, steps As Action, Optional ready As Func(Of Boolean) = Nothing, Optional closeAtEnd As Boolean = True)
         Dim failure As Exception = Nothing
+        ' Progress forms close themselves when their work is done.
+        Dim openDialog = Function() Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.Visible AndAlso f IsNot _form AndAlso TypeOf f IsNot T AndAlso Not f.GetType().Name.StartsWith("ProgressForm"))
         Using stepTimer As New Timer With {.Interval = 300}, dialogTimer As New Timer With {.Interval = 200}
             AddHandler stepTimer.Tick,
                 Sub()
                     _form = Application.OpenForms.OfType(Of T)().FirstOrDefault()
-                    If _form Is Nothing OrElse Not _form.Visible OrElse (ready IsNot Nothing AndAlso Not ready()) Then Return
+                    If _form Is Nothing OrElse Not _form.Visible OrElse (ready IsNot Nothing AndAlso Not ready()) OrElse openDialog() IsNot Nothing Then Return
                     stepTimer.Stop()
                     Try
                         steps()
                     Catch ex As Exception
-                        failure = ex
+                        failure = If(failure, ex)
                     End Try
                     If _form.Visible AndAlso (closeAtEnd OrElse failure IsNot Nothing) Then _form.Close()
                 End Sub
             Dim deadline = Now.AddMinutes(2)
+            Dim seen As Form = Nothing
             AddHandler dialogTimer.Tick,
                 Sub()
-                    If Now > deadline Then
-                        ' A screen left waiting on something no answer gives fails the test instead of hanging it.
-                        failure = If(failure, New TimeoutException("The screen was still open after two minutes"))
+                    If Now > deadline OrElse failure IsNot Nothing Then
+                        ' A screen left waiting on something no answer gives, or a failed step or answer,
+                        ' fails the test instead of hanging it.
+                        failure = If(failure, New TimeoutException("The screen was still open after two minutes: " &
+                            String.Join(", ", Application.OpenForms.Cast(Of Form)().Select(Function(f) f.GetType().Name & " """ & f.Text & """"))))
                         For Each f In Application.OpenForms.Cast(Of Form)().Reverse().ToList()
                             f.Close()
                         Next
                         Return
                     End If
-                    ' Progress forms close themselves when their work is done.
-                    Dim dialog = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.Visible AndAlso f IsNot _form AndAlso TypeOf f IsNot T AndAlso Not f.GetType().Name.StartsWith("ProgressForm"))
-                    If dialog Is Nothing Then Return
+                    Dim dialog = openDialog()
+                    ' A dialog is answered once it has stood a whole tick, waiting in its own modal loop.
+                    If dialog Is Nothing OrElse dialog IsNot seen Then
+                        seen = dialog
+                        Return
+                    End If
+                    seen = Nothing
                     ' Answered after this tick, so that a dialog which the answer opens gets its own.
                     Dim answer = If(_answers.Count > 0, _answers.Dequeue(), Sub(d As Form) ClickButton(d, "OK"))
-                    dialog.BeginInvoke(Sub() answer(dialog))
+                    dialog.BeginInvoke(Sub()
+                                           Try
+                                               answer(dialog)
+                                           Catch ex As Exception
+                                               failure = If(failure, New Exception("Answering " & dialog.GetType().Name & " """ & dialog.Text & """", ex))
+                                           End Try
+                                       End Sub)
                 End Sub
             stepTimer.Start()
             dialogTimer.Start()
