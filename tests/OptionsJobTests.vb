@@ -66,6 +66,9 @@ Public Class OptionsJobTests
 
     ''' <summary>Answers the next file dialog with the path.</summary>
     Private Sub AnswerFileDialog(path As String, button As String)
+        ' Mono's file dialog opens in the desktop folder when the folder it remembers (~/.mono/mwf_config)
+        ' is gone, and then refuses every name while that folder does not exist either.
+        Environment.SetEnvironmentVariable("XDG_DESKTOP_DIR", IO.Path.GetTempPath())
         _answers.Enqueue(Sub(d)
                              GetAll(d).OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = path
                              ClickButton(d, button)
