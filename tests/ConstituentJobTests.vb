@@ -47,8 +47,9 @@ Public Class ConstituentJobTests
 
     ''' <summary>A constituent update the online service left for a host record (0: none); with
     ''' details an address, an e-mail, a spouse, a business and an attribute (type 1) with a comment.</summary>
-    Private Sub AddUpdate(recordId As Integer, luminateId As String, first As String, last As String, Optional details As Boolean = True)
+    Private Sub AddUpdate(recordId As Integer, luminateId As String, first As String, last As String, Optional details As Boolean = True, Optional deleteSpouse As Boolean = False)
         Dim t = Constituent(first, last)
+        t.DeleteSpouse = deleteSpouse
         t.Data.Biographical.System_ID = CStr(recordId)
         t.Data.Biographical.Last_Name.Selected = True
         If details Then
@@ -111,6 +112,31 @@ Public Class ConstituentJobTests
         Assert.Equal("Tom Smith-Jones", db.Scalar("SELECT S.FULL_NAME FROM RECORDS R JOIN CONSTIT_RELATIONSHIPS C ON C.ID = R.SPOUSE_ID AND C.CONSTIT_ID = R.ID AND C.IS_SPOUSE <> 0 JOIN RECORDS S ON S.ID = C.RELATION_ID WHERE R.ID = 3"))
         Assert.Equal({"Gardening", "Roses"}, db.Query("SELECT TEXT, COMMENTS FROM CONSTITUENTATTRIBUTES WHERE PARENTID = 3 AND ATTRIBUTETYPESID = 1").Rows(0).ItemArray)
         Assert.Equal(1L, CLng(db.Scalar("SELECT COUNT(*) FROM LuminateTransaction WHERE ProcessedDate IS NOT NULL AND RecordID = 3")))
+    End Sub
+
+    <Fact>
+    Public Sub DeleteSpouse_EndsTheSpouseRelationshipAndUnsharesBothAddresses()
+        Dim db = StartHost()
+        ' Jon Doe (record 2) and his spouse Jane as adding one leaves them: the spouse relationship
+        ' named by SPOUSE_ID, both preferred addresses shared, her phone shared with him.
+        db.Execute("INSERT INTO RECORDS (ID, KEY_INDICATOR, IS_CONSTITUENT, FIRST_NAME, LAST_NAME, FULL_NAME) VALUES (10, 'I', 0, 'Jane', 'Doe', 'Jane Doe')")
+        db.Execute("INSERT INTO CONSTIT_RELATIONSHIPS (ID, CONSTIT_ID, RELATION_ID, RELATION_TYPE, IS_SPOUSE) VALUES (20, 2, 10, 'I', -1)")
+        db.Execute("INSERT INTO CONSTIT_ADDRESS (ID, CONSTIT_ID, ADDRESS_BLOCK, PREFERRED, SHARED, SEND_MAIL) VALUES (30, 2, '5 Oak Rd', -1, -1, 0), (31, 10, '5 Oak Rd', -1, -1, 0)")
+        db.Execute("INSERT INTO CONSTIT_ADDRESS_PHONES (CONSTITADDRESSPHONESID, CONSTIT_ADDRESS_ID, PHONE_TYPE, NUMBER1, SHARE_STATUS) VALUES (40, 31, 'Home', '555-0100', 'Shared with spouse')")
+        db.Execute("UPDATE RECORDS SET SPOUSE_ID = 20 WHERE ID = 2")
+        AddUpdate(2, "1002", "Jon", "Doe", False, deleteSpouse:=True)
+        Run(CONSTITUENTS,
+            Sub()
+                DoubleClickRow(Grid("GridTransactions"), 1)
+                Dim spouse = GetAll(Editor).OfType(Of AxEltelix.PIA.RE7.LO_SCWrap.AxGridWrapper)().Single(Function(g) g.Name = "grd_Spouse")
+                Assert.Equal("(Remove Spouse Relationship)", spouse.getText(1, 2))
+                Process()
+            End Sub)
+        Assert.Equal({DBNull.Value, 0}, db.Query("SELECT R.SPOUSE_ID, C.IS_SPOUSE FROM RECORDS R, CONSTIT_RELATIONSHIPS C WHERE R.ID = 2 AND C.ID = 20").Rows(0).ItemArray)
+        Assert.Equal(0L, CLng(db.Scalar("SELECT COUNT(*) FROM QSPOUSE WHERE CONSTIT_ID = 2")))
+        Assert.Equal(0L, CLng(db.Scalar("SELECT COUNT(*) FROM CONSTIT_ADDRESS WHERE SHARED <> 0")))
+        Assert.Equal("Not shared", db.Scalar("SELECT SHARE_STATUS FROM CONSTIT_ADDRESS_PHONES WHERE CONSTITADDRESSPHONESID = 40"))
+        Assert.Equal(1L, CLng(db.Scalar("SELECT COUNT(*) FROM LuminateTransaction WHERE ProcessedDate IS NOT NULL AND RecordID = 2")))
     End Sub
 
     <Fact>

@@ -140,8 +140,10 @@ Imports Eltelix.WebServices.Adapter.RE.LO.Common
         EFldGiftAttributes = 500
         EFldRemoveSpouse = 600
         EFldRemovePrimaryBusiness = 601
+        ' The spouse tab's removal row; UpdateSpouse removes the spouse when the row's ID is 600.
+        EFldSpouseRelationship = EFldRemoveSpouse
         ' Row and case identifiers of the editor's grids (whole addresses, the primary business
-        ' address lines, the spouse relationship row); not fields of the online data.
+        ' address lines); not fields of the online data.
         EFLDBioPrimaryAddress = 2001
         EFLDBioSecondaryAddress = 2002
         EFldAddressLine1 = 2003
@@ -157,7 +159,6 @@ Imports Eltelix.WebServices.Adapter.RE.LO.Common
         EFldBusinessNAICSDescription = 2013
         EFldPreferredAddressFullAddress = 2014
         EFldPrimaryBusinessFullAddress = 2015
-        EFldSpouseRelationship = 2016
     End Enum
 
     ''' <summary>

@@ -39,6 +39,8 @@ Namespace Eltelix.PIA.RE7.ConstitData
             Values("FULL_NAME") = CStr(GetField("FULL_NAME"))
             Values("SORT_NAME") = If(CStr(GetValue("KEY_INDICATOR")) = "O", GetValue("ORG_NAME"), Trim(GetValue("LAST_NAME") & " " & GetValue("FIRST_NAME")))
             Values("DATE_LAST_CHANGED") = Now
+            ' A spouse relationship ended since the record was loaded is no longer its spouse.
+            If CInt(If(GetValue("SPOUSE_ID"), 0)) > 0 AndAlso CInt(Host.Db.Scalar("SELECT COUNT(*) FROM CONSTIT_RELATIONSHIPS WHERE ID = @p0 AND IS_SPOUSE = 0", GetValue("SPOUSE_ID"))) > 0 Then Values("SPOUSE_ID") = Nothing
             MyBase.Save()
             If String.IsNullOrEmpty(CStr(GetValue("CONSTITUENT_ID"))) AndAlso CInt(GetValue("IS_CONSTITUENT")) <> 0 Then
                 Values("CONSTITUENT_ID") = CStr(RowID)
@@ -116,6 +118,13 @@ Namespace Eltelix.PIA.RE7.ConstitData
                     _addresses.LoadFor(Context, RowID)
                 End If
                 Return _addresses
+            End Get
+        End Property
+
+        ''' <summary>Whether Links.BreakLink unshared one of its loaded addresses.</summary>
+        Friend ReadOnly Property AddressLinkBroken As Boolean
+            Get
+                Return _addresses IsNot Nothing AndAlso _addresses.Cast(Of CConstitAddress)().Any(Function(a) a.LinkBroken)
             End Get
         End Property
 
@@ -233,6 +242,9 @@ Namespace Eltelix.PIA.RE7.ConstitData
             End Get
         End Property
 
+        ''' <summary>Set once Links.BreakLink has unshared the address.</summary>
+        Friend Property LinkBroken As Boolean
+
         Public Overrides Sub Save()
             MyBase.Save()
             If _phones IsNot Nothing Then _phones.SaveFor(RowID)
@@ -273,7 +285,9 @@ Namespace Eltelix.PIA.RE7.ConstitData
 
         ''' <summary>The address stops being shared; the record keeps its own copy.</summary>
         Public Sub BreakLink(addressId As Integer)
-            If addressId = _address.RowID Then _address.Fields(ECONSTIT_ADDRESSFields.SHARED) = 0
+            If addressId <> _address.RowID Then Return
+            _address.Fields(ECONSTIT_ADDRESSFields.SHARED) = 0
+            _address.LinkBroken = True
         End Sub
     End Class
 
@@ -375,7 +389,13 @@ Namespace Eltelix.PIA.RE7.ConstitData
             End Get
         End Property
 
+        ''' <summary>A spouse whose address link was broken stops being the constituent's spouse; the
+        ''' relationship and the related record stay.</summary>
         Public Overrides Sub Save()
+            If _related IsNot Nothing AndAlso _related.AddressLinkBroken AndAlso CInt(If(GetValue("IS_SPOUSE"), 0)) <> 0 Then
+                Values("IS_SPOUSE") = 0
+                Host.Db.Execute("UPDATE RECORDS SET SPOUSE_ID = NULL WHERE SPOUSE_ID = @p0", RowID)
+            End If
             If _related IsNot Nothing Then
                 _related.Save()
                 Values("RELATION_ID") = _related.RowID
