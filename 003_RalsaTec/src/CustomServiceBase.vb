@@ -115,10 +115,15 @@ Public MustInherit Class CustomServiceBase
         ' On a security exception, this registers the source by copying EventMessageFile from
         ' the NetCommunityService source, or a default file, into a subkey named after this
         ' source. It then retries the write once, and any failure here is swallowed.
-        Dim rKey As Microsoft.Win32.RegistryKey = My.Computer.Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Services\EventLog\Eltelix", True)
-        Dim sValue As String = rKey.OpenSubKey("NetCommunityService").GetValue("EventMessageFile", "C:\WINDOWS\Microsoft.NET\Framework\v2.0.50727\EventLogMessages.dll")
-        Dim rNewKey As Microsoft.Win32.RegistryKey = rKey.CreateSubKey(Me.moEventLog.Source)
-        rNewKey.SetValue("EventMessageFile", sValue)
+        Using rKey As Microsoft.Win32.RegistryKey = My.Computer.Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Services\EventLog\Eltelix", True)
+          Dim sValue As String
+          Using rSourceKey As Microsoft.Win32.RegistryKey = rKey.OpenSubKey("NetCommunityService")
+            sValue = rSourceKey.GetValue("EventMessageFile", "C:\WINDOWS\Microsoft.NET\Framework\v2.0.50727\EventLogMessages.dll")
+          End Using
+          Using rNewKey As Microsoft.Win32.RegistryKey = rKey.CreateSubKey(Me.moEventLog.Source)
+            rNewKey.SetValue("EventMessageFile", sValue)
+          End Using
+        End Using
         Me.moEventLog.WriteEntry(sMessage, eType)
 
       Catch
@@ -264,7 +269,7 @@ Public MustInherit Class CustomServiceBase
   Protected Overridable Sub Dispose(ByVal disposing As Boolean)
     If Not Me.disposedValue Then
       If disposing Then
-        Me.moTimer.Dispose()
+        If Me.moTimer IsNot Nothing Then Me.moTimer.Dispose()
       End If
     End If
     Me.disposedValue = True
