@@ -206,10 +206,11 @@ Public Class CustomPartDisplayBase
   ''' </summary>
   Public ReadOnly Property LanguageData() As List(Of ILanguageField)
     Get
-      If mLanguageData Is Nothing Then mLanguageData = New List(Of ILanguageField)
-      ' Every read calls RegisterLanguageFields again on the same kept list. Each read therefore
-      ' adds the registered fields once more.
-      RegisterLanguageFields()
+      ' RegisterLanguageFields runs once, on the first read, when the kept list is created.
+      If mLanguageData Is Nothing Then
+        mLanguageData = New List(Of ILanguageField)
+        RegisterLanguageFields()
+      End If
       Return mLanguageData
     End Get
   End Property
