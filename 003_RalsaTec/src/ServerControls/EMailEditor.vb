@@ -19,6 +19,7 @@ Namespace ServerControls
 
         Private mMergeField As EMergeFields = EMergeFields.None
         Private Const WRAPPER_CTL_ID As String = "EmailEditorControlWrapper1"
+        Private mWrapperCtl As Control
 
 #Region "Protected Methods and Properties"
 
@@ -31,13 +32,14 @@ Namespace ServerControls
         Protected Overrides Sub CreateChildControls()
             ' The cast throws InvalidCastException at load if the control does not implement
             ' IEmailEditorControl.
-            Dim oWrapperCtl As Control = CType(Page.LoadControl("~/admin/Email/EmailEditorControl.ascx"), IEmailEditorControl)
+            Dim oWrapperCtl As Control = CType(If(Page, CType(System.Web.HttpContext.Current.Handler, Page)).LoadControl("~/admin/Email/EmailEditorControl.ascx"), IEmailEditorControl)
             ' Adding the UniqueID keeps IDs distinct when several editors share a page. For
             ' example, UniqueID "ctl00$Main$Editor1" gives
             ' "EmailEditorControlWrapper1ctl00_Main_Editor1".
             oWrapperCtl.ID = WRAPPER_CTL_ID & Me.UniqueID.Replace("$", "_")
             Me.Controls.Add(oWrapperCtl)
-            ' This must follow Controls.Add, since WrapperControl finds the child by ID. Its
+            mWrapperCtl = oWrapperCtl
+            ' This must follow the assignment above, since WrapperControl returns that child. Its
             ' EnsureChildControls call does not re-enter while creation is under way. Every newly
             ' created editor starts with DisplayOptions set to True.
             Me.WrapperControl.DisplayOptions = True
@@ -50,10 +52,9 @@ Namespace ServerControls
         Private ReadOnly Property WrapperControl As IEmailEditorControl
             Get
                 EnsureChildControls()
-                ' The ID is rebuilt from the current UniqueID, so it must equal the one built in
-                ' CreateChildControls. If this control's naming container changes afterwards, the
-                ' lookup returns Nothing.
-                Return FindControl(WRAPPER_CTL_ID & Me.UniqueID.Replace("$", "_"))
+                ' The child is kept from CreateChildControls, so it is found even if this
+                ' control's naming container changes afterwards.
+                Return CType(mWrapperCtl, IEmailEditorControl)
             End Get
         End Property
 
@@ -64,7 +65,7 @@ Namespace ServerControls
         Private ReadOnly Property WrapperControl2 As IEmailEditorControl2
             Get
                 EnsureChildControls()
-                Return FindControl(WRAPPER_CTL_ID & Me.UniqueID.Replace("$", "_"))
+                Return CType(mWrapperCtl, IEmailEditorControl2)
             End Get
         End Property
 
