@@ -24,7 +24,7 @@ Namespace ServerControls
                 oLabel.Text = "File Types Selector"
                 Me.Controls.Add(oLabel)
             Else
-                Dim oWrapperCtl As Control = Page.LoadControl("~/admin/DocUpload/FileTypesSelector.ascx")
+                Dim oWrapperCtl As Control = If(Page, CType(System.Web.HttpContext.Current.Handler, Page)).LoadControl("~/admin/DocUpload/FileTypesSelector.ascx")
                 oWrapperCtl.ID = WRAPPER_CTL_ID
                 Me.Controls.Add(oWrapperCtl)
             End If
@@ -49,10 +49,11 @@ Namespace ServerControls
 
         Public Property SelectedTypes As Generic.Dictionary(Of String, String) Implements IFileTypesSelector.SelectedTypes
             Get
+                If WrapperControl Is Nothing Then Return Nothing
                 Return WrapperControl.SelectedTypes
             End Get
             Set(value As Generic.Dictionary(Of String, String))
-                WrapperControl.SelectedTypes = value
+                If WrapperControl IsNot Nothing Then WrapperControl.SelectedTypes = value
             End Set
         End Property
 
