@@ -9,6 +9,7 @@ Namespace ServerControls
   ''' </summary>
   Public Class ImageSelectButton
     Inherits System.Web.UI.WebControls.Button
+    Implements INamingContainer
 
     Private mCBName As String = "null"
     Private mSelectedImageId As Integer = 0
@@ -38,10 +39,10 @@ Namespace ServerControls
 
     Public Property SelectedImageId() As Integer
       Get
-        ' A numeric posted value overrides the stored id. Otherwise the last id set is returned,
+        ' A numeric value in the hidden field overrides the stored id. Otherwise the last id set is returned,
         ' which is 0 by default.
         If hdnId IsNot Nothing AndAlso Not String.IsNullOrEmpty(hdnId.Value) AndAlso IsNumeric(hdnId.Value) Then
-          mSelectedImageId = CInt(Page.Request.Form(hdnId.Name))
+          mSelectedImageId = CInt(hdnId.Value)
         End If
         Return mSelectedImageId
       End Get
@@ -85,7 +86,7 @@ Namespace ServerControls
 
     Private Sub PartSelectButton_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRender
       ' ToLower is needed because "True" is not a JavaScript literal.
-      OnClientClick = String.Format("ApiSelectImage({0},'{1}',{2},{3},'{4}');return false;", CallbackFunctionName, CallbackContext, SelectedImageId, ShowImageProperties.ToString.ToLower, hdnId.ClientID)
+      OnClientClick = String.Format("ApiSelectImage({0},'{1}',{2},{3},'{4}');return false;", CallbackFunctionName, CallbackContext.Replace("\", "\\").Replace("'", "\'"), SelectedImageId, ShowImageProperties.ToString.ToLower, hdnId.ClientID)
 
       ScriptManager.RegisterClientScriptInclude(Page, GetType(String), "API", Page.ResolveUrl("Client/Scripts/api.js"))
       ScriptManager.RegisterClientScriptInclude(Page, GetType(String), "ModalDialogs", Page.ResolveUrl("Client/Scripts/ModalDialogs.js"))
