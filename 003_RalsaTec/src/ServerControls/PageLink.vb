@@ -79,11 +79,12 @@ Namespace ServerControls
         PageID = CInt(Val(txtPageID.Value))
         TabID = CInt(Val(txtTabID.Value))
         ContentTypeFilter = CInt(Val(txtContentTypeFilterId.Value))
+        PageName = txtPageName.Value
 
         ' Do a check to see if the name is null(null strings have been aknowledged as
         ' OK given certain edge cases) AND the pageId is also null.
         If PageID > 0 AndAlso Len(txtPageName.Value) > 0 Then
-          SetupExistingPageLink(lblPageLink, txtPageName.Value)
+          SetupExistingPageLink(lblPageLink, Me.Page.Server.HtmlEncode(txtPageName.Value))
         Else
           ' PageId not found
           SetupNewPageLink()
@@ -168,7 +169,7 @@ Namespace ServerControls
       lblPageLink.Style("cursor") = "pointer"
 
       ' Add a javascript onclick method to the change button (in addition to the click event below).
-      btnChange.Attributes.Add("onclick", GetPagePickerScript() & GetCallBackScript())
+      btnChange.Attributes.Add("onclick", Replace(GetPagePickerScript(), "return false;", "") & GetCallBackScript() & "; return false;")
 
       ' Show required marker.
       lblReqFldMrkr.Visible = Required
