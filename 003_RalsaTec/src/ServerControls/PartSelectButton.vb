@@ -45,7 +45,7 @@ Namespace ServerControls
     Private Sub PartSelectButton_PreRender(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.PreRender
       ' The callback name goes in as a bare script expression and the context as a quoted string.
       ' Return false stops the postback.
-      Me.OnClientClick = "ApiSelectPart(" & CallbackFunctionName & ",'" & mCBContext & "'," & mPartTypeFilter & ");return false;"
+      Me.OnClientClick = "ApiSelectPart(" & CallbackFunctionName & ",'" & mCBContext.Replace("\", "\\").Replace("'", "\'") & "'," & mPartTypeFilter & ");return false;"
       ' These buttons share the type and key, so each script is included once per page.
       ScriptManager.RegisterClientScriptInclude(Page, GetType(String), "API", Page.ResolveUrl("Client/Scripts/api.js"))
       ScriptManager.RegisterClientScriptInclude(Page, GetType(String), "ModalDialogs", Page.ResolveUrl("Client/Scripts/ModalDialogs.js"))
