@@ -32,9 +32,9 @@ Public Class TimeZonePicker
         ' copy.
         If mWrapperControl Is Nothing Then mWrapperControl = FindControl(WRAPPER_CTL_ID)
         If mWrapperControl Is Nothing Then
-            ' Page.LoadControl needs Page, so touching any wrapped property before this control is
-            ' on a page throws.
-            mWrapperControl = Page.LoadControl("~\admin\Common\TimeZonePicker.ascx")
+            ' Before this control is on a page, the page handling the current request loads the
+            ' wrapper.
+            mWrapperControl = If(Page, CType(System.Web.HttpContext.Current.Handler, Page)).LoadControl("~\admin\Common\TimeZonePicker.ascx")
             mWrapperControl.ID = WRAPPER_CTL_ID
             Controls.Add(mWrapperControl)
         End If
