@@ -195,7 +195,7 @@ Public Class UserModalPart
 #End Region
 #Region "Dialog Behavior"
     <Category("Behavior")> _
-    <DefaultValue(False)> _
+    <DefaultValue(True)> _
    <Localizable(True)>
     Public Property DialogSaveOnEnter() As Boolean
 
@@ -213,7 +213,7 @@ Public Class UserModalPart
         End Set
     End Property
     <Category("Behavior")> _
-  <DefaultValue(False)> _
+  <DefaultValue(True)> _
  <Localizable(True)>
     Public Property DialogCloseOnEscape() As Boolean
         Get
@@ -250,11 +250,11 @@ Public Class UserModalPart
 
     <Bindable(False)> _
     <Category("Behavior")> _
-    <DefaultValue(False)>
+    <DefaultValue(True)>
     <Localizable(True)> _
     Public Property UseExtJs() As Boolean
         Get
-            ' Unset means True; the DefaultValue(False) attribute only steers designer
+            ' Unset means True; the DefaultValue attribute only steers designer
             ' persistence, not this getter.
             If ViewState("UseExtJs") Is Nothing Then
                 Return True
@@ -565,7 +565,8 @@ Public Class UserModalPart
             ' Keys and values are re-encoded with UrlEncode, so a space arrives as "+" even if the
             ' original used "%20".
             finalQueryStringValue = String.Join("&", Array.ConvertAll(Of String, String)(queryStringItems.AllKeys, _
-            (Function(key) (String.Format("{0}={1}", HttpUtility.UrlEncode(key), HttpUtility.UrlEncode(queryStringItems(key)))))))
+            (Function(key) (String.Join("&", Array.ConvertAll(Of String, String)(queryStringItems.GetValues(key), _
+            Function(v) String.Format("{0}={1}", HttpUtility.UrlEncode(key), HttpUtility.UrlEncode(v))))))))
         End If
         newQueryStringItems = String.Concat("?", finalQueryStringValue)
 
@@ -678,7 +679,7 @@ Public Class UserModalPart
             ' DialogWidth ({3}, {4}) go in unquoted, so they must be JavaScript expressions such
             ' as 300. Every other value is quoted, so booleans arrive as the strings 'True' or
             ' 'False', and text values must not contain a single quote.
-            jsStartUp += String.Format("var {0} = new MIVOTRAUserModalEditor('{1}', '{2}', {3}, {4}, '{5}', '{6}', '{7}', '{8}', '{9}', '{10}', '{11}', '{12}', '{13}', '{14}', '{15}', '{16}', '{17}', '{18}', '{19}', '{20}', '{21}', '{22}', '{23}', '{24}');", ClientID, EditDialog.ClientID, mEditLink.ClientID, DialogHeight, DialogWidth, HeaderCSS, HeaderLabelCSS, DialogFormCSS, ButtonPaneCSS, ButtonCSS, SaveFail, MessageDivClientID, Message, ValidationDivCSS, SavingDivCSS, SaveButtonText, CancelButtonText, CancelEventType, CancelEventHandlerReference, DialogPosition, DialogPositionElement, DialogSaveOnEnter, DialogCloseOnEscape, MessageOnly, MessageOnlyButtonText)
+            jsStartUp += String.Format("var {0} = new MIVOTRAUserModalEditor('{1}', '{2}', {3}, {4}, '{5}', '{6}', '{7}', '{8}', '{9}', '{10}', '{11}', '{12}', '{13}', '{14}', '{15}', '{16}', '{17}', '{18}', '{19}', '{20}', '{21}', '{22}', '{23}', '{24}');", ClientID, EditDialog.ClientID, mEditLink.ClientID, IIf(String.IsNullOrEmpty(DialogHeight), "undefined", DialogHeight), IIf(String.IsNullOrEmpty(DialogWidth), "undefined", DialogWidth), HeaderCSS, HeaderLabelCSS, DialogFormCSS, ButtonPaneCSS, ButtonCSS, SaveFail, MessageDivClientID, Message.Replace("\", "\\").Replace(vbCr, "\r").Replace(vbLf, "\n"), ValidationDivCSS, SavingDivCSS, SaveButtonText, CancelButtonText, CancelEventType, CancelEventHandlerReference, DialogPosition, DialogPositionElement, DialogSaveOnEnter, DialogCloseOnEscape, MessageOnly, MessageOnlyButtonText)
 
             'formatstring to create script appended to the form when submission is saved
             jsStartUp += String.Format("{0}.doEditSave = function() {{ {1} }};", ClientID, eventSave)
