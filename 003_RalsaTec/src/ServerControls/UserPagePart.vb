@@ -167,7 +167,7 @@ Namespace ServerControls
             End Set
         End Property
 
-        <Category("Behavior"), Bindable(False), DefaultValue(False), Localizable(True)> _
+        <Category("Behavior"), Bindable(False), DefaultValue(True), Localizable(True)> _
         Public Property UseExtJs() As Boolean
             Get
                 ' Unset means Ext JS is used, so jQuery UI needs an explicit False.
@@ -389,13 +389,13 @@ Namespace ServerControls
                 ' ClientID is the JavaScript variable name, so each instance gets its own editor
                 ' object. Apostrophes in the title are escaped for the single-quoted string, e.g.
                 ' Donor's page becomes 'Donor\'s page'.
-                startupScript &= String.Format("var {0} = new MIVOTRAUserPartEditorExtJs('{1}', '{2}', {3}, {4}, '{5}');", Me.ClientID, EditDialog.ClientID, mEditLink.ClientID, DialogHeight, DialogWidth, Me.Title.Replace("'", "\'"))
+                startupScript &= String.Format("var {0} = new MIVOTRAUserPartEditorExtJs('{1}', '{2}', {3}, {4}, '{5}');", Me.ClientID, EditDialog.ClientID, mEditLink.ClientID, IIf(String.IsNullOrEmpty(DialogHeight), "undefined", DialogHeight), IIf(String.IsNullOrEmpty(DialogWidth), "undefined", DialogWidth), Me.Title.Replace("'", "\'"))
 
                 ' The doubled braces produce literal braces in String.Format output.
                 startupScript &= String.Format("{0}.doEditSave = function() {{ {1} }};", Me.ClientID, cbReference)
                 startupScript &= String.Format("Ext.onReady({0}.ExtJsReady);", Me.ClientID)
             Else
-                startupScript &= String.Format("var {0} = new MIVOTRAUserPartEditor('{1}', '{2}', {3}, {4});", Me.ClientID, EditDialog.ClientID, mEditLink.ClientID, DialogHeight, DialogWidth)
+                startupScript &= String.Format("var {0} = new MIVOTRAUserPartEditor('{1}', '{2}', {3}, {4});", Me.ClientID, EditDialog.ClientID, mEditLink.ClientID, IIf(String.IsNullOrEmpty(DialogHeight), "undefined", DialogHeight), IIf(String.IsNullOrEmpty(DialogWidth), "undefined", DialogWidth))
                 startupScript &= String.Format("{0}.doEditSave = function() {{ {1} }};", Me.ClientID, cbReference)
                 startupScript &= String.Format("$(document).ready({0}.jQueryReady);", Me.ClientID)
             End If
