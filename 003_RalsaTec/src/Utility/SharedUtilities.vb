@@ -311,16 +311,15 @@ Private Overloads Shared Function GetSvcProxyInternal(ByVal bNeedDBNum As Boolea
     Private Shared Sub GetServiceProxySettingsFromDB(ByVal connString As String, ByRef sUrl As String, ByRef DBNumToUse As Integer, ByRef EEDBNumToUse As Integer, ByRef sServiceUserName As String, ByRef sServicePassword As String)
         ' Static locals in a Shared method are shared by every caller, so settings are read once
         ' per app domain with the connection string of the first call. Later edits to dbo.setting
-        ' are not seen until restart. The dictionary is assigned before the query runs, so if the
-        ' query throws, every later call sees an empty cache and gets the default values without
-        ' retrying.
+        ' are not seen until restart. The dictionary is assigned only after the query succeeds, and
+        ' an empty result is not kept, so after a failed query the next call runs it again.
         Static keysListLock As New Object
         Static serviceProxySettings As Dictionary(Of Integer, String)
 
-        If serviceProxySettings Is Nothing Then
+        If serviceProxySettings Is Nothing OrElse serviceProxySettings.Count = 0 Then
             SyncLock keysListLock
-                If serviceProxySettings Is Nothing Then
-                    serviceProxySettings = New Dictionary(Of Integer, String)()
+                If serviceProxySettings Is Nothing OrElse serviceProxySettings.Count = 0 Then
+                    Dim loadedSettings As New Dictionary(Of Integer, String)()
                     'Keys will be encrypted/decrypted using the infinity database key?
                     Dim sSQL As String = _
                     "BEGIN TRY EXEC dbo.USP_GET_KEY_ACCESS;" + _
@@ -333,10 +332,12 @@ Private Overloads Shared Function GetSvcProxyInternal(ByVal bNeedDBNum As Boolea
                         cn.Open()
                         Dim dr As SqlDataReader = cm.ExecuteReader
                         Do While dr.Read
-                            serviceProxySettings.Add(dr.GetInt32(0), dr.GetSqlString(1))
+                            loadedSettings.Add(dr.GetInt32(0), dr.GetSqlString(1))
                         Loop
                         dr.Close()
                     End Using
+                    Threading.Thread.MemoryBarrier()
+                    serviceProxySettings = loadedSettings
                 End If
             End SyncLock
         End If
