@@ -71,5 +71,10 @@ Public Class Library004Tests
     Public Sub AsaConnectionStringLinksTheHostOnce()
         Dim asa As New Eltelix.Core.ASA.ASAConnectionString With {.ServerName = "re7srv", .DBName = "re7", .HostName = "10.0.0.5", .UserName = "dba"}
         Assert.Contains("ENG=re7srv;DBN=re7;LINKS=tcpip(10.0.0.5);User ID=dba;", asa.ToString())
+        ' A host named after a first ToString is still linked.
+        Dim later As New Eltelix.Core.ASA.ASAConnectionString With {.ServerName = "re7srv"}
+        later.ToString()
+        later.HostName = "10.0.0.5"
+        Assert.Contains("LINKS=tcpip(10.0.0.5);", later.ToString())
     End Sub
 End Class

@@ -96,20 +96,20 @@ Namespace ASA
                     sbConnection.Append(m_sDatabaseFile)
                     sbConnection.Append(";")
                 Else
-                    If Len(m_sCommLinks) = 0 Then
+                    Dim sCommLinks As String = m_sCommLinks
+                    If Len(sCommLinks) = 0 Then
                         If Len(m_sHostname) > 0 Then
                             sbConnection.Append("LINKS=tcpip(")
                             sbConnection.Append(m_sHostname)
                             sbConnection.Append(");")
                         Else
-                            ' This writes to the field, so CommLinks reads back "TCPIP" after the
-                            ' first call.
-                            m_sCommLinks = "TCPIP"
+                            ' This writes to a local, so CommLinks still reads back as it was set.
+                            sCommLinks = "TCPIP"
                         End If
                     End If
-                    If Len(m_sCommLinks) > 0 Then
+                    If Len(sCommLinks) > 0 Then
                         sbConnection.Append("LINKS=")
-                        sbConnection.Append(m_sCommLinks)
+                        sbConnection.Append(sCommLinks)
                         sbConnection.Append(";")
                     End If
                 End If
