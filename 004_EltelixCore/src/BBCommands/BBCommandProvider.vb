@@ -72,6 +72,11 @@ Public Class BBCommandProvider
         ' Runs after OnDetach, so listeners still see the commands when they react. Parents
         ' subscribed through HandleProviderDetach drop this provider at that point.
         ClearCommands()
+        For Each prv As BBCommandProvider In mAttachedProviders
+            RemoveHandler prv.OnNewContent, AddressOf HandleNewContent
+            RemoveHandler prv.OnProviderDetach, AddressOf HandleDetachContent
+            RemoveHandler prv.OnDetach, AddressOf HandleProviderDetach
+        Next
         mAttachedProviders.Clear()
         mSetCatAliasCat.Clear()
     End Sub
@@ -328,7 +333,7 @@ Public Class BBCommandProvider
         If Provider Is Nothing Then Return
         ' Searches the whole attach tree, so a provider already present as a grandchild is not
         ' added again and its commands are not merged twice.
-        If ContainsProvider(Provider) Then Return
+        If ContainsProvider(Provider) OrElse Provider.ContainsProvider(Me) Then Return
         CoreAttachProvider(False, Provider, Key)
         '  Raise a NewContentEvent
         If Not (Provider Is Nothing) Then
@@ -438,7 +443,7 @@ Public Class BBCommandProvider
         'Hash#2 - LocalCategoryName>List#1
         'List#1 - List of CategoryNames to Include Commands For
         '****************************************************************************
-        If Not Me.ContainsProvider(Provider) Then CoreAttachProvider(False, Provider, Nothing)
+        If Provider IsNot Nothing AndAlso Not Me.ContainsProvider(Provider) AndAlso Not Provider.ContainsProvider(Me) Then CoreAttachProvider(False, Provider, Nothing)
         ' Aliases are kept only for directly attached providers or for this provider itself. A
         ' provider reachable only deeper in the tree gets no alias.
         If Not mAttachedProviders.Contains(Provider) AndAlso Not Provider Is Me Then Exit Sub
@@ -631,7 +636,7 @@ Public Class BBCommandProvider
                     doMergeCat(MergedCategories, MapToCat, ID, SrcCat, SrcID)
                 Next
             End If
-        ElseIf mSetCatAliasCat.ContainsKey(Me) AndAlso CType(mSetCatAliasCat.Item(Me), Hashtable).ContainsKey(ID) Then
+        ElseIf ID IsNot Nothing AndAlso mSetCatAliasCat.ContainsKey(Me) AndAlso CType(mSetCatAliasCat.Item(Me), Hashtable).ContainsKey(ID) Then
             '  Remapped our commands in the first place, SO merge via command name
             For Each MapToCat As String In CategoryMaps(Me, ID)
                 doMergeCat(MergedCategories, CategoryName, MapToCat, SrcCat, SrcID)
