@@ -62,7 +62,8 @@ Namespace Collections
 		''' <summary>Removes a pair of Key/Value from the Collection</summary>
 		''' <param name="Key">The Key, nothing else</param>
 		Public Overridable Sub Remove(ByVal Key As String)
-			_List.Remove(Me.Item(Key))
+			Dim iPos As Integer = _Keys.IndexOf(Key)
+			If iPos >= 0 Then _List.RemoveAt(iPos)
 			_Keys.Remove(Key)
 			_Hash.Remove(Key)
 		End Sub
@@ -370,6 +371,7 @@ Namespace Collections
 					End If
 				End If
 
+				If moHashtable.ContainsKey(Key) Then Throw New System.ArgumentException(sDUPLICATE_KEY)
 				msKeyList.Insert(iIndex, Key)
 				moHashtable.Add(Key, Item)
 			End If
@@ -505,6 +507,8 @@ Namespace Collections
 		''' <summary>Adds an item to the end of the collection</summary>
 		Private Function System_Collections_IList_Add(ByVal value As Object) As Integer Implements System.Collections.IList.Add
 			Add(value)
+			If mbOneBased Then Return msKeyList.Count
+			Return msKeyList.Count - 1
 		End Function
 
 		''' <summary>Removes all items from the collection</summary>
@@ -517,28 +521,30 @@ Namespace Collections
 		''' <param name="value">The item to search for</param>
 		''' <returns>True if the item exists, else False</returns>
 		Public Function Contains(ByVal value As Object) As Boolean Implements System.Collections.IList.Contains
-			' Searches the key list, so this returns True for a key string, not for a stored item.
-			Return msKeyList.Contains(value)
+			' Searches the stored items using Equals.
+			Return moHashtable.ContainsValue(value)
 		End Function
 
 		''' <summary>Returns the index position of the specified item</summary>
 		''' <param name="value">The item to search for</param>
 		''' <returns>The index position of the item</returns>
 		Private Function System_Collections_IList_IndexOf(ByVal value As Object) As Integer Implements System.Collections.IList.IndexOf
-			If mbOneBased Then
-				' Searches keys. A key that is not found returns 0 in one-based mode and -1 in
-				' zero-based mode.
-				Return msKeyList.IndexOf(value) + 1
-			Else
-				Return msKeyList.IndexOf(value)
-			End If
+			' Searches the stored items in order. An item that is not found returns -1.
+			Dim iP As Integer
+			For iP = 0 To msKeyList.Count - 1
+				If Object.Equals(moHashtable.Item(msKeyList.Item(iP)), value) Then
+					If mbOneBased Then Return iP + 1
+					Return iP
+				End If
+			Next
+			Return -1
 		End Function
 
 		''' <summary>Inserts an item at the specified position</summary>
 		''' <param name="index">The index position of the item to be inserted</param>
 		''' <param name="value">The value to be inserted</param>
 		Private Sub System_Collections_IList_Insert(ByVal index As Integer, ByVal value As Object) Implements System.Collections.IList.Insert
-			Add(value, , , index)
+			Add(value, , index)
 		End Sub
 
 		''' <summary>Removes the item at the specified position</summary>
@@ -550,8 +556,9 @@ Namespace Collections
 		''' <summary>Remove a particular item from the collection</summary>
 		''' <param name="value">The item to remove</param>
 		Private Sub System_Collections_IList_Remove(ByVal value As Object) Implements System.Collections.IList.Remove
-			' The value is taken as a key; a value that is not a key throws.
-			Remove(CStr(value))
+			' Removes the first stored item equal to value; an item that is not found is ignored.
+			Dim iIndex As Integer = System_Collections_IList_IndexOf(value)
+			If iIndex <> -1 Then Remove(iIndex)
 		End Sub
 
 		''' <summary>Determines if the collection is fixed size</summary>
@@ -587,8 +594,8 @@ Namespace Collections
 		''' <returns>A collection containing the keys</returns>
 		Public ReadOnly Property Keys() As ICollection
 			Get
-				' Returns keys in hashtable order, not in the order of msKeyList.
-				Return moHashtable.Keys
+				' Returns a read-only view of the keys in the order of msKeyList.
+				Return ArrayList.ReadOnly(msKeyList)
 			End Get
 		End Property
 	End Class
