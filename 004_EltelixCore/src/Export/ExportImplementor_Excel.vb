@@ -128,8 +128,8 @@ Namespace Export
 
 			End While
 
-			' The count passed here includes the header row when one is created.
-			SetNumberOfRecordsExported(iRow)
+			' The count passed here excludes the header row when one is created.
+			SetNumberOfRecordsExported(CInt(IIf(Me.CreateHeader, iRow - 1, iRow)))
 
 			Try
 
@@ -204,7 +204,7 @@ Namespace Export
 
 			Next
 
-			SetNumberOfRecordsExported(iRow)
+			SetNumberOfRecordsExported(CInt(IIf(Me.CreateHeader, iRow - 1, iRow)))
 
 			Try
 
@@ -283,7 +283,7 @@ Namespace Export
 				End While
 			End With
 
-			SetNumberOfRecordsExported(iRow)
+			SetNumberOfRecordsExported(CInt(IIf(Me.CreateHeader, iRow - 1, iRow)))
 
 			Try
 
@@ -473,7 +473,7 @@ Namespace Export
 				xlDataRange.PivotTables(oDestinationSheet).PivotCache.RefreshOnFileOpen = True
 
 			Catch Ex As Exception
-
+				Throw
 			Finally
 				If Not xlWb Is Nothing Then
 					' Closes the workbook and saves the pivot table into the file before it is
