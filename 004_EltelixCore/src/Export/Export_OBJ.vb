@@ -346,7 +346,11 @@ Namespace Export
                             sColName = Replace(sColName, "/", "_")
                             sColName = Replace(sColName, "(", "_")
                             sColName = Replace(sColName, ")", "_")
+                            If IsArray(oDataRow.Item(iCount)) Then
+                                oFile.WriteElementString(sColName, Convert.ToBase64String(CType(oDataRow.Item(iCount), Byte())))
+                            Else
                                 oFile.WriteElementString(sColName, IIf(IsDBNull(oDataRow.Item(iCount)), "", oDataRow.Item(iCount)))
+                            End If
                         Next
                         oFile.WriteEndElement()
                         iRowCount += 1
@@ -396,7 +400,11 @@ Namespace Export
                             sColName = Replace(sColName, "/", "_")
                             sColName = Replace(sColName, "(", "_")
                             sColName = Replace(sColName, ")", "_")
-                            oFile.WriteElementString(sColName, IIf(IsDBNull(.Fields(iCount).Value), "", .Fields(iCount).Value))
+                            If IsArray(.Fields(iCount).Value) Then
+                                oFile.WriteElementString(sColName, Convert.ToBase64String(CType(.Fields(iCount).Value, Byte())))
+                            Else
+                                oFile.WriteElementString(sColName, IIf(IsDBNull(.Fields(iCount).Value), "", .Fields(iCount).Value))
+                            End If
                         Next
                         oFile.WriteEndElement()
                         iRowCount += 1
