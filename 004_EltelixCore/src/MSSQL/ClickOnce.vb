@@ -28,6 +28,7 @@ Namespace MSSQL
         Public Function List() As System.Collections.ArrayList
             Dim moDBInfo As SQLDBInfo
             Dim moTAL As New System.Collections.ArrayList
+            Dim moReader As System.Data.SqlClient.SqlDataReader = Nothing
             Try
                 With moSQLCon
                     ' ChangeDatabase needs an open connection; if it is closed, the empty Catch
@@ -38,7 +39,6 @@ Namespace MSSQL
                     moCM = .CreateCommand
 
                     moCM.CommandText = "SELECT Name, FileName FROM sysdatabases"
-                    Dim moReader As System.Data.SqlClient.SqlDataReader
                     moReader = moCM.ExecuteReader
                     While moReader.Read
                         Dim moDBInfoTmp As New SQLDBInfo
@@ -64,6 +64,10 @@ Namespace MSSQL
                     moReader = Nothing
                 End With
             Catch
+            Finally
+                If Not moReader Is Nothing Then
+                    moReader.Close()
+                End If
             End Try
 
             Return moTAL
