@@ -279,7 +279,7 @@ Namespace MSSQL
       While dr.Read
         ' Val accepts the spid column whether it arrives as a number or as text.
         If Val(dr("spid")) = SPID Then
-          Select Case CStr(dr("cmd")).ToUpper
+          Select Case CStr(dr("cmd")).Trim.ToUpper
             ' The listed commands and plain SELECT are refused. Any other command may be killed.
             Case "CHECKPOINT SLEEP", "LAZY WRITER", "LOCK MONITOR", "SELECT", "SIGNAL HANDLER"
               dr.Close()
@@ -476,8 +476,8 @@ Namespace MSSQL
         cmd.Parameters.Add("@dbname", DatabaseName)
         cmd.Parameters.Add("@optname", optionText(DatabaseOption))
 
+        Dim dr As SqlClient.SqlDataReader = Nothing
         Try
-          Dim dr As SqlClient.SqlDataReader
           dr = cmd.ExecuteReader
           ' Only the first row is read. Column 1 holds the setting as ON or OFF. With no rows the
           ' default False is returned.
@@ -495,8 +495,9 @@ Namespace MSSQL
           End While
           dr.Close()
         Catch
-          ' Any error while reading reports the option as True.
-          Return True
+          ' Any error while reading closes the reader and is passed on to the caller.
+          If Not dr Is Nothing Then dr.Close()
+          Throw
         End Try
       End Get
 
@@ -513,12 +514,13 @@ Namespace MSSQL
         cmd.Parameters.Add("@dbname", DatabaseName)
         cmd.Parameters.Add("@optname", optionText(DatabaseOption))
         ' sp_dboption takes TRUE or FALSE as text. Failures, such as missing permission, are
-        ' swallowed, so the setter gives no sign of them.
+        ' passed on to the caller.
         cmd.Parameters.Add("@optvalue", CStr(IIf(Value, "TRUE", "FALSE")))
 
         Try
           cmd.ExecuteNonQuery()
         Catch
+          Throw
         End Try
       End Set
     End Property
