@@ -225,8 +225,8 @@ Namespace Settings
 
                 If Not oCfg Is Nothing Then
                     Try
-                        oSettingObject = oReader.GetValue(oCfg.SettingName, oField.FieldType)
-                    Catch ex As InvalidOperationException
+                        oSettingObject = oReader.GetValue(oCfg.SettingName, If(oField.FieldType.IsEnum, [Enum].GetUnderlyingType(oField.FieldType), oField.FieldType))
+                    Catch ex As InvalidOperationException When ConfigurationManager.AppSettings(oCfg.SettingName) Is Nothing
                         If oCfg.Required Then
                             Throw New EltelixException("The setting '" & oCfg.SettingName & "' is required in the app.config file '" & AppDomain.CurrentDomain.SetupInformation.ConfigurationFile() & "'", ex)
                         Else
@@ -278,6 +278,7 @@ Namespace Settings
 
             Catch ex As Exception
                 ' This can get thrown if there's a type conversion error, etc.
+                Throw New EltelixException("Unable to read registry setting '" & sSettingName & "'", ex)
             End Try
 
             Return oReturn
