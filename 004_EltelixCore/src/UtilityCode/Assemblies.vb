@@ -99,6 +99,7 @@ Namespace UtilityCode
             Try
                 assm = Assembly.LoadFrom(FileName)
             Catch ex As BadImageFormatException
+                Throw New AssemblyLoadException("Error loading package from : " & FileName & Chr(13) & Chr(10) & ex.Message, FileName, ex)
 
             Catch ex As Exception
                 Throw New AssemblyLoadException("Error loading package from : " & FileName & Chr(13) & Chr(10) & ex.Message, FileName, ex)
