@@ -370,7 +370,7 @@ Namespace UtilityCode
                 sFilename = System.IO.Path.GetFileName(sFileNameAndPath)
                 ' Removes the name's length from the end of the full path: "C:\Data\a.txt" has 13
                 ' characters, 13 - 5 = 8, giving "C:\Data\", which is trimmed to "C:\Data".
-                sPath = Left(IO.Path.GetFullPath(sFileNameAndPath), Len(sFileNameAndPath) - Len(sFilename))
+                sPath = Left(IO.Path.GetFullPath(sFileNameAndPath), Len(IO.Path.GetFullPath(sFileNameAndPath)) - Len(sFilename))
                 If Len(sPath) > 0 Then
                     If sPath.EndsWith(System.IO.Path.DirectorySeparatorChar) Then
                         sPath = sPath.TrimEnd(System.IO.Path.DirectorySeparatorChar)
@@ -486,7 +486,7 @@ Namespace UtilityCode
                     Finally
                         ' Finally also runs on each Return inside the loop, so the buffer is freed
                         ' on every exit.
-                        If netPath.ToInt32 <> 0 Then
+                        If Not netPath.Equals(IntPtr.Zero) Then
                             Marshal.FreeHGlobal(netPath)
                             netPath = Nothing
                         End If
