@@ -21,8 +21,8 @@ Namespace UtilityCode
       CTY_NEWZEALAND = 5
     End Enum
 
-    Private mWordArr As String(,)
-    Private miInstalledCountry As InstalledCountry
+    <ThreadStatic()> Private mWordArr As String(,)
+    <ThreadStatic()> Private miInstalledCountry As InstalledCountry
 
     Public Function BBString(ByVal sString As String) As String
       Dim lAppInstalledCountry As InstalledCountry
@@ -33,7 +33,7 @@ Namespace UtilityCode
         'check if we need to rebuild the array
         lAppInstalledCountry = GetInstalledCountryFromLocale()
 
-        ' The table is cached in the module and rebuilt whenever the current thread's culture maps
+        ' The table is cached per thread and rebuilt whenever the current thread's culture maps
         ' to a different country.
         If mWordArr Is Nothing OrElse miInstalledCountry <> lAppInstalledCountry Then
           miInstalledCountry = lAppInstalledCountry
@@ -189,6 +189,7 @@ Namespace UtilityCode
        {"GL~", "GL"}, _
        {"zip code", "postcode"}, _
        {"analyze", "analyse"}, _
+       {"program~", "program"}, _
        {"American", "Australian"}, _
        {"alphabetize", "alphabetise"}, _
        {"behavior", "behaviour"}, _
@@ -222,6 +223,7 @@ Namespace UtilityCode
        {"GL~", "GL"}, _
        {"zip code", "post code"}, _
        {"analyze", "analyse"}, _
+       {"program~", "program"}, _
        {"American", "New Zealander"}, _
        {"alphabetize", "alphabetise"}, _
        {"synchronize", "synchronise"}, _
@@ -236,6 +238,8 @@ Namespace UtilityCode
        {"installment", "instalment"}, _
        {"license~", "licence"}, _
        {"barcode", "barcode"}, _
+       {"pledge~", "pledge"}, _
+       {"program~", "program"}, _
        {"GL~", "GL"}, _
        {"fiscal~", "fiscal"}, _
        {"center", "centre"}, _
@@ -244,6 +248,7 @@ Namespace UtilityCode
       Dim sAllWords(,) As String = { _
                                    {"check~", "check"}, _
                                    {"pledge~", "pledge"}, _
+                                   {"program~", "program"}, _
                                    {"license~", "license"}, _
                                    {"GL~", "GL"}, _
                                    {"fiscal~", "fiscal"}}
