@@ -15,8 +15,8 @@ Namespace UtilityCode
 
       '//Fix for currency fields displaying with locale settings, but being saved in database as non-locale settings (i.e. decimal instead of comma and comma instead of decimal
       sTxt = sFld
-      ' Both paths strip group separators before the checks below; currency also drops the symbol
-      ' and rewrites accounting negatives.
+      ' Currency strips group separators and the symbol and rewrites accounting negatives before the
+      ' checks below; numbers keep their group separators until their placement has been checked.
       If bIsCurrency Then
         sDP = System.Globalization.NumberFormatInfo.CurrentInfo.CurrencyDecimalSeparator
         sThou = System.Globalization.NumberFormatInfo.CurrentInfo.CurrencyGroupSeparator
@@ -24,7 +24,6 @@ Namespace UtilityCode
       Else
         sDP = System.Globalization.NumberFormatInfo.CurrentInfo.NumberDecimalSeparator
         sThou = System.Globalization.NumberFormatInfo.CurrentInfo.NumberGroupSeparator
-        sTxt = RemoveNumericFormatting(sTxt)
       End If
 
       '//Here is where we replace non-standard characters with what works for this local and then process
@@ -63,6 +62,7 @@ Namespace UtilityCode
 
             If Not IsNum Then Exit For
           Next i
+          If Not bIsCurrency Then sTxt = RemoveNumericFormatting(sTxt)
 
         End If
 
