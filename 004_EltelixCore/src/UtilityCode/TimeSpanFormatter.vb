@@ -66,8 +66,8 @@ Namespace UtilityCode
         sParts(3) = PluralText(t.Seconds, t.Seconds & " second", "")
         Return SmartJoin(sDelim, sParts)
       Else
-        ' Milliseconds are appended as a plain integer, e.g. 5 s 250 ms gives "5.250 seconds".
-        Return t.Seconds & "." & t.Milliseconds & " seconds"
+        ' Milliseconds are zero-padded to three digits, e.g. 5 s 50 ms gives "5.050 seconds".
+        Return t.Seconds & "." & t.Milliseconds.ToString("000") & " seconds"
       End If
     End Function
 
@@ -85,7 +85,7 @@ Namespace UtilityCode
         sParts(2) = PluralText(t.Seconds, t.Seconds & " second", "")
         Return SmartJoin(sDelim, sParts)
       Else
-        Return t.Seconds & "." & t.Milliseconds & " seconds"
+        Return t.Seconds & "." & t.Milliseconds.ToString("000") & " seconds"
       End If
     End Function
 
