@@ -79,6 +79,8 @@ Namespace UtilityCode
             UserInfo.szTitle = sTitle
             UserInfo.szDomainName = sDomain
             UserInfo.dwFlags = CInt(iDialogFlags)
+            UserInfo.dwHelpID = lHelpID
+            UserInfo.szHelpFile = sHelpFile
             ' UserInfo is passed ByRef, so fCanceled is written back by the dialog and read below.
             hBrowser = OpenUserBrowser(UserInfo)
 
@@ -104,6 +106,8 @@ Namespace UtilityCode
                     ' dialog was not cancelled.
                     CloseUserBrowser(hBrowser)
                 End Try
+            Else
+                CloseUserBrowser(hBrowser)
             End If
             Return colUsers
         End Function
@@ -198,7 +202,7 @@ Namespace UtilityCode
                     StringBuilder(255)
             Dim iRet As Integer
             iRet = GetClassName(lHwnd, _
-                    szClassName, szClassName.MaxCapacity)
+                    szClassName, szClassName.Capacity)
             If iRet > 0 Then
                 Return szClassName.ToString
             Else
