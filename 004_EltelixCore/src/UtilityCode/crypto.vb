@@ -61,7 +61,7 @@ Namespace UtilityCode
         ' Uses the key specified and makes it legal for the algorithm
         ' being used.
         ' The method also resizes the initialization vector (IV) to the
-        ' key length, limited to the maximum legal block size.
+        ' block size of the algorithm.
         '-----------------------------------------------------------------------
         Private Function GetLegalKey(ByVal Key As String) As Byte()
             Dim sTemp As String
@@ -92,16 +92,16 @@ Namespace UtilityCode
                 Throw New Exception("Invalid key specified")
             End If
 
-            '-- Key and IV should be the same size.
+            '-- IV should be the same size as the block.
             If moCryptoService.LegalBlockSizes.Length > 0 Then
                 '-- Get the maximum legal block size
                 Dim maxBlockSize As Integer = moCryptoService.LegalBlockSizes(0).MaxSize
 
-                '-- Set the IV to the key size
-                ReDim Preserve mbyIV(sTemp.Length - 1)
+                '-- Set the IV to the block size
+                ReDim Preserve mbyIV(CInt(moCryptoService.BlockSize / 8 - 1))
 
                 '-- Lower the IV length if it's too long
-                If sTemp.Length * 8 > maxBlockSize Then
+                If mbyIV.Length * 8 > maxBlockSize Then
                     ReDim Preserve mbyIV(CInt(maxBlockSize / 8 - 1))
                 End If
             End If
@@ -343,7 +343,13 @@ Namespace UtilityCode
             'Reads the whole stream from the start into a byte array.
             Dim bBuf(CInt(oStream.Length - 1)) As Byte
             oStream.Position = 0
-            oStream.Read(bBuf, 0, bBuf.Length)
+            Dim nRead As Integer = 0
+            Dim n As Integer
+            Do While nRead < bBuf.Length
+                n = oStream.Read(bBuf, nRead, bBuf.Length - nRead)
+                If n <= 0 Then Exit Do
+                nRead += n
+            Loop
             Return bBuf
         End Function
         '-----------------------------------------------------------
