@@ -482,7 +482,11 @@ Public Module Win32Security
         'Sometimes the COM GetObject function returns Nothing instead of a bona fide 
         'exception.  Wrap it here and throw a reasonable-looking exception.
         Try
-            Return GetObject(sPath)
+            Dim oResult As Object = GetObject(sPath)
+            If oResult Is Nothing Then
+                Throw New InvalidOperationException("GetObject returned Nothing.")
+            End If
+            Return oResult
         Catch ex As Exception
             Throw New Exceptions.EltelixException("Unable to get object with path " & sPath, ex)
         End Try
