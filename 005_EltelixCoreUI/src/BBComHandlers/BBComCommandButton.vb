@@ -14,6 +14,7 @@ Namespace BBComHandlers
 		Private _Cmd As ImplementedCommand
 		Private _ID As String
 		Private _CategoryName As String
+		Private _Menu As BBComContextMenu
 
 		Sub New()
 			MyBase.New()
@@ -24,9 +25,9 @@ Namespace BBComHandlers
 		End Sub
 
 		Sub Init(ByVal Provider As BBCommandProvider, ByVal ID As String, ByVal CategoryName As String)
-			' This unhooks only when Provider is the provider already held. On first use _Provider
+			' This unhooks the provider already held. On first use _Provider
 			' is Nothing and nothing happens.
-			HandleDetach(Provider, New EventArgs)
+			HandleDetach(_Provider, New EventArgs)
 			_Provider = Provider
 			_ID = ID
 			_CategoryName = CategoryName
@@ -66,6 +67,10 @@ Namespace BBComHandlers
 		''' With no command, the button is hidden and disabled.
 		''' </summary>
 		Private Sub HandleCmdDetach(ByVal sender As Object, ByVal args As BBCommandDetachArgs)
+			If Not _Cmd Is Nothing Then
+				RemoveHandler _Cmd.OnDetach, AddressOf HandleCmdDetach
+				RemoveHandler _Cmd.StateChanged, AddressOf HandleCmdState
+			End If
 			_Cmd = Nothing
 			Me.Enabled = False
 			Me.Visible = False
@@ -90,10 +95,13 @@ Namespace BBComHandlers
 		End Sub
 
 		Protected Overrides Sub OnClick(ByVal e As System.EventArgs)
+			MyBase.OnClick(e)
 			If Not _Cmd Is Nothing Then
 				' A command with children opens a menu of them instead of clicking.
 				If _Cmd.ImplementedCommands.Count > 0 Then
+					If Not _Menu Is Nothing Then _Menu.Dispose()
 					Dim mnu As BBComContextMenu = New BBComContextMenu(_Provider, _Cmd.ChildCategoryName)
+					_Menu = mnu
 					' Point(0, Height) puts the menu at the button's bottom-left corner.
 					mnu.Show(Me, New Point(0, Me.Size.Height))
 					mnu = Nothing
@@ -101,6 +109,14 @@ Namespace BBComHandlers
 					_Cmd.InvokeClick()
 				End If
 			End If
+		End Sub
+
+		Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+			If disposing AndAlso Not _Menu Is Nothing Then
+				_Menu.Dispose()
+				_Menu = Nothing
+			End If
+			MyBase.Dispose(disposing)
 		End Sub
 
 	End Class
