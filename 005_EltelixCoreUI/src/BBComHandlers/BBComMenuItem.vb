@@ -193,7 +193,9 @@ Public Class BBComMenuItem
     ''' </summary>
     Protected Friend Sub ClearMenuItems(ByVal mnuItems As System.Windows.Forms.Menu.MenuItemCollection)
         Dim mnu As BBComMenuItem
-        For Each mnu In mnuItems
+        Dim items(mnuItems.Count - 1) As MenuItem
+        mnuItems.CopyTo(items, 0)
+        For Each mnu In items
             If Not mnu Is Nothing Then
                 setSelectHandler(mnu, True)
                 mnu.BBCommand = Nothing
@@ -692,7 +694,7 @@ Public Class BBComMenuItem
 
 
             Dim sfo As System.Drawing.Text.TextRenderingHint = gr.TextRenderingHint
-            gr.SmoothingMode = Drawing.Drawing2D.SmoothingMode.AntiAlias
+            gr.TextRenderingHint = System.Drawing.Text.TextRenderingHint.AntiAlias
             Dim sf As System.Drawing.StringFormat = DrawingResources.DrawHelpers.GenericStringFormat(StringFormatFlags.LineLimit Or StringFormatFlags.NoWrap, StringAlignment.Near, StringAlignment.Near)
             ' Show underlines the letter after '&' in the item text. For the shortcut, None below
             ' draws '&' literally.
@@ -715,7 +717,7 @@ Public Class BBComMenuItem
                     gr.DrawString(msShortCutText, font, DrawingResources.DrawHelpers.BrushCache.GetSolidBrush(gr, DrawingResources.DrawHelpers.BBFancyColors.Disabled), New RectangleF(bounds.Left, bounds.Top, bounds.Width - mFixedSz.Width, bounds.Height), sf)
                 End If
             End If
-            gr.SmoothingMode = sfo
+            gr.TextRenderingHint = sfo
         Else
             ' A separator is measured 8 high, so a line at top + 4 sits in the middle.
             gr.DrawLines(DrawingResources.DrawHelpers.BrushCache.GetPen(gr, DrawingResources.DrawHelpers.BBFancyColors.Disabled), New System.Drawing.Point() {New System.Drawing.Point(bounds.Left + mFixedSz.Width + 8, bounds.Top + 4), New System.Drawing.Point(bounds.Right - 1, bounds.Top + 4)})
@@ -822,7 +824,7 @@ Public Class BBComMenuItem
                         End With
 
                     Else
-                        If Environment.OSVersion.Version.Major >= 5 AndAlso Environment.OSVersion.Version.Minor >= 1 Then
+                        If Environment.OSVersion.Version.Major > 5 OrElse (Environment.OSVersion.Version.Major = 5 AndAlso Environment.OSVersion.Version.Minor >= 1) Then
                             rc.Inflate(0, -1)
                         End If
                         DrawingResources.DrawHelpers.DrawSelectedBackground(e.Graphics, rc, DrawingResources.DrawHelpers.BBSelectedState.Normal, 255)
@@ -836,7 +838,7 @@ Public Class BBComMenuItem
                             e.Graphics.FillRectangle(DrawingResources.DrawHelpers.BrushCache.GetSolidBrush(e.Graphics, TopItemBackColor), rc)
                         End If
                     Else
-                        If Environment.OSVersion.Version.Major >= 5 AndAlso Environment.OSVersion.Version.Minor >= 1 Then
+                        If Environment.OSVersion.Version.Major > 5 OrElse (Environment.OSVersion.Version.Major = 5 AndAlso Environment.OSVersion.Version.Minor >= 1) Then
                             rc.Inflate(0, -1)
                         End If
                         e.Graphics.FillRectangle(DrawingResources.DrawHelpers.BrushCache.GetSolidBrush(e.Graphics, TopItemBackColor), rc)
@@ -845,9 +847,9 @@ Public Class BBComMenuItem
 
                 Dim sf As System.Drawing.StringFormat = DrawingResources.DrawHelpers.GenericStringFormat(StringFormatFlags.LineLimit Or StringFormatFlags.NoWrap, StringAlignment.Near, StringAlignment.Center)
                 If State And DrawItemState.NoAccelerator AndAlso Me.HideAccelerators Then
-                    sf.HotkeyPrefix = System.Drawing.Text.HotkeyPrefix.Show
+                    sf.HotkeyPrefix = System.Drawing.Text.HotkeyPrefix.Hide
                 Else
-                    sf.HotkeyPrefix = System.Drawing.Text.HotkeyPrefix.None
+                    sf.HotkeyPrefix = System.Drawing.Text.HotkeyPrefix.Show
                 End If
 
                 If Not Me.IsSeperator Then
