@@ -58,7 +58,9 @@ Namespace BBComHandlers
 				End If
 				Enabled = .Enabled
 				ToolTipText = .InfoText
-				DropMenu = Nothing
+				If .ImplementedCommands.Count = 0 Then
+					DropMenu = Nothing
+				End If
 				If Not .Checked Then
 					Checked = .Checked
 				End If
@@ -71,7 +73,7 @@ Namespace BBComHandlers
 						Me.Style = BBToolbarItemStyles.ButtonWithDropdown
 						'START ADDS 3/1/02
 						If Not Me.Image Is Nothing Then    'don't show text on dropdowns with images.
-							Me.DisplayStyle = DisplayStyle Xor BBToolbarItemDisplayStyles.ShowText
+							Me.DisplayStyle = DisplayStyle And Not BBToolbarItemDisplayStyles.ShowText
 						End If
 						'END ADDS 3/1/02
 					Else 'click on control causes default selection 
