@@ -87,6 +87,8 @@ Namespace BBComHandlers
             AddHandler mCommands.OnNewContent, AddressOf HandleNewContent
             AddHandler mCommands.OnDetach, AddressOf HandleDetach
             AddHandler mCommands.OnProviderDetach, AddressOf HandleProviderDetach
+            RemoveHandler _SrcProvider.OnStateChange, AddressOf HandleStateChange
+            AddHandler _SrcProvider.OnStateChange, AddressOf HandleStateChange
             mGroups.Add(NewCategoryName)
             mCommands.Category(mCat).AliasCategories(TBPROV, NewCategoryName)
         End Sub
@@ -99,6 +101,8 @@ Namespace BBComHandlers
             AddHandler mCommands.OnNewContent, AddressOf HandleNewContent
             AddHandler mCommands.OnDetach, AddressOf HandleDetach
             AddHandler mCommands.OnProviderDetach, AddressOf HandleProviderDetach
+            RemoveHandler _SrcProvider.OnStateChange, AddressOf HandleStateChange
+            AddHandler _SrcProvider.OnStateChange, AddressOf HandleStateChange
             mGroups.AddRange(NewCategoryNames)
             mCommands.Category(mCat).AliasCategories(TBPROV, NewCategoryNames)
         End Sub
@@ -346,8 +350,11 @@ Namespace BBComHandlers
         Protected Overrides Sub Dispose(ByVal disposing As Boolean)
             ' Application.Idle is a static event and would keep this control reachable and rebuild
             ' it after disposal.
-            If disposing Then _
-              RemoveHandler System.Windows.Forms.Application.Idle, AddressOf HandleTurnSuspendOff
+            If disposing Then
+                RemoveHandler System.Windows.Forms.Application.Idle, AddressOf HandleTurnSuspendOff
+                RemoveHandler _SrcProvider.OnStateChange, AddressOf HandleStateChange
+                If mCommands IsNot Nothing Then mCommands.Detach()
+            End If
             MyBase.Dispose(disposing)
         End Sub
 
