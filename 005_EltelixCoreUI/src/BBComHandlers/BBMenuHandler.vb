@@ -342,6 +342,7 @@ Friend Class BBMenuHandler
                 If Not mProvider Is Nothing Then
                     RemoveHandler mProvider.OnNewContent, AddressOf HandleContent
                     RemoveHandler mProvider.OnDetach, AddressOf HandleDetach
+                    RemoveHandler System.Windows.Forms.Application.Idle, AddressOf HandleTurnSuspendOff
                 End If
 
                 If Not (mRootItem Is Nothing) Then
@@ -406,6 +407,9 @@ Friend Class BBMenuHandler
         ' AssignHandle happens only when the sender is the current form; a stale handle event from
         ' another form still refreshes the theme.
         ReleaseHandlers()
+        If Not mForm Is Nothing Then
+            AddHandler mForm.HandleCreated, AddressOf HandleNewHandle
+        End If
         If sender Is mForm Then
             AssignHandle(mForm.Handle)
         End If
@@ -829,6 +833,7 @@ Friend Class BBMenuHandler
                             wJustClip.Offset(wBounds.Left, wBounds.Top)
                             rgnMsg.Translate(-wBounds.Left, -wBounds.Top)
                             oG.SetClip(rgnMsg, Drawing.Drawing2D.CombineMode.Intersect)
+                            rgnMsg.Dispose()
                             If Me.RenderTopMenuItemBG(oG, rcClip) Then
                                 Me.RenderMenuItems(oG, New Drawing.Point(-wBounds.Left, -wBounds.Top))
                                 oG.Dispose()
@@ -915,6 +920,10 @@ Friend Class BBMenuHandler
     ''' ReleaseHandle is wrapped because the handle may already have been released on WM_DESTROY.
     ''' </summary>
     Public Sub Dispose() Implements IDisposable.Dispose
+        If Not mProvider Is Nothing Then
+            RemoveHandler mProvider.OnNewContent, AddressOf HandleContent
+            RemoveHandler mProvider.OnDetach, AddressOf HandleDetach
+        End If
         ReleaseHandlers()
         mForm = Nothing
         mParentMenu = Nothing
