@@ -239,7 +239,9 @@ Public Class FontComMenu
 		If sz <= 0! Then sz = 8.0!
 		Try
 			' Always in points, whatever unit the earlier font used.
-			ActiveFont = New Font(fam, sz, ValidateStyle(fam, style), System.Drawing.GraphicsUnit.Point)
+			Using nf As New Font(fam, sz, ValidateStyle(fam, style), System.Drawing.GraphicsUnit.Point)
+				ActiveFont = nf
+			End Using
 		Catch
 			' If the font cannot be built, the old font stays and no event is raised.
 			ActiveFont = oldActiveFont
