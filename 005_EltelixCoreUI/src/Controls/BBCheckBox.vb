@@ -58,6 +58,7 @@ Namespace Controls
         ''' </summary>
         Private Sub getTheme()
             TextRect = Rectangle.Empty
+            CheckBoxRect = Rectangle.Empty
             If (mobuttonTheme IsNot Nothing) Then
                 mobuttonTheme.Dispose()
             End If
@@ -123,7 +124,7 @@ Namespace Controls
             Select Case Align
                 Case ContentAlignment.BottomCenter
                     RectToAlign.Y = Container.Bottom - RectToAlign.Height
-                    RectToAlign.Y = DrawHelpers.MidPt(Container.Top, Container.Height - RectToAlign.Height)
+                    RectToAlign.X = DrawHelpers.MidPt(Container.Left, Container.Width - RectToAlign.Width)
                     Container.Height = Container.Height - (RectToAlign.Height + GAP)
                 Case ContentAlignment.BottomLeft
 
