@@ -410,8 +410,8 @@ Namespace Controls
 
             ' Restore the user name.
             If (Style And EBBColumnHeadingStyles.CanRename) <> 0 Then
-                ' A missing value keeps the current UserName as the getter returns it.
-                UserName = oINI.GetIni(Section, "username", UserName)
+                ' A missing value keeps the current stored user name, so the fallback to Name stays.
+                UserName = oINI.GetIni(Section, "username", CStr(mUserName))
             Else
                 UserName = Nothing
             End If
