@@ -353,6 +353,7 @@ Namespace Controls
                 sw.Flush()
                 memStream.Position = 0
                 Dim sF As New System.Runtime.Serialization.Formatters.Soap.SoapFormatter
+                sF.Binder = New ControlXmlBinder
                 Return DirectCast(sF.Deserialize(memStream), BBControlBase)
             Catch ex As Exception
                 Throw ex
@@ -361,6 +362,24 @@ Namespace Controls
                 sw.Close()
             End Try
         End Function
+
+        ''' <summary>Limits the types that FromXML may create to controls, drawing types and simple data types.</summary>
+        Private NotInheritable Class ControlXmlBinder
+            Inherits System.Runtime.Serialization.SerializationBinder
+            Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As System.Type
+                Dim t As System.Type = System.Type.GetType(typeName & ", " & assemblyName, False)
+                Dim e As System.Type = t
+                Do While Not e Is Nothing AndAlso e.HasElementType
+                    e = e.GetElementType()
+                Loop
+                If e Is Nothing OrElse Not (e.IsPrimitive OrElse e.IsEnum OrElse e Is GetType(String) OrElse e Is GetType(Decimal) OrElse e Is GetType(DateTime) _
+                        OrElse e.Assembly Is GetType(System.Drawing.Color).Assembly _
+                        OrElse e.Assembly Is GetType(BBControlBase).Assembly OrElse GetType(BBControlBase).IsAssignableFrom(e)) Then
+                    Throw New System.Runtime.Serialization.SerializationException("Type not permitted in control XML: " & typeName)
+                End If
+                Return t
+            End Function
+        End Class
 
         ''' <summary>Converts control to XML string</summary>
         ''' <returns></returns>
