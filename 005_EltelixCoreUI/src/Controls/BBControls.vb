@@ -326,7 +326,7 @@ Namespace Controls
                     End If
                 ElseIf Not Value.Equals(mImageKey) Then
                     mImageKey = Value
-                    RaiseEvent Invalidate(Me, New System.EventArgs)
+                    RaiseEvent InvalidateSize(Me, New System.EventArgs)
                 End If
             End Set
         End Property
@@ -546,12 +546,12 @@ Namespace Controls
         End Function
 
         ''' <summary>
-        ''' Items sort by their ToString text using String.CompareTo, which is culture-sensitive. A
+        ''' Items sort by their ToString text using String.Compare, which is culture-sensitive. A
         ''' Nothing argument sorts after this item.
         ''' </summary>
         Public Function CompareTo(ByVal obj As Object) As Integer Implements System.IComparable.CompareTo
             If obj Is Nothing Then Return -1
-            Return Me.ToString.CompareTo(obj.ToString)
+            Return String.Compare(Me.ToString, obj.ToString)
         End Function
     End Class
 #End Region
