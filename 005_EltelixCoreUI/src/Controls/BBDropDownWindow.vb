@@ -18,6 +18,7 @@ Namespace Controls
         Private Declare Function SetParent Lib "user32" Alias "SetParent" (ByVal hWndChild As IntPtr, ByVal hWndNewParent As IntPtr) As IntPtr
         Private Declare Function SetCapture Lib "user32" Alias "SetCapture" (ByVal hwnd As IntPtr) As IntPtr
         Private Declare Function SetFocus Lib "user32" Alias "SetFocus" (ByVal hwnd As IntPtr) As IntPtr
+        Private Declare Function ReleaseCapture Lib "user32" Alias "ReleaseCapture" () As Boolean
 #End Region
 
         Event CloseUp(ByVal sender As Object, ByVal args As EventArgs)
@@ -50,8 +51,10 @@ Namespace Controls
         Private OldParent As Control
         Private OldIndex As Integer
         Private OldBounds As Rectangle
+        Private OldVisible As Boolean
         Public Sub ShowDropdown(ByVal HostedControl As Control, ByVal OwnerScreenRectangle As Rectangle)
             OldParent = HostedControl.Parent
+            OldVisible = HostedControl.Visible
             OldBounds = HostedControl.Bounds
             If Not OldParent Is Nothing Then
                 OldIndex = OldParent.Controls.IndexOf(HostedControl)
@@ -108,6 +111,7 @@ Namespace Controls
             RemoveHandler System.Windows.Forms.Application.Idle, AddressOf HandleIdle
             If mShown Then
                 mShown = False
+                ReleaseCapture()
                 Hide()
                 If Controls.Count > 0 Then
                     Dim HostedControl As Control = Controls(0)
@@ -115,6 +119,7 @@ Namespace Controls
                     If Not OldParent Is Nothing Then
                         OldParent.Controls.Add(HostedControl)
                         HostedControl.Bounds = OldBounds
+                        HostedControl.Visible = OldVisible
                         OldParent.Controls.SetChildIndex(HostedControl, OldIndex)
                     End If
                 End If
