@@ -60,12 +60,12 @@ Namespace Controls
                     rect.Offset(1, 1)
                     cr = DrawingResources.DrawHelpers.BlendColors(SystemColors.ControlLightLight, SystemColors.Control, 75)
                     hDC.SetForeColor(cr)
-                    DrawText(hDC.getDC(), hAnsiText, intTextLen, rect, TextFormat)
+                    DrawText(hDC.getDC(), hAnsiText, -1, rect, TextFormat)
                     cr = DrawingResources.DrawHelpers.BlendColors(Color.Black, SystemColors.Control, 75)
                     rect.Offset(-1, -1)
                 End If
                 hDC.SetForeColor(cr)
-                DrawText(hDC.getDC(), hAnsiText, intTextLen, rect, TextFormat)
+                DrawText(hDC.getDC(), hAnsiText, -1, rect, TextFormat)
             Catch
             Finally
                 If Not hDC Is Nothing Then hDC.Dispose()
