@@ -21,7 +21,7 @@ Namespace Controls
             Select Case meMRUType
                 Case MRUType.IntegerValue
                     ' Caps typing at the digit count of the maximum, so 99999999 gives 8. Only the
-                    ' integer type sets this here; the Maximum setter sets it for every type.
+                    ' integer type sets this here; the Maximum setter sets it for every type but decimal.
                     MaxLength = Len(CStr(mlMaximum))
                 Case MRUType.TextValue
 
@@ -72,7 +72,7 @@ Namespace Controls
             End Get
             Set(ByVal Value As Integer)
                 mlMaximum = Value
-                MaxLength = Len(CStr(mlMaximum))
+                If meMRUType <> MRUType.DecimalValue Then MaxLength = Len(CStr(mlMaximum))
             End Set
         End Property
 
@@ -123,6 +123,7 @@ Namespace Controls
                 Dim sTextToSave As String
                 Dim sTemp As String
 
+                .BeginUpdate()
                 Try
                     Dim oUserIni As Eltelix.Core.Settings.UserIni
                     oUserIni = GetUserIni()
@@ -162,6 +163,8 @@ Namespace Controls
         End Sub
 
         Private Function isValidEntry(ByVal sVal As String) As Boolean
+            Dim lVal As Long
+            Dim dVal As Decimal
             Select Case meMRUType
                 Case MRUType.IntegerValue
                     ' Plain digits only, with no sign or separator, starting or ending in a
@@ -171,16 +174,16 @@ Namespace Controls
                         isValidEntry = True
                     End If
                     If isValidEntry = True Then
-                        isValidEntry = If(CInt(sVal) < mlMinimum OrElse CInt(sVal) > mlMaximum, 0, 1)
+                        isValidEntry = Long.TryParse(sVal, lVal) AndAlso lVal >= mlMinimum AndAlso lVal <= mlMaximum
                     End If
                 Case MRUType.DecimalValue
-                    ' CInt rounds before the range test. With Minimum 1, "0.6" rounds to 1 and
-                    ' passes, while "0.4" fails.
+                    ' The range test uses the exact value, so with Minimum 1 both "0.6" and
+                    ' "0.4" fail.
                     If System.Text.RegularExpressions.Regex.IsMatch(sVal, "(^\d*\.?\d*[1-9]+\d*$)|(^[1-9]+\d*\.\d*$)") Then
                         isValidEntry = True
                     End If
                     If isValidEntry = True Then
-                        isValidEntry = If(CInt(sVal) < mlMinimum OrElse CInt(sVal) > mlMaximum, 0, 1)
+                        isValidEntry = Decimal.TryParse(sVal, System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture, dVal) AndAlso dVal >= mlMinimum AndAlso dVal <= mlMaximum
                     End If
                 Case MRUType.TextValue
                     isValidEntry = True
