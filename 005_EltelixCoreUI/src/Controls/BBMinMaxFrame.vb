@@ -257,7 +257,7 @@ Namespace Controls
 				End If
 				nExtra = rFullCaption.Height - rEmptyCaption.Height
 				mCaptionRect.Height += nExtra
-				mImageRect = New Rectangle(New Point(3, DrawHelpers.MidPt(0, mCaptionRect.Height - mImageRect.Height)), mImageSize)
+				mImageRect = New Rectangle(New Point(3, DrawHelpers.MidPt(0, mCaptionRect.Height - mImageSize.Height)), mImageSize)
 				If Not HideMinMaxButtons Then
 					mButtonsRect = mCaptionRect
 					mButtonsRect.Inflate(0, -(3 + (nExtra / 2)))
@@ -551,6 +551,7 @@ Namespace Controls
 			Set(ByVal Value As Boolean)
 				If Value <> mNoMinMaxButtons Then
 					mNoMinMaxButtons = value
+					Recalc()
 					Invalidate()
 				End If
 			End Set
@@ -859,6 +860,9 @@ Namespace Controls
 			End If
 			MyBase.Deserialize(info, context)
 			Me.InitializeComponent()
+			If Not Font Is Nothing Then
+				mCaptionFont = DirectCast(Font.Clone, Font)
+			End If
 			Try
 				MyBase.Text = CType(info.GetValue(Me.GetType.Name & "Caption", GetType(String)), String)
 				' The state is restored into the field directly. No state-change events fire, and
@@ -888,9 +892,6 @@ Namespace Controls
 					g.Dispose()
 				End If
 			End Try
-			If Not Font Is Nothing Then
-				mCaptionFont = DirectCast(Font.Clone, Font)
-			End If
 			' The layout fields are NonSerialized and are rebuilt here from the restored text and
 			' image.
 			CalcCaptionElements()
