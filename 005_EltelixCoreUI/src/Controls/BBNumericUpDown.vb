@@ -246,7 +246,7 @@ Namespace Controls
 				Return mDecDigits
 			End Get
 			Set(ByVal Value As Integer)
-				Value = Math.Min(Math.Max(Value, 0), 99)
+				Value = Math.Min(Math.Max(Value, 0), 28)
 				If Value <> mDecDigits Then
 					mDecDigits = Value
 				End If
@@ -333,6 +333,7 @@ Namespace Controls
 			If Not BBControlBase.IsDisposedControl(mSpin) Then
 				mSpin.Width = SystemInformation.VerticalScrollBarWidth
 			End If
+			MyBase.OnSystemColorsChanged(e)
 		End Sub
 	End Class
 End Namespace
