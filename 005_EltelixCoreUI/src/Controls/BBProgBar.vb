@@ -511,7 +511,7 @@ Namespace Controls
 						End If
 						If FilledRect.Width > 0 AndAlso FilledRect.Height > 0 Then
 							Dim om As Drawing2D.SmoothingMode = Params.Graphics.SmoothingMode
-							If mActualPct >= 100 Then
+							If mActualPct >= 1 Then
 								Params.Graphics.FillPie(DrawHelpers.BrushCache.GetSolidBrush(drawColor), FilledRect, 0, 360)
 								Params.Graphics.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
 								Params.Graphics.DrawArc(System.Drawing.SystemPens.ControlDarkDark, FilledRect, 0, 360)
@@ -581,7 +581,9 @@ Namespace Controls
 
 #Region "IComparable"
 		Public Function CompareTo(ByVal obj As Object) As Integer Implements IComparable.CompareTo
-			' obj must be a Single or Nothing, because Single.CompareTo throws for any other type.
+			' obj must be a Single, a BBProgBar or Nothing. Another BBProgBar is compared by its
+			' Value, because Single.CompareTo throws for any other type.
+			If TypeOf obj Is BBProgBar Then obj = CType(obj, BBProgBar).Value
 			Return Value.CompareTo(obj)
 		End Function
 #End Region
