@@ -134,7 +134,7 @@ Namespace Controls
 		Private Sub ShowSizeBar(ByVal r As Rectangle)
 			' Erase the previous frame first, or a second inversion leaves stale bars on screen.
 			HideSizeBar()
-			If Me.RectangleToScreen(Me.Bounds).IntersectsWith(r) Then
+			If Me.RectangleToScreen(Me.ClientRectangle).IntersectsWith(r) Then
 				mLastSizeBar = r
 				DrawBar(mLastSizeBar)
 			End If
@@ -410,7 +410,7 @@ Namespace Controls
 					sz.Width = (e.X - 1) - mSizeCtrl.Left
 				End If
 				If mSizeCtrl.Dock = DockStyle.Bottom Then
-					If mSizeY AndAlso e.Y < (mSizeCtrl.Top + mSizeCtrl.Height) - SIZEBUFFER AndAlso e.Y > mSizeCtrl.Parent.Top + 6 Then
+					If mSizeY AndAlso e.Y < (mSizeCtrl.Top + mSizeCtrl.Height) - SIZEBUFFER AndAlso e.Y > mSizeCtrl.Parent.ClientRectangle.Top + 6 Then
 						' A Bottom control grows by how far the pointer moved above its top, e.g.
 						' Top 200 and release at Y 180 add 20.
 						sz.Height += (mSizeCtrl.Top - e.Y)
