@@ -71,6 +71,16 @@ Namespace Controls
             Set(ByVal value As Boolean)
                 If Not mbScrollButtons.Equals(value) Then
                     mbScrollButtons = value
+                    If moTheme IsNot Nothing Then
+                        moTheme.Dispose()
+                        moTheme = Nothing
+                        Dim oNewTheme As BBThemeMgr = New BBThemeMgr(Handle, ThemeClass)
+                        If oNewTheme.ThemeAvailable Then
+                            moTheme = oNewTheme.[Self]
+                        Else
+                            oNewTheme.Dispose()
+                        End If
+                    End If
                     LayoutRectangles()
                 End If
             End Set
@@ -134,8 +144,6 @@ Namespace Controls
             Cursor.Current = Cursors.Default ' Force the cursor because the VS dev wants a global entry in solution explorer that is shared among all developers for that project.  Why do they care?
             MouseOverItem = HitTest(New Point(e.X, e.Y))
             MyBase.OnMouseMove(e)
-
-            PerformClick()
         End Sub
 
         Private Sub InvalidateItem(ByVal eWhat As EMouseOverItem)
@@ -197,6 +205,7 @@ Namespace Controls
                         PerformClick()
 
                         mTimer = New Timers.Timer(mInitDelay)
+                        mTimer.SynchronizingObject = Me
                         mTimer.Start()
                     End If
                 End If
@@ -384,6 +393,7 @@ Namespace Controls
         End Sub
 
         Private Sub mTimer_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles mTimer.Elapsed
+            If sender IsNot mTimer Then Return
             PerformClick()
             ' Each tick shortens the interval to two thirds until it is 50 ms or less. Starting
             ' from 400: 266.7, 177.8, 118.5, 79.0, 52.7, then 35.1, where it stays.
