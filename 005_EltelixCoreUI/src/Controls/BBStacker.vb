@@ -386,9 +386,9 @@ Public Property BreakGap() As Integer
 
   ''' <summary>
   ''' Only applies when the pointer is over no child. A probe 3 pixels left finds a child whose
-  ''' right edge is near; a probe 3 pixels up finds one whose bottom edge is near. The same child in
-  ''' both means its corner, so both axes size. Each probe restores the point, so the other probe
-  ''' offsets only one axis.
+  ''' right edge is near; a probe 3 pixels up finds one whose bottom edge is near. When neither finds
+  ''' a child, a probe 3 pixels up and left finds one whose corner is near, so both axes size. Each
+  ''' probe restores the point, so the other probe offsets only one axis.
   ''' </summary>
   Private Sub getSizeControl()
     mSizeX = False
@@ -411,8 +411,11 @@ Public Property BreakGap() As Integer
         testpoint.Y = testpoint.Y + 3
       
         If otherctrl Is thisctrl Then
+          If otherctrl Is Nothing Then
+            otherctrl = GetChildAtPoint(PointToClient(New Point(testpoint.X - 3, testpoint.Y - 3)))
+          End If
           If (Not otherctrl Is Nothing) Then
-            mSizeCtrl = thisctrl
+            mSizeCtrl = otherctrl
             mSizeX = True
             mSizeY = True
           End If
@@ -436,7 +439,7 @@ Public Property BreakGap() As Integer
             'Must see if clicking on top area or side area of container is heavier 
             ' than clicking on bottom area or other side. Do this by comparing point 
             ' to the corner on both axes and finding shorter distance
-            If Math.Abs(CType(thisctrl.Right - testpoint.X, Integer)) <= Math.Abs(CType(otherctrl.Bottom - testpoint.Y, Integer)) Then
+            If Math.Abs(CType(thisctrl.Right - PointToClient(testpoint).X, Integer)) <= Math.Abs(CType(otherctrl.Bottom - PointToClient(testpoint).Y, Integer)) Then
               mSizeX = True
               mSizeCtrl = thisctrl
             Else
