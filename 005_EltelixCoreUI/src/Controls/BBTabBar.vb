@@ -524,9 +524,15 @@ Namespace Controls
                 'There wasn't a 'prev' focus (probably first, but maybe just hidden)
                 'so try to go to the 'end' based on dir
                 If dir <= 0 Then                 'Get the last item
-                    ' For dir < 0 this repeats the range already searched, so a backward move from
-                    ' index 1 or higher does not wrap.
-                    For i = st - 1 To 0 Step -1 'Try from the last index
+                    ' For dir < 0 this scans from the last index down to the item after the start,
+                    ' so a backward move wraps. For dir = 0 it scans the items before the start.
+                    Dim hi As Integer = st - 1
+                    Dim lo As Integer = 0
+                    If dir < 0 Then
+                        hi = mItems.Count - 1
+                        lo = st + 1
+                    End If
+                    For i = hi To lo Step -1 'Try from the last index
                         Dim o As BBTabItem = CType(mItems(i), BBTabItem)
                         If o.Visible AndAlso o.Enabled Then
                             startTab = o
@@ -621,6 +627,7 @@ Namespace Controls
             mMouseItem = Nothing
             mSelected = Nothing
             mItems.Clear()
+            CalcTabs(True)
         End Sub
 
         Public Sub CopyTo(ByVal array As System.Array, ByVal index As Integer) Implements System.Collections.ICollection.CopyTo
@@ -797,11 +804,13 @@ Namespace Controls
                 cnt += 1
                 Dim edges As BBTabItem.ETabEdges = Nothing
 
-                ' A lone tab gets both edges and the first of several gets the left edge. All
-                ' other tabs get 0.
+                ' A lone tab gets both edges, the first of several gets the left edge and the last
+                ' of several gets the right edge. All other tabs get 0.
                 If cnt = oo.Count Then
                     If cnt <= 1 Then
                         edges = BBTabItem.ETabEdges.Both
+                    Else
+                        edges = BBTabItem.ETabEdges.Right
                     End If
                 ElseIf cnt = 1 Then
                     edges = BBTabItem.ETabEdges.Left
@@ -821,7 +830,7 @@ Namespace Controls
                     End If
                     r = o.Rect(st)
                     ' Tabs outside the invalidated region are not drawn.
-                    If pevent.Graphics.Clip.IsVisible(r) Then
+                    If pevent.Graphics.IsVisible(r) Then
                         o.Render(pevent.Graphics, r, moTheme, edges)
                     End If
                 End If
@@ -830,7 +839,7 @@ Namespace Controls
 
             ' Painted last and widened by 2 pixels on each side, so it covers the separators of
             ' adjacent tabs.
-            If SelectedItem IsNot Nothing Then
+            If SelectedItem IsNot Nothing AndAlso SelectedItem.Visible Then
                 SelectedItem.State = BBThemeMgr.EGenericThemePartStates.Pushed
                 SelectedItem.Render(pevent.Graphics, Rectangle.Inflate(SelectedItem.Rect(st), 2, 0), moTheme, selectedEdges)
             End If
