@@ -81,7 +81,7 @@ Namespace Controls
                 Exit Sub
             End If
 
-            If Not gr.Clip.IsVisible(rColumnBounds) Then
+            If Not gr.IsVisible(rColumnBounds) Then
                 Return
             End If
 
@@ -504,13 +504,14 @@ Namespace Controls
             rRow.Height = oCurrent.MinSize.Height
             rRow.Width = Math.Max(ClientSize.Width, AutoScrollMinSize.Width)
             rFocusRect = Nothing
+            Dim rgnClip As Region = gr.Clip
 
             ' Each pass moves the clip top down to the bottom of the row just handled and stacks
             ' the next visible row directly below. For example, with a clip of 0..100 and 18 pixel
             ' rows, rows at 0, 18, 36, 54, 72 and 90 are collected, and the row at 108 ends the
             ' loop.
             While (Not oCurrent Is Nothing) AndAlso (rClip.Height > 0)
-                If rClip.IntersectsWith(rRow) AndAlso gr.Clip.IsVisible(rRow) Then
+                If rClip.IntersectsWith(rRow) AndAlso rgnClip.IsVisible(rRow) Then
                     ' If the node is selected into the special FocusRect Rectangle.
                     If oCurrent Is Selected Then
                         rFocusRect = rRow
@@ -530,6 +531,7 @@ Namespace Controls
                 If rRow.Y > rClip.Bottom Then Exit While
 
             End While
+            rgnClip.Dispose()
 
             Return Nodes
 
