@@ -534,12 +534,14 @@ Namespace Controls
                                 Me.Font = Nothing
                             Else
                                 FontChanged = True
+                                If Not (Me.mFont Is Nothing) Then Me.mFont.Dispose()
                                 Me.mFont = CType(Value.Clone, Font)
                             End If
 
                         Else
 
                             FontChanged = True
+                            If Not (Me.mFont Is Nothing) Then Me.mFont.Dispose()
                             Me.mFont = CType(Value.Clone, Font)
 
                         End If
