@@ -387,7 +387,7 @@ Partial Public Class BBTreeView
       rBounds = rHdr
 
       ' rBounds is set before this exit, so callers get bounds even for headers outside the clip.
-      If Not gr.Clip.IsVisible(rHdr) Then Exit Sub
+      If Not gr.IsVisible(rHdr) Then Exit Sub
 
       Dim st As GraphicsState
       ' State is saved only when IntersectClip is applied further down; the Restore at the end
@@ -542,6 +542,7 @@ Partial Public Class BBTreeView
             With oTheme.Item(gr, rText, BBThemeMgr.EThemePart.HeaderItem)
               .Font = Me.HeaderFont
               .DrawText(col.Value, GenericStringFormat(StringFormatFlags.NoWrap, col.HeaderTextAlign))
+              .Dispose()
             End With
           Else
             RenderObject(gr, col.Value, HeaderFont, rText, GenericStringFormat(StringFormatFlags.NoWrap, col.HeaderTextAlign), Me, System.Drawing.SystemBrushes.ControlText, Nothing, Nothing)
