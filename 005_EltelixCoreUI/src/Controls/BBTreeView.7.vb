@@ -88,8 +88,17 @@ Namespace Controls
 				End Get
 				Set(ByVal Value As Integer)
 					If Value.Equals(mHeaderHgt) Then Exit Property
+					Dim lastHgt As Integer = TotalHeadingHeight()
 					mHeaderHgt = Value
 					If Count > 0 AndAlso ShowColumnHeaders Then
+						If Treeview IsNot Nothing AndAlso TotalHeadingHeight() <> lastHgt Then
+							With Treeview
+								If .RootNode IsNot Nothing AndAlso .AutoRedraw Then
+									.AutoScrollMinSize = New Size(.AutoScrollMinSize.Width, .AutoScrollMinSize.Height + TotalHeadingHeight() - lastHgt)
+								End If
+								.doInvalidate(New Region(.ClientRectangle))
+							End With
+						End If
 						' The ImageKey flag makes HandleChange re-measure the heading height, so
 						' it is passed here even though no image changed.
 						HandleChange(Nothing, New BBTreeColumn.BBTreeColumnChangedArgs(BBTreeColumn.EBBTreeColumnProps.ImageKey))
@@ -124,10 +133,10 @@ Namespace Controls
 					' The setter keeps its own clone and disposes the previous one, so the caller
 					' still owns Value. A Nothing value throws on Clone.
 					moCaptionFont = CType(Value.Clone, Font)
-					mMinHeaderHgt = 0
 					If Len(Caption) > 0 Then
 						HandleChange(Nothing, New BBTreeColumn.BBTreeColumnChangedArgs(BBTreeColumn.EBBTreeColumnProps.ImageKey))
 					End If
+					mMinHeaderHgt = 0
 				End Set
 			End Property
 
@@ -411,7 +420,7 @@ Namespace Controls
 
 					HideSizeBar()
 
-					If Treeview.RectangleToScreen(Treeview.Bounds).IntersectsWith(shtr) Then
+					If Treeview.RectangleToScreen(Treeview.ClientRectangle).IntersectsWith(shtr) Then
 						mLastSizeBar = shtr
 						DrawBar(mLastSizeBar)
 					End If
