@@ -295,6 +295,7 @@ Partial Public Class BBTreeView
             End Get
             Set(ByVal Value As Object)
                 Me.UserName = Value
+                SetValueHandler(False)
                 SetValueHandler(True)
             End Set
         End Property
@@ -621,7 +622,7 @@ Partial Public Class BBTreeView
         Friend Sub selectRange(ByVal oFrom As BBTreeNode, ByVal oTo As BBTreeNode)
             Dim oStart As BBTreeNode
             Dim nTopF, nTopT As Integer
-            If oFrom Is Nothing AndAlso oTo Is Nothing Then Return
+            If oFrom Is Nothing OrElse oTo Is Nothing Then Return
             If Not (oFrom.RootNode Is Nothing) Then
                 If Not oFrom.RootNode Is oTo.RootNode Then Return
                 If oFrom.TreeView Is Nothing Then Return
@@ -865,7 +866,7 @@ Partial Public Class BBTreeView
 
         Public ReadOnly Property IsSynchronized() As Boolean Implements System.Collections.ICollection.IsSynchronized
             Get
-                Return True
+                Return False
             End Get
         End Property
 
@@ -1001,9 +1002,9 @@ Partial Public Class BBTreeView
         Friend Shared Function getPreviousLinear(ByVal o As BBTreeNode) As BBTreeNode
             If o Is Nothing Then Return Nothing
 
-            Dim oLast As BBTreeNode = getLastVisible(o.PrevNode)
+            Dim oLast As BBTreeNode = getLastLinear(o.PrevNode)
             If Not (oLast Is Nothing) Then Return oLast
-            If o.IsRoot AndAlso Not (o.Parent Is Nothing) AndAlso Not o.Parent.IsRoot Then Return o.Parent
+            If Not (o.IsRoot) AndAlso Not (o.Parent Is Nothing) AndAlso Not o.Parent.IsRoot Then Return o.Parent
             Return Nothing
         End Function
         ''' <summary>
