@@ -326,7 +326,7 @@ Namespace Controls
                 ' The control that follows the active one becomes active. With keys 0, 1 and 2 and
                 ' 1 active, 2 becomes active. If the active control is the last entry, nothing
                 ' changes.
-                If bFound Then
+                If bFound AndAlso Not moHiddenControls.ContainsKey(oControl.TabIndex) Then
                     moActiveControl = oControl
                     Exit For
                 ElseIf moActiveControl Is oControl Then
@@ -354,7 +354,7 @@ Namespace Controls
                     moActiveControl = oLastControl
                     Exit For
                 End If
-                oLastControl = oControl
+                If Not moHiddenControls.ContainsKey(oControl.TabIndex) Then oLastControl = oControl
             Next
             If moActiveControl Is Nothing Then
                 moActiveControl = firstControl()
@@ -428,7 +428,9 @@ Namespace Controls
                         AddHandler CType(oControl, bbTabControl).BeforeSelectedIndexChanged, AddressOf BeforeTabClick
                         AddHandler CType(oControl, bbTabControl).SelectedIndexChanged, AddressOf AfterTabClick
                     Else
-                        moControls.Add(oControl.TabIndex, oControl)
+                        If Not (TypeOf oControl Is BBToolbar) Then
+                            moControls.Add(oControl.TabIndex, oControl)
+                        End If
                     End If
                 End If
             Next
@@ -451,7 +453,10 @@ Namespace Controls
                 ' shown only while it is active and hidden otherwise.
                 If TypeOf oControl Is TabPage Then
                     If oControl Is moActiveControl Then
+                        Dim bSuspended As Boolean = mbSuspendEvents
+                        mbSuspendEvents = True
                         CType(oControl.Parent, TabControl).SelectedTab = CType(oControl, TabPage)
+                        mbSuspendEvents = bSuspended
                     End If
                 Else
                     oControl.Visible = moActiveControl Is oControl
