@@ -60,7 +60,7 @@ Public Class FlyOverThreeDString
 
         EnteringMouse = MouseIsOver(Container, OldState)
         LeavingMouse = MouseIsOver(Container, NewState)
-        Return EnteringMouse <> LeavingMouse
+        Return EnteringMouse <> LeavingMouse OrElse MouseIsDown(Container, OldState) <> MouseIsDown(Container, NewState)
 
     End Function
 
@@ -253,7 +253,7 @@ Public Class FlyOverThreeDString
                     sf = CType(Params, OwnerDrawTextParams).TextFormat
                 End If
                 retSize = MeasureDisplayString(Params.Graphics, sText, fnt, New SizeF(Params.Bounds.Width, Params.Bounds.Height), sf)
-                If fnt IsNot GetFont(Container, Params) Then
+                If fnt IsNot MyBase.GetFont(Container, Params) Then
                     DisposeFont(Container, fnt)
                 End If
             End If
