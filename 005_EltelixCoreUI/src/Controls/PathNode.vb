@@ -106,7 +106,7 @@ Friend Class PathNode
             Try
                 oCmd = moConn.CreateCommand()
                 With oCmd
-                    .CommandText = "create table " & tempTable & " (path varchar(255))"
+                    .CommandText = "if object_id('" & tempTable & "') is not null drop table " & tempTable & "; create table " & tempTable & " (path varchar(255))"
                     .ExecuteNonQuery()
                     .CommandText = "insert " & tempTable & " exec master..xp_cmdshell @cmd"
                     oParam = .Parameters.Add("@cmd", SqlDbType.NVarChar, 4000)
@@ -144,7 +144,7 @@ Friend Class PathNode
             'Old SQLDMO method for retrieving directory
             With mSvr
                 Try
-                    .ExecuteImmediate("create table " & tempTable & " (path varchar(255))")
+                    .ExecuteImmediate("if object_id('" & tempTable & "') is not null drop table " & tempTable & "; create table " & tempTable & " (path varchar(255))")
                     .ExecuteImmediate("insert " & tempTable & " exec master..xp_cmdshell N'pushd """ & Replace(Path, "'", "''") & """ & dir /a-d /b /on'")
 
                     Dim oQR As SQLDMO.QueryResults = .ExecuteWithResults("select * from " & tempTable)
@@ -214,7 +214,8 @@ Friend Class PathNode
                     moDirs = Nothing
                 End If
             End If
-        Catch
+        Catch ex As Exception
+            MessageBox.Show(ex.Message)
         Finally
             If oRdr Is Nothing = False Then
                 oRdr.Close()
