@@ -650,7 +650,9 @@ Namespace Controls
 		End Sub
 
 		Private Sub Schedule_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+			Dim keepType As Frequency = Me.m_FrequencyType
 			Me.setupControls()
+			Me.m_FrequencyType = keepType
 			Me.setDefaults()
 		End Sub
 
