@@ -570,8 +570,9 @@ Namespace Controls
         Public Sub RestoreExpandState(ByVal RelativeToNode As BBTreeNode)
             Dim SelNode As BBTreeNode
             Dim sSelNodeKey As String
-            ' mExpandCache is only set by CacheExpandState and is cleared below. Each restore
-            ' therefore needs a preceding cache call, or this line meets Nothing.
+            ' mExpandCache is only set by CacheExpandState and is cleared below. Without a
+            ' preceding cache call there is nothing to restore.
+            If mExpandCache Is Nothing Then Return
             If mExpandCache.ContainsKey("SELECTED") = True Then
                 sSelNodeKey = CStr(mExpandCache.Item("SELECTED"))
             End If
@@ -762,7 +763,7 @@ Namespace Controls
                         Else
                             ' The text is wider than the client area, so the view scrolls by its
                             ' left edge to show its start rather than its end.
-                            correction.Width = RText.Left
+                            correction.Width = RText.Left - NodeOrigin.X
                         End If
                     End If
                 End If
