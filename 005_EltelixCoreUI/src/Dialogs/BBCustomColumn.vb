@@ -259,7 +259,7 @@ Public Class BBColumnHeaderMenuHandler
                 If i > 18 Then Exit For 'we don't allow more than 18 columns
             Next
             'prune out any extras
-            While i < 18
+            While i <= 18
                 ' Commands left over beyond the current column count are unbound. The loop stops
                 ' at the first missing ID.
                 ID = "COL_" & i
@@ -329,6 +329,7 @@ Public Class BBColumnHeaderMenuHandler
         ' The dialog is shown modally. Its OK or Reset writes to mCols directly.
         Dim ocolumn As New Dialogs.BBCustomColumn(mCols)
         ocolumn.ShowDialog()
+        ocolumn.Dispose()
     End Sub
 End Class
 
