@@ -328,6 +328,7 @@ Public Class BBDialog
 
     Private Sub handlePanelVisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles TopPanel.VisibleChanged, BottomPanel.VisibleChanged
         Dim eArgs As New BBPanelChangeEventArgs
+        eArgs.Panel = DirectCast(sender, System.Windows.Forms.Panel)
         ' The sender passed on is the panel whose visibility changed, not the form.
         RaiseEvent SetPanelVisible(sender, eArgs)
     End Sub
