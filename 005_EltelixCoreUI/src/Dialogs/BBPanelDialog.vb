@@ -44,7 +44,7 @@ Public Class BBPanelDialog
             mbAutoSize = Value
         End Set
     End Property
-    Private mbAutoSize As Boolean
+    Private mbAutoSize As Boolean = True
 
     ''' <summary>
     ''' Returns Nothing and adds nothing when DialogPanel is Nothing. Adding the same panel twice
@@ -226,7 +226,7 @@ Public Class BBPanelDialog
             End If
         Next
 
-        If lActivated <> lSelected Then
+        If lActivated > 0 AndAlso lActivated <> lSelected Then
             If Not getBBDialogPanel(lActivated) Is Nothing Then
                 With getBBDialogPanel(lActivated)
                     ' The new page is shown before the old one is hidden. Afterward only the new
