@@ -101,6 +101,7 @@ Public MustInherit Class BBSearchObject
     Public Sub ShowDialog(ByVal sMsgBoxCaption As String)
     Dim dlg As New BBFindDialog(Me, sMsgBoxCaption)
         dlg.ShowDialog()
+        dlg.Dispose()
         dlg = Nothing
     End Sub
 
