@@ -187,6 +187,7 @@ Namespace Dialogs
         End Sub
 
         Private Sub TabControl_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles TabControl.SelectedIndexChanged
+            SetEnabled()
             RaiseEvent TabSelected(TabControl)
         End Sub
     End Class
