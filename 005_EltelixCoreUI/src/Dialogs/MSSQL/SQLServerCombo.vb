@@ -249,12 +249,10 @@ Namespace Dialogs.MSSQL
             If Not moExcludeList Is Nothing Then
                 Dim i As Integer
                 For i = 0 To moExcludeList.Count - 1
-                    ' An entry matches when its first Len(server name) characters equal the server
-                    ' name, compared without regard to case. For example, server "SRV" and entry
-                    ' "SRV\Sales" compare "SRV\" with "SRV\" and the server is hidden. With no
-                    ' match, the function returns its default False.
-                    If StrComp(Mid(moExcludeList(i), 1, Len(sSvrName)) & "\", _
-                                sSvrName & "\", CompareMethod.Text) = 0 Then
+                    ' An entry matches when it equals the server name, compared without regard to
+                    ' case. For example, server "SRV" is hidden by entry "SRV" but not by entry
+                    ' "SRV\Sales". With no match, the function returns its default False.
+                    If StrComp(moExcludeList(i), sSvrName, CompareMethod.Text) = 0 Then
                         Return True
                     End If
                 Next
@@ -423,6 +421,9 @@ Namespace Dialogs.MSSQL
             If Me.serverIsConnected() Then
 
             Else
+                moDBList.Clear()
+                Me.cboDatabase.Items.Clear()
+                enableControls()
                 With moConnection
                     Try
                         ' Windows login is used unless SQL authentication is chosen. Login name
@@ -433,13 +434,17 @@ Namespace Dialogs.MSSQL
                         If Not Quiet Then MsgBox("Login to server '" & cboServers.Text & "' successful", MsgBoxStyle.OkOnly + MsgBoxStyle.Information, Me.Text)
                     Catch ex As System.Runtime.InteropServices.COMException
                         ' On this error code the server named in the combo is started and the
-                        ' connect is retried. A failure in the retry is not caught here and goes
-                        ' to the caller once Finally has run.
+                        ' connect is retried. A failure in the retry reports that the server
+                        ' cannot be reached.
                         If ex.ErrorCode = -2147221504 Then
-                            .Start(False, cboServers.Text)
-                            .Connect(cboServers.Text, Me.LoginNameTextBox.Text, PasswordTextBox.Text)
-                            loadDatabases()
-                            If Not Quiet Then MsgBox("Login to server '" & cboServers.Text & "' successful", MsgBoxStyle.OkOnly + MsgBoxStyle.Information, Me.Text)
+                            Try
+                                .Start(False, cboServers.Text)
+                                .Connect(cboServers.Text, Me.LoginNameTextBox.Text, PasswordTextBox.Text)
+                                loadDatabases()
+                                If Not Quiet Then MsgBox("Login to server '" & cboServers.Text & "' successful", MsgBoxStyle.OkOnly + MsgBoxStyle.Information, Me.Text)
+                            Catch
+                                MsgBox("Unable to connect to server '" & cboServers.Text & "'", MsgBoxStyle.OkOnly + MsgBoxStyle.Information, Me.Text)
+                            End Try
                         ElseIf ex.ErrorCode = -2147203048 Then
                             MsgBox("Login failed for user '" & Me.LoginNameTextBox.Text & "'", MsgBoxStyle.OkOnly + MsgBoxStyle.Information, Me.Text)
                             RaiseEvent ServerComboFormMessage(Me, New ServerComboFormEventArgs("Login failed for this user."))
@@ -471,6 +476,7 @@ Namespace Dialogs.MSSQL
             Static sLastServer As String
             If StrComp(sLastServer, cboServers.Text, CompareMethod.Text) <> 0 Then
                 tryConnect(True)
+                If serverIsConnected() Then sLastServer = cboServers.Text
             End If
         End Sub
 
