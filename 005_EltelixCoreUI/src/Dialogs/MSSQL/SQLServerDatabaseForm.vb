@@ -113,6 +113,7 @@ Namespace Dialogs.MSSQL
                     End If
                 Next
             Catch oException
+                MessageBox.Show(oException.Message, Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try
 
             ' Items are added in moDBList order, so a list index is also a moDBList index.
@@ -163,6 +164,7 @@ Namespace Dialogs.MSSQL
 		Private Sub SQLDatabaseSelectForm_Closed(ByVal sender As Object, ByVal e As EventArgs) Handles MyBase.Closed
             ' Only the reference is dropped; the connection is not closed here.
             moConnection = Nothing
+            moToolTip.Dispose()
 		End Sub
 
 	End Class
