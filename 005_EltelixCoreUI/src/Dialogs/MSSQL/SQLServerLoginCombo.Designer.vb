@@ -140,7 +140,7 @@ Partial Public Class SQLServerLoginCombo
 		Me.optSQLServerAuth.Name = "optSQLServerAuth"
 		Me.optSQLServerAuth.Size = New System.Drawing.Size(160, 16)
 		Me.optSQLServerAuth.TabIndex = 6
-		Me.optSQLServerAuth.Text = "&S&QL Server authentication"
+		Me.optSQLServerAuth.Text = "S&QL Server authentication"
 		'
 		'lblLoginName
 		'
