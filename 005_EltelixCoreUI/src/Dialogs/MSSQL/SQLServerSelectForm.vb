@@ -76,9 +76,9 @@ Public Class SQLServerSelectForm
 							.Items.Add(objSQLServerList(i))
 							If slectedIx < 0 Then
 								If StrComp(CStr(objSQLServerList(i)), msServerName, CompareMethod.Text) = 0 Then
-									slectedIx = i
+									slectedIx = .Items.Count - 1
 								ElseIf StrComp(CStr(objSQLServerList(i)), sCurSelection, CompareMethod.Text) = 0 Then
-									slectedIx = i
+									slectedIx = .Items.Count - 1
 								End If
 							End If
 						End If
@@ -88,6 +88,9 @@ Public Class SQLServerSelectForm
 						slectedIx = 0
 					End If
 					.EndUpdate()
+					If .Items.Count > 0 Then
+						.SelectedIndex = slectedIx
+					End If
 				End With
 			Catch
 
@@ -235,9 +238,11 @@ Public Class SQLServerSelectForm
 	''' typed "dev" from being overwritten.
 	''' </summary>
 	Private Sub SvrListBox_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles SvrListBox.SelectedIndexChanged
-		If mbLoading = False Then
+		If mbLoading = False AndAlso mbInIndexChange = False Then
 			If TextBox1.Focused = False Then
+				mbInIndexChange = True
 				TextBox1.Text = CStr(SvrListBox.SelectedItem)
+				mbInIndexChange = False
 			End If
 		End If
 	End Sub
@@ -246,7 +251,7 @@ Public Class SQLServerSelectForm
 
 		idx = SvrListBox.FindString(Me.TextBox1.Text)
 
-		If idx >= 0 Then
+		If idx >= 0 AndAlso mbInIndexChange = False Then
 			mbInIndexChange = True
 			Me.SvrListBox.SelectedIndex = idx
 			mbInIndexChange = False
