@@ -62,8 +62,8 @@ Namespace Dialogs
 
 				'Do the search
 				moTreeView.BeginUpdate()
-				' The start item itself is never compared; the search begins at its first or last
-				' child, or at the item after it.
+				' The start item itself is never compared; the search begins at its first child
+				' (downward only), or at the item after it.
 				oStartRecord = moTreeView.SelectedNode
 				oCurrentRecord = oStartRecord
 				ExpandNode(oCurrentRecord)
@@ -72,7 +72,7 @@ Namespace Dialogs
 				If oCurrentRecord.Nodes.Count = 0 Then
 					oCurrentRecord = GetNextNode(oCurrentRecord, False)
 				ElseIf Me.SearchDirection = EFindFieldDirection.SearchUp Then
-					oCurrentRecord = oCurrentRecord.LastNode
+					oCurrentRecord = GetNextNode(oCurrentRecord, False)
 				Else
 					oCurrentRecord = oCurrentRecord.FirstNode
 				End If
