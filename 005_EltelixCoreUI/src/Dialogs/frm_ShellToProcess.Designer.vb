@@ -57,7 +57,7 @@ Partial Class frm_ShellToProcess
         Me.btn_ReturnToApp.Name = "btn_ReturnToApp"
         Me.btn_ReturnToApp.Size = New System.Drawing.Size(128, 32)
         Me.btn_ReturnToApp.TabIndex = 1010
-        Me.btn_ReturnToApp.Text = "Switch to Process"
+        Me.btn_ReturnToApp.Text = "Return to Application"
         Me.btn_ReturnToApp.FlatStyle = System.Windows.Forms.FlatStyle.System
         '
         'Panel1
