@@ -108,6 +108,7 @@ Public Class frm_ShellToProcess
 
 #Region "Form Level Events"
     Protected Overrides Sub OnLoad(ByVal e As System.EventArgs)
+        MyBase.OnLoad(e)
         Try
             ' Only Win32Exception is caught below, so this exception leaves OnLoad to the caller.
             If Len(m_sExeName) = 0 Then
@@ -119,6 +120,7 @@ Public Class frm_ShellToProcess
                 ' for ProcessExited to run.
                 AddHandler .Exited, AddressOf Me.ProcessExited
                 .EnableRaisingEvents = True
+                .SynchronizingObject = Me
 
                 With .StartInfo
                     .UseShellExecute = False
