@@ -792,7 +792,7 @@ Namespace DrawingResources
             ByVal hdc As IntPtr, _
             ByVal iPartId As Int32, _
             ByVal iStateId As Int32, _
-            ByVal pDestRect As API_RECT_STRUCT, _
+            ByRef pDestRect As API_RECT_STRUCT, _
             ByVal uEdge As Int32, _
             ByVal uFlags As Int32, _
             ByRef pContentRect As API_RECT_STRUCT) As Int32
@@ -1062,8 +1062,12 @@ Namespace DrawingResources
 
                 ' A BSTR points at null-terminated UTF-16 characters, so it can be passed where
                 ' LPCWSTR is expected.
-                mhTheme = OpenThemeData(hWnd, _
-                                        Marshal.StringToBSTR(New ThemeClassString(EClass).ToString))
+                Dim pClassList As IntPtr = Marshal.StringToBSTR(New ThemeClassString(EClass).ToString)
+                Try
+                    mhTheme = OpenThemeData(hWnd, pClassList)
+                Finally
+                    Marshal.FreeBSTR(pClassList)
+                End Try
             End If
         End Sub
 
@@ -1075,8 +1079,12 @@ Namespace DrawingResources
             'Obtain the handle of a window's theme data.
             'HTHEME OpenThemeData(HWND hwnd,LPCWSTR pszClassList);
             If ThemesCanBeApplied() Then
-                mhTheme = OpenThemeData(hWnd, _
-                                        Marshal.StringToBSTR(New ThemeClassString(EClasses).ToString))
+                Dim pClassList As IntPtr = Marshal.StringToBSTR(New ThemeClassString(EClasses).ToString)
+                Try
+                    mhTheme = OpenThemeData(hWnd, pClassList)
+                Finally
+                    Marshal.FreeBSTR(pClassList)
+                End Try
             End If
 
         End Sub
@@ -1295,15 +1303,17 @@ Namespace DrawingResources
                     'GetThemeTextExtent(hTheme, hdc, iPartId, iStateId, pszText,
                     '   iCharCount, dwTextFlags, pBoundingRect, pExtentRect);
 
+                    Dim pText As IntPtr = IntPtr.Zero
                     Try
                         Dim sValue As String = FormatValue(Value)
                         mDC.SetFont(Font)
                         Dim pExtentRect As New API_RECT_STRUCT
+                        pText = Marshal.StringToBSTR(sValue)
                         ' A char count of -1 measures the whole null-terminated string. The 0
                         ' passes no bounding rectangle, so the extent is unconstrained.
                         If GetThemeTextExtent(mhTheme, mDC.getDC, mPartID, _
                                               mStateID, _
-                                              Marshal.StringToBSTR(sValue), _
+                                              pText, _
                                               -1, StringFormatToDTFlags(fmt), 0, _
                                               pExtentRect) = 0 Then
 
@@ -1314,6 +1324,7 @@ Namespace DrawingResources
                     Catch ex As Exception
                         Return Rectangle.Empty
                     Finally
+                        Marshal.FreeBSTR(pText)
                         mDC.releaseDC()
                     End Try
 
@@ -1457,15 +1468,17 @@ Namespace DrawingResources
             ''' </summary>
             Public Function DrawText(ByVal s As String, ByVal flags As EDrawTextFlags, ByVal flags2 As Int32) As Boolean
                 If mhTheme.Equals(IntPtr.Zero) Then Return False
+                Dim pText As IntPtr = IntPtr.Zero
                 Try
                     Dim iStringLen As Int32 = Len(s)
                     If iStringLen > 0 Then
                         mDC.SetFont(Font)
                         mDC.SetForeColor(ForeColor)
+                        pText = Marshal.StringToBSTR(s)
                         ' The explicit length means no terminator is needed. Text is laid out in
                         ' the bounds, not the clip.
                         Dim iRC As Integer = DrawThemeText(mhTheme, mDC.getDC, _
-                            mPartID, mStateID, Marshal.StringToBSTR(s), iStringLen, _
+                            mPartID, mStateID, pText, iStringLen, _
                             flags, flags2, mAPIBounds)
 
                         If iRC = 0 Then Return True
@@ -1474,6 +1487,7 @@ Namespace DrawingResources
                     End If
                 Catch
                 Finally
+                    Marshal.FreeBSTR(pText)
                     mDC.releaseDC()
                 End Try
 
