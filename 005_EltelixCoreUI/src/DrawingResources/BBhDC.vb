@@ -180,8 +180,12 @@ Namespace DrawingResources
 				' while its device context is held.
 				p = GetGROrigin(mGR)
 				hRgn = IntPtr.Zero
-				If mUseClip AndAlso mGR.Clip Is Nothing = False Then
-					hRgn = mGR.Clip.GetHrgn(mGR)
+				If mUseClip Then
+					Using clipRgn As Region = mGR.Clip
+						If clipRgn Is Nothing = False Then
+							hRgn = clipRgn.GetHrgn(mGR)
+						End If
+					End Using
 				End If
 				mDC = mGR.GetHdc
 
