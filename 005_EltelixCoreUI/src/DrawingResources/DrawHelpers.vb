@@ -443,12 +443,13 @@ Namespace DrawingResources
 
         Public Shared Function DeskTopImage() As Image
 
-            Dim hDC As IntPtr = GetDC(IntPtr.Zero)
-            Dim hBmp As IntPtr = GetCurrentObject(hDC, 7)
-            ReleaseDC(IntPtr.Zero, hDC)
+            Dim rScreen As Rectangle = Screen.PrimaryScreen.Bounds
+            Dim Bmp As Bitmap = New Bitmap(rScreen.Width, rScreen.Height)
+            Dim bmpGr As Graphics = Graphics.FromImage(Bmp)
+            bmpGr.CopyFromScreen(rScreen.Location, Point.Empty, rScreen.Size)
+            bmpGr.Dispose()
 
-            DeskTopImage = System.Drawing.Image.FromHbitmap(hBmp)
-            DeleteObject(hBmp)
+            DeskTopImage = Bmp
 
         End Function
 
@@ -681,6 +682,8 @@ Namespace DrawingResources
             tmp.AddLine(0.0!, 0.0!, -radius, 0.0!)
             tmp.Transform(tmx)
             gr.DrawPath(pn, tmp)
+            tmp.Dispose()
+            tmx.Dispose()
 
         End Sub
 
@@ -1010,7 +1013,10 @@ Namespace DrawingResources
                     End If
                     Dim sResult As String = FormatValue(ObjectToRender, Params)
 
-                    If Not PT.ForeGroundBrush Is Nothing Then PT.Graphics.DrawString(sResult, PT.Font, PT.ForeGroundBrush, ToRectF(PT.Bounds), PT.TextFormat)
+                    If Not PT.ForeGroundBrush Is Nothing Then
+                        PT.Graphics.DrawString(sResult, PT.Font, PT.ForeGroundBrush, ToRectF(PT.Bounds), PT.TextFormat)
+                        Return True
+                    End If
 
                     PT = Nothing
 
