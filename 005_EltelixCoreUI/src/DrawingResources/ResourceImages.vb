@@ -50,6 +50,8 @@ Public Class ResourceImages
                             ' This relies on Images.Add appending at the end of the list.
                             index = BBImageList.Images.Count - 1
                             mImageListImages.Add(Img, index)
+                        Else
+                            index = CType(mImageListImages.Item(Img), Integer)
                         End If
                     End SyncLock
                 End If
