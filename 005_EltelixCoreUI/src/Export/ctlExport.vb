@@ -72,6 +72,7 @@ Public Class ctlExport
 		'Load the export formats into the combobox:
 		Dim iExportFormat As ExportFormats
 		Dim iIndex As Integer
+		Dim oDefaultWriter As ExportWriter = Nothing
 		Dim cmbExportFormat As System.Windows.Forms.ComboBox
 		cmbExportFormat = Me.cmb_ExportFormat
 
@@ -80,7 +81,7 @@ Public Class ctlExport
 		If cmbExportFormat.Items.Count = 0 Then
 			cmbExportFormat.BeginUpdate()
 			' Sorting puts the entries in display order, not enum order, so the selected entry is
-			' tracked by the index Add returns.
+			' found by its position once all entries are added.
 			cmbExportFormat.Sorted = True
 
 			With cmbExportFormat.Items
@@ -94,12 +95,13 @@ Public Class ctlExport
 							' Only the default format's entry gets a custom encoding, and ASCII
 							' wins when both flags are set.
 							If bAddASCIIEncoding Then
-								iIndex = .Add(New ExportWriter(iExportFormat, System.Text.Encoding.ASCII))
+								oDefaultWriter = New ExportWriter(iExportFormat, System.Text.Encoding.ASCII)
 							ElseIf bAddUTF8Encoding Then
-								iIndex = .Add(New ExportWriter(iExportFormat, System.Text.Encoding.UTF8))
+								oDefaultWriter = New ExportWriter(iExportFormat, System.Text.Encoding.UTF8)
 							Else
-								iIndex = .Add(New ExportWriter(iExportFormat))
+								oDefaultWriter = New ExportWriter(iExportFormat)
 							End If
+							.Add(oDefaultWriter)
 						Else
 							.Add(New ExportWriter(iExportFormat))
 						End If
@@ -112,6 +114,7 @@ Public Class ctlExport
 			' If the default format was excluded, iIndex stays 0 and the first entry is selected.
 			' Setting the index raises SelectedValueChanged, which sets the current writer that
 			' the Leave and dialog handlers depend on.
+			If oDefaultWriter IsNot Nothing Then iIndex = cmbExportFormat.Items.IndexOf(oDefaultWriter)
 			cmbExportFormat.SelectedIndex = iIndex
 			cmbExportFormat.EndUpdate()
 		End If
@@ -390,6 +393,7 @@ Public Class ctlExport
             ' This runs on every path, so the form is closed and the cursor reset even after an
             ' error.
             oExportOptionsForm.Close()
+            oExportOptionsForm.Dispose()
             System.Windows.Forms.Cursor.Current = Cursors.Default
         End Try
     End Sub
