@@ -157,7 +157,7 @@ Public Class OpenFile
 
     Private Sub OpenFile_ButtonClicked(ByVal Sender As Object, ByVal e As System.EventArgs) Handles Me.ButtonClicked
         If m_iStyle = OpenFileStyle.ShowFile Then
-            Dim dialog As New OpenFileDialog ' common dialog box
+            Using dialog As New OpenFileDialog ' common dialog box
 
             With dialog
                 ' An empty or unset InitialDirectory falls back to My Documents rather than the
@@ -184,8 +184,9 @@ Public Class OpenFile
                     RaiseEvent FileNameChanged(Me, New FileNameChangedEventArg(Me.FileName))
                 End If
             End With
+            End Using
         Else
-            Dim dialog As New FolderBrowserDialog ' common dialog box
+            Using dialog As New FolderBrowserDialog ' common dialog box
 
             With dialog
                 ' RootFolder limits the dialog to that folder's subtree. It is only applied when
@@ -203,6 +204,7 @@ Public Class OpenFile
                     RaiseEvent FileNameChanged(Me, New FileNameChangedEventArg(Me.FileName))
                 End If
             End With
+            End Using
         End If
     End Sub
 
