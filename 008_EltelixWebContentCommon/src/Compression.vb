@@ -79,7 +79,7 @@ Public Class Compression
     ''' <param name="value">string value</param>
     ''' <returns>compressed byte array</returns>
     Public Shared Function GZip(ByVal value As String) As Byte()
-        Dim byteArray As Byte() = Encoding.ASCII.GetBytes(value)
+        Dim byteArray As Byte() = Encoding.UTF8.GetBytes(value)
 
         Using msOut As New MemoryStream()
             Using sw As New GZipStream(msOut, CompressionMode.Compress)
@@ -100,10 +100,12 @@ Public Class Compression
     ''' <returns></returns>
     Public Shared Function UnGZip(ByVal byteArray As Byte()) As String
         ' New Byte(c) allocates c + 1 = 1025 bytes, and each read asks for at most c of them.
-        ' Reading stops at the first read that returns fewer than c bytes.
+        ' Reading stops at the first read that returns no bytes.
         Dim c As Integer = 1024
 
         Dim strBuilder As StringBuilder = New StringBuilder()
+        Dim utf8Decoder As Decoder = Encoding.UTF8.GetDecoder()
+        Dim chars As Char() = New Char(Encoding.UTF8.GetMaxCharCount(c)) {}
         Using msIn As MemoryStream = New MemoryStream(byteArray)
             Using sr As GZipStream = New GZipStream(msIn, CompressionMode.Decompress)
                 Do
@@ -111,10 +113,11 @@ Public Class Compression
                     Dim l As Integer = 0
                     l = sr.Read(buffer, 0, c)
                     If (l > 0) Then
-                        strBuilder.Append(Encoding.ASCII.GetChars(buffer, 0, l))
+                        Dim n As Integer = utf8Decoder.GetChars(buffer, 0, l, chars, 0)
+                        strBuilder.Append(chars, 0, n)
                     End If
 
-                    If (l < c) Then
+                    If (l <= 0) Then
                         Exit Do
                     End If
                 Loop
