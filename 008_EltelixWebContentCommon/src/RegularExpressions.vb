@@ -38,7 +38,7 @@ Public Class RegularExpressions
 	Public Const RegEx_HTMLHEXColorNoHash As String = "^" + HTMLHEXColor + "$"
 	Public Const RegEx_HTMLHEXColor As String = "^#" + HTMLHEXColor + "$"
 	Public Const RegEx_PhoneUS As String = "((\(\d{3}\) ?)|(\d{3}-)|(\d{3}/))?\d{3}-\d{4}"
-	Public Const RegEx_Phone As String = "(" & RegEx_PhoneUS & "|^[0-9 \+\)\(\-]+)((([xX]|[eE][xX][tT])\.?\s*(\d+))*)$"
+	Public Const RegEx_Phone As String = "(^" & RegEx_PhoneUS & "|^[0-9 \+\)\(\-]+)((([xX]|[eE][xX][tT])\.?\s*(\d+))*)$"
 
 
 
