@@ -46,7 +46,7 @@ Public Class ZipLibrary
        End With
 
        '//Set the return value to the Compressed Stream
-       Return memStreamTo.GetBuffer
+       Return memStreamTo.ToArray()
      Finally
        '//Close the Stream
        defStream.Close()
