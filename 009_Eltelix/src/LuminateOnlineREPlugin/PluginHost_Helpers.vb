@@ -28,11 +28,14 @@ Partial Public Class [PluginHost]
                     _merge.CleanupLinkdata(recordTo(ERECORDSFields.RECORDS_fld_ID).ToString, recordFrom(ERECORDSFields.RECORDS_fld_ID).ToString)
                 End If
             Finally
-                ' The helper and console reference are always dropped, even on error, so the next
+                ' The helper and console are always closed down and dropped, even on error, so the next
                 ' merge starts from BeforeMergeRecord with new state.
                 _merge.Closedown()
                 _merge = Nothing
 
+                If _console IsNot Nothing Then
+                    _console.CloseDown(True)
+                End If
                 _console = Nothing
             End Try
         End If
