@@ -2,7 +2,7 @@ Imports System.Threading.Tasks
 Imports Eltelix.WebServices.Adapter.RE.LO.Shared
 Imports LuminateOnlineREPluginUI.WebServiceClient
 
-Public Class AboutForm
+Partial Public Class AboutForm
 
     Private Sub ButtonClose_Click(sender As Object, e As EventArgs) Handles ButtonClose.Click
         Me.Close()
