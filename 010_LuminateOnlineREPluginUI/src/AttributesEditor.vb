@@ -48,6 +48,9 @@ Public Class AttributesEditor
 
     Public Sub LoadForm()
         SetupGrid()
+        If Not moGift Is Nothing Then
+            LoadGrid(moGift.Attributes)
+        End If
     End Sub
 
 #Region " Grid "
@@ -147,7 +150,7 @@ Public Class AttributesEditor
                     oAttribute.AttributeTypeID = CInt(.getText(i, EGridColumns.AttributeTypeID))
                     Dim sData As String = .getText(i, EGridColumns.Value)
                     If sData.Length > 255 Then
-                        sData = sData.Substring(0, 254)
+                        sData = sData.Substring(0, 255)
                     End If
                     oAttribute.Data = sData
                     olstAttributeData.Add(oAttribute)
