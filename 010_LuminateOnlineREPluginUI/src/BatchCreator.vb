@@ -206,12 +206,12 @@ Partial Friend NotInheritable Class BatchCreator
             Throw
 
         Finally
-            ' Each object is closed down and cleared, except mAttrServer, whose reference is
-            ' only dropped. The column position caches are left as they are.
+            ' Each object is closed down and cleared. The column position caches are left as
+            ' they are.
             If moBatchHeader IsNot Nothing Then moBatchHeader.CloseDown() : moBatchHeader = Nothing
             If moBatchTemp IsNot Nothing Then moBatchTemp.CloseDown() : moBatchTemp = Nothing
             If moBusinessRules IsNot Nothing Then moBusinessRules.CloseDown() : moBusinessRules = Nothing
-            If mAttrServer IsNot Nothing Then mAttrServer = Nothing
+            If mAttrServer IsNot Nothing Then mAttrServer.CloseDown() : mAttrServer = Nothing
             If mCTServer IsNot Nothing Then mCTServer.CloseDown() : mCTServer = Nothing
         End Try
     End Function
@@ -690,8 +690,8 @@ Partial Friend NotInheritable Class BatchCreator
     End Sub
 
     ''' <summary>
-    ''' Created on first use with a bypass context. CreateBatch's Finally drops the reference
-    ''' without calling CloseDown.
+    ''' Created on first use with a bypass context. CreateBatch's Finally closes it down and
+    ''' drops the reference.
     ''' </summary>
     Private ReadOnly Property AttrServer() As CAttributeTypeServer
         Get
@@ -1259,7 +1259,7 @@ Partial Friend NotInheritable Class BatchCreator
                     ' PayPal columns are written only when CreditType reads "PAYPAL" in any
                     ' case; other PayPal gifts get no payment columns. It uses the same
                     ' payment-method translation as a credit card.
-                    If oTran.Gift.CreditType.ToUpper() = "PAYPAL" Then
+                    If oTran.Gift.CreditType IsNot Nothing AndAlso oTran.Gift.CreditType.ToUpper() = "PAYPAL" Then
 
                         If Not String.IsNullOrWhiteSpace(oTran.Gift.CreditType) Then
                             AddCreditCardTypeIfNotExists(oTran.Gift.CreditType, Plugin)
@@ -1729,7 +1729,7 @@ Partial Friend NotInheritable Class BatchCreator
             oAttrType = oAttrTypes.Add
             Dim oAttrType2 As CAttributeType = oAttrType
             oAttrType2.Fields(EAttributeTypeFields.ART_fld_ATTRIBUTE_RECORD_TYPE) = bbAttributeRecordTypes.bbARTSqueezePlay
-            oAttrType2.Fields(EAttributeTypeFields.ART_fld_MAY_REPEAT) = mustBeUnique
+            oAttrType2.Fields(EAttributeTypeFields.ART_fld_MAY_REPEAT) = Not mustBeUnique
             oAttrType2.Fields(EAttributeTypeFields.ART_fld_ACTIVE) = False
             oAttrType2.Fields(EAttributeTypeFields.ART_fld_ATTRIBUTE_TYPE) = type
             oAttrType2.Fields(EAttributeTypeFields.ART_fld_CATEGORY_DESCRIPTION) = category
