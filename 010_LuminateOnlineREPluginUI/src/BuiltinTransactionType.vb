@@ -104,9 +104,10 @@ Public Class BuiltinTransactionType
 #End Region
     ''' <summary>
     ''' Multi-user support is always off here. The bulk and batch flags stay False unless a subclass
-    ''' sets them, and Count starts at 0 until set.
+    ''' sets them, and Count starts at the count given.
     ''' </summary>
     Public Sub New(ByVal count As Integer, ByVal Guid As String, ByVal Name As String, ByVal ImageFile As String, ByVal ProcessorType As Type, ByVal Plugin As Plugin)
+        miCount = count
         msImageFile = ImageFile
         msGuid = Guid
         msName = Name

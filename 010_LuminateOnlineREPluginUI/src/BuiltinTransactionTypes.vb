@@ -24,7 +24,7 @@ Public Class BuiltinTransactionTypes
     End Function
 
     Public Function Add(ByVal guid As String, ByVal type As Type, ByVal DisplayName As String, ByVal ImageFile As String, ByVal HasOptions As Boolean, ByVal SupportsMultiUser As Boolean, ByVal count As Integer) As ITransactionType Implements ITransactionTypes.Add
-        Dim oVanillaType As New BuiltinTransactionType(0, guid, DisplayName, ImageFile, type, mPlugin)
+        Dim oVanillaType As New BuiltinTransactionType(count, guid, DisplayName, ImageFile, type, mPlugin)
         ' Hashtable.Add throws on a duplicate key, so each GUID can be registered only once.
         mhtProcessors.Add(oVanillaType.Guid, oVanillaType)
         Return oVanillaType
