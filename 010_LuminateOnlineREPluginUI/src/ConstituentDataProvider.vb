@@ -364,15 +364,15 @@ Imports Eltelix.WebServices.Adapter.RE.LO.Common
     ''' <summary>
     ''' Splits on CR only. For "1 Main St" &amp; vbCrLf &amp; "Apt 2" the pieces are "1 Main St" and
     ''' vbLf &amp; "Apt 2". Trim removes the leading LF, giving Line1 "1 Main St", Line2 "Apt 2" and
-    ''' Line3 "". Only the first three pieces are written: any further lines are dropped, and Line4
-    ''' and Line5 keep whatever they held. Missing lines are written as "", which clears them. A
+    ''' Line3 to Line5 "". Only the first five pieces are written: any further lines are dropped.
+    ''' Missing lines are written as "", which clears them. A
     ''' Nothing value throws at Split.
     ''' </summary>
     Public Sub SetAddressLines(ByVal e As EAddressType, ByVal value As String, Optional ByVal bUpdateSystemTransactionData As Boolean = False)
         mbTransactionDataIsDirty = True
         Dim sLines As String() = value.Split(CChar(vbCr))
-        ' Upper bound 2 gives three slots, one for each line written below.
-        Dim sText As String() = New String(2) {}
+        ' Upper bound 4 gives five slots, one for each line written below.
+        Dim sText As String() = New String(4) {}
 
         Dim iLoop As Long
         ' Missing pieces and Nothing pieces become "", so every slot can be trimmed below.
@@ -388,11 +388,15 @@ Imports Eltelix.WebServices.Adapter.RE.LO.Common
                 SetFieldById(EConstituentFieldsDorrivo.EFldPreferredAddressLine1, sText(0).Trim(), bUpdateSystemTransactionData)
                 SetFieldById(EConstituentFieldsDorrivo.EFldPreferredAddressLine2, sText(1).Trim(), bUpdateSystemTransactionData)
                 SetFieldById(EConstituentFieldsDorrivo.EFldPreferredAddressLine3, sText(2).Trim(), bUpdateSystemTransactionData)
+                SetFieldById(EConstituentFieldsDorrivo.EFldPreferredAddressLine4, sText(3).Trim(), bUpdateSystemTransactionData)
+                SetFieldById(EConstituentFieldsDorrivo.EFldPreferredAddressLine5, sText(4).Trim(), bUpdateSystemTransactionData)
                 Return
             Case EAddressType.PrimaryBusiness
                 SetFieldById(EConstituentFieldsDorrivo.EFldBusinessAddressLine1, sText(0).Trim(), bUpdateSystemTransactionData)
                 SetFieldById(EConstituentFieldsDorrivo.EFldBusinessAddressLine2, sText(1).Trim(), bUpdateSystemTransactionData)
                 SetFieldById(EConstituentFieldsDorrivo.EFldBusinessAddressLine3, sText(2).Trim(), bUpdateSystemTransactionData)
+                SetFieldById(EConstituentFieldsDorrivo.EFldBusinessAddressLine4, sText(3).Trim(), bUpdateSystemTransactionData)
+                SetFieldById(EConstituentFieldsDorrivo.EFldBusinessAddressLine5, sText(4).Trim(), bUpdateSystemTransactionData)
                 Return
         End Select
     End Sub
@@ -400,7 +404,7 @@ Imports Eltelix.WebServices.Adapter.RE.LO.Common
     ''' <summary>
     ''' Reads all five lines, skips empty ones and joins the rest with CRLF. For example, Line1 "1
     ''' Main St", Line2 "" and Line3 "Apt 2" give "1 Main St" &amp; vbCrLf &amp; "Apt 2".
-    ''' SetAddressLines writes three lines and keeps blank positions, while this reads five and
+    ''' SetAddressLines writes five lines and keeps blank positions, while this reads five and
     ''' drops blanks. A round trip can therefore change the text: "A" &amp; vbCrLf &amp; vbCrLf
     ''' &amp; "B" comes back as "A" &amp; vbCrLf &amp; "B". For an EAddressType outside the two
     ''' cases, both bounds stay 0 and the result is "".
