@@ -79,9 +79,9 @@ Partial Public Class ConstituentHelper
         Dim sek As New RELOEncryption
         Dim sKey As String = sek.GetEncryptionKey(Me.Plugin.SessionContext)
         Dim dbVer As String = sek.GetDBVersion(Me.Plugin.SessionContext)
-        Dim oSearch As New BBWOModel.LO.AutoMatchSearch(mPlugin.SessionContext, sKey, dbVer)
-
         Dim iRes As Integer = 0
+
+        Using oSearch As New BBWOModel.LO.AutoMatchSearch(mPlugin.SessionContext, sKey, dbVer)
 
         With oSearch
             .QueryType = Eltelix.PIA.RE7.BBInterfaces.bbQueryTypes.EQueryAutoMatchConstituents
@@ -97,6 +97,7 @@ Partial Public Class ConstituentHelper
                 sBioBlock = BuildConstitBlock(iRes)
             End If
         End With
+        End Using
 
         Return iRes
     End Function
@@ -719,7 +720,7 @@ Partial Public Class ConstituentHelper
                 .Country = oConstitProvider.GetFieldById(ConstituentDataProvider.EConstituentFieldsDorrivo.EFldPreferredAddressCountry, 0, Nothing, String.Empty)
                 .County = oConstitProvider.GetFieldById(ConstituentDataProvider.EConstituentFieldsDorrivo.EFldPreferredAddressCounty, 0, Nothing, String.Empty)
                 .NZCity = oConstitProvider.GetFieldById(ConstituentDataProvider.EConstituentFieldsDorrivo.EFldPreferredAddressNZCity, 0, Nothing, String.Empty)
-                .NZSuburb = oConstitProvider.GetFieldById(ConstituentDataProvider.EConstituentFieldsDorrivo.EFldBusinessNZSuburb, 0, Nothing, String.Empty)
+                .NZSuburb = oConstitProvider.GetFieldById(ConstituentDataProvider.EConstituentFieldsDorrivo.EFldPreferredAddressNZSuburb, 0, Nothing, String.Empty)
                 .State = oConstitProvider.GetFieldById(ConstituentDataProvider.EConstituentFieldsDorrivo.EFldPreferredAddressState, 0, Nothing, String.Empty)
                 .StreetAddress = oConstitProvider.GetFieldById(ConstituentDataProvider.EConstituentFieldsDorrivo.EFldPreferredAddressLine1, 0, Nothing, String.Empty)
                 .ZIP = oConstitProvider.GetFieldById(ConstituentDataProvider.EConstituentFieldsDorrivo.EFldPreferredAddressZip, 0, Nothing, String.Empty)
