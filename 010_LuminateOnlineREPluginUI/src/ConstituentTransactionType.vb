@@ -277,12 +277,12 @@ Public Class ConstituentTransactionType
 
             Dim sLinkedList As String = sAddsList & " AND RECORDID > 0 "
 
-            Dim sMatchedList As String = sAddsList & " AND MatchID <> 0 "
+            Dim sMatchedList As String = sAddsList & " AND MatchID <> 0 AND (RECORDID IS NULL OR RECORDID <= 0) "
             miCount = oDBAccess.ExecuteScalar(sAddsList)
             linkedCount = oDBAccess.ExecuteScalar(sLinkedList)
             matchedCount = oDBAccess.ExecuteScalar(sMatchedList)
 
-            ' Worked example: 10 pending rows, 3 with RecordID > 0 and 2 with MatchID <> 0 give an
+            ' Worked example: 10 pending rows, 3 with RecordID > 0 and 2 unlinked with MatchID <> 0 give an
             ' unmatched count of 10 - 3 - 2 = 5.
             unmatchedCount = miCount - linkedCount - matchedCount
 
