@@ -325,7 +325,7 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
                 'There are different rows in the grid
                 'If the row is not attribute, skip it. 
                 If Len(oCurrentGrid.getText(i, 9)) > 0 Then
-                    Dim bElementUpdate As Boolean
+                    Dim bElementUpdate As Boolean = False
                     Dim oMIVOTRAAttributeData As AttributeData = Nothing
 
                     oMIVOTRAAttributeData = FromXML(oCurrentGrid.getText(i, 9), GetType(AttributeData))
@@ -525,6 +525,7 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
                     End If
                     ' The editor is closed whether or not OK was chosen.
                     oAttributeEditor.Close()
+                    oAttributeEditor.Dispose()
                 ' The remaining data types only set the cell type of column 3 and leave the
                 ' text update to the caller.
                 Case 4
