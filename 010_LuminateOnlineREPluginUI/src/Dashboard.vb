@@ -372,8 +372,10 @@ Friend Class Dashboard
                 OpenTransactionPanel(elm)
             End If
         Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, moSC.MsgBoxCaption)
+            moPlugin.RefreshDashboard()
         Finally
-            ' Clears the overlay on every path, including a refused lock or a swallowed
+            ' Clears the overlay on every path, including a refused lock or a reported
             ' exception.
             Busy(False)
         End Try
@@ -402,12 +404,15 @@ Friend Class Dashboard
             End If
         End If
 
-        Busy(True, "Loading " & tt.Name.ToLower)
-        tt.ProcessTransactions()
-        ' The lock is held for the whole run of ProcessTransactions.
-        If Not tt.SupportsMultiUser Then
-            moPlugin.ReleaseLock(tt.Guid)
-        End If
+        Try
+            Busy(True, "Loading " & tt.Name.ToLower)
+            tt.ProcessTransactions()
+        Finally
+            ' The lock is held for the whole run of ProcessTransactions.
+            If Not tt.SupportsMultiUser Then
+                moPlugin.ReleaseLock(tt.Guid)
+            End If
+        End Try
 
         ' Redrawing picks up the counts changed by the processing.
         moPlugin.RefreshDashboard()
