@@ -96,7 +96,7 @@ Friend Class DateFilterControl
         endDate = DateTime.UtcNow.Date
         startDate = DateTime.UtcNow.AddDays(-7).Date
 
-        EnableDateSelection(True)
+        EnableDateSelection(Not allDates)
 
         Setup()
 
