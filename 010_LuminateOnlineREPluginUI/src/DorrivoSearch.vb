@@ -123,9 +123,9 @@ Imports LuminateOnlineREPluginUI.ConstituentDataProvider
                 ' DataSet is typed Object, so FastFields, Eof, MoveNext2 and CloseDS are
                 ' late-bound calls resolved at run time.
                 lnext = DataSet.FastFields(0)
-                ' Only back-to-back repeats are dropped. The same ID appearing again after a
-                ' different ID is added a second time.
-                If lnext <> lprev Then
+                ' Repeats are dropped whether or not they are back to back, so each ID is
+                ' added only once.
+                If lnext <> lprev AndAlso Not resultIds.Contains(lnext) Then
                     resultIds.Add(lnext)
                     If lmax > 0 Then
                         lcount += 1
