@@ -112,7 +112,7 @@ Public Class EventRegistrationHelper
         moneyAmount = GiftInformation.Gift.Amount
 
         If moneyAmount > 0 Then
-            oRegisterForEvent.Append(BBFormatCurrency(moneyAmount, GiftInformation.Gift.Amount, plugin.Options))
+            oRegisterForEvent.Append(BBFormatCurrency(moneyAmount, GiftInformation.Gift, plugin.Options))
             oRegisterForEvent.AppendLine(ConversionAmount(moneyAmount, GiftInformation.Gift, plugin.Options, LocaleCurrencyType()))
             oRegisterForEvent.AppendLine()
             oRegisterForEvent.AppendLine(FormatGiftDate(GiftInformation.Gift.GiftDate).ToShortDateString)
@@ -321,7 +321,7 @@ Public Class EventRegistrationHelper
                         designations.AddRange(EventRegistrationInformation.RegistrationFee.Gift.Designations)
                     End If
 
-                    If EventRegistrationInformation.ExtraGift IsNot Nothing Then
+                    If EventRegistrationInformation.ExtraGift IsNot Nothing AndAlso EventRegistrationInformation.ExtraGift.Gift.Designations IsNot Nothing Then
                         designations.AddRange(EventRegistrationInformation.ExtraGift.Gift.Designations)
                     End If
 
