@@ -774,16 +774,20 @@ Public Class GiftAndRegInformationHelper
      If bankID <= 0 Then Return String.Empty
 
      Dim bankName As String = String.Empty
+     Dim bank As CBankClass = Nothing
 
      Try
-        Dim bank As New CBankClass
+        bank = New CBankClass
         With bank
            .Init(Plugin.SessionContext)
            .Load(bankID, False)
            bankName = .Fields(EBANKFields.Name)
-           .CloseDown()
         End With
      Catch
+     Finally
+        If bank IsNot Nothing Then
+           bank.CloseDown()
+        End If
      End Try
 
      Return bankName
@@ -1035,6 +1039,7 @@ Public Class GiftAndRegInformationHelper
            End With
         End If
      End With
+     tributeRecord.CloseDown()
      tributeRecord = Nothing
      Return sbTribute.ToString()
   End Function
@@ -1104,6 +1109,11 @@ Public Class GiftAndRegInformationHelper
   Public Sub SetTributeInformation(ByVal oTributeRecord As CRecord)
      Dim foundTribute As CTribute = Nothing
      With mGiftInformation.Tribute
+        ' The default type is set before the search, so a blank type matches an existing
+        ' default-type tribute.
+        If String.IsNullOrWhiteSpace(.TributeType) Then
+           .TributeType = Luminate_InHonorOf
+        End If
         ' A known tribute id is looked up directly. Without one, the first tribute of the same
         ' type is reused.
         If .TributeID > 0 Then
@@ -1116,11 +1126,6 @@ Public Class GiftAndRegInformationHelper
                  Exit For
               End If
            Next
-        End If
-        ' The default type is set after the search, so a blank type is searched as blank and
-        ' the default only names a newly created tribute.
-        If String.IsNullOrWhiteSpace(.TributeType) Then
-           .TributeType = Luminate_InHonorOf
         End If
 
         If foundTribute Is Nothing Then
