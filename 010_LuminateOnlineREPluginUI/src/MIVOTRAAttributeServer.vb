@@ -246,14 +246,16 @@ Public Class MIVOTRAAttributeServer
                             If Not sa.Contains(Trim(CStr(oREAttribute.Fields(EATTRIBUTEFields.ATTRIBUTE_VALUE)))) Then
                                 ' RE number values are shown with two decimals, so "5" becomes
                                 ' "5.00". The parse uses the current culture, and text that
-                                ' does not parse is added as stored.
+                                ' does not parse is added trimmed.
                                 If oREAttribute.AttributeDataType = bbAttributeTypes.NUMBER Then
                                     Dim sNumOrigString As Object = oREAttribute.Fields(EATTRIBUTEFields.ATTRIBUTE_VALUE)
                                     Dim dNum As Double
                                     If System.Double.TryParse(CStr(sNumOrigString), dNum) Then
-                                        sa.Add(dNum.ToString("0.00"))
-                                    Else
-                                        sa.Add(CStr(sNumOrigString))
+                                        If Not sa.Contains(dNum.ToString("0.00")) Then
+                                            sa.Add(dNum.ToString("0.00"))
+                                        End If
+                                    ElseIf Not sa.Contains(Trim(CStr(sNumOrigString))) Then
+                                        sa.Add(Trim(CStr(sNumOrigString)))
                                     End If
                                 Else
                                     sa.Add(Trim(CStr(oREAttribute.Fields(EATTRIBUTEFields.ATTRIBUTE_VALUE))))
