@@ -592,7 +592,7 @@ Public NotInheritable Class Merge
 
         ' All four settings must be non-blank before any call is made. Otherwise the user is told
         ' and False is returned without a network call.
-        If String.IsNullOrWhiteSpace(Plugin.Options.ConvioAPIURL) OrElse String.IsNullOrWhiteSpace(Plugin.Options.ConvioAPIKey) OrElse _
+        If Plugin.Options Is Nothing OrElse String.IsNullOrWhiteSpace(Plugin.Options.ConvioAPIURL) OrElse String.IsNullOrWhiteSpace(Plugin.Options.ConvioAPIKey) OrElse _
                 String.IsNullOrWhiteSpace(Plugin.Options.ConvioAPIUsername) OrElse String.IsNullOrWhiteSpace(Plugin.Options.ConvioAPIPassword) Then
             MsgBox("Connection to Luminate Online could not be established. The merge will be canceled." + vbNewLine + _
                 "On the Luminate Online Options page, verify your username, password, URL, and API key are correct. If the problem persists, contact your system administrator.", MsgBoxStyle.Information, caption)
