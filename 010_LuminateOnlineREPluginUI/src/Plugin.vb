@@ -301,10 +301,9 @@ Public Class Plugin
         Dim versionHigh As Integer = SessionContext.VersionInfo(BBInterfaces.BBVersionInfo.eVI_MajorVersion)
         Dim versionLow As Integer = SessionContext.VersionInfo(BBInterfaces.BBVersionInfo.eVI_MinorVersion)
         Dim versionMicro As Integer = SessionContext.VersionInfo(BBInterfaces.BBVersionInfo.eVI_BuildVersion)
-        ' Major version above 792 passes; exactly 792 needs minor 5508 and build 10 or later. For
-        ' example 792.5508.9 fails and 792.5509.0 also fails, because the minor part must equal
-        ' 5508.
-        Dim versionOK As Boolean = versionHigh > 792 OrElse (versionHigh = 792 AndAlso versionLow = 5508 AndAlso versionMicro >= 10)
+        ' Major version above 792 passes; exactly 792 needs minor above 5508, or minor 5508 and
+        ' build 10 or later. For example 792.5508.9 fails and 792.5509.0 passes.
+        Dim versionOK As Boolean = versionHigh > 792 OrElse (versionHigh = 792 AndAlso (versionLow > 5508 OrElse (versionLow = 5508 AndAlso versionMicro >= 10)))
         If versionOK = True Then
             ' The product check replaces the version result rather than combining with it; it is
             ' only reached when the version passed.
