@@ -27,7 +27,11 @@ Public NotInheritable Class ProgressForm2
         ' the UI thread.
         If Me.InvokeRequired Then
             Dim callback As New StatusChangeCallback(AddressOf _progress_StatusChange)
-            Me.Invoke(callback, New Object() {currentStatus})
+            Try
+                Me.Invoke(callback, New Object() {currentStatus})
+            Catch ex As InvalidOperationException When Me.IsDisposed OrElse Not Me.IsHandleCreated
+                ' The form was closed (Cancel) while the job still runs; the status is dropped.
+            End Try
             Return
         End If
 
@@ -43,7 +47,13 @@ Public NotInheritable Class ProgressForm2
 
         If Me.InvokeRequired Then
             Dim callback As New StatusCompleteCallback(AddressOf _progress_StatusComplete)
-            Me.Invoke(callback, New Object() {completeMessage, isSuccessful})
+            Try
+                Me.Invoke(callback, New Object() {completeMessage, isSuccessful})
+            Catch ex As ObjectDisposedException
+                ' The form was disposed after the check above; the completion is dropped.
+            Catch ex As InvalidOperationException When Me.IsDisposed OrElse Not Me.IsHandleCreated
+                ' The window handle was destroyed after the check above; the completion is dropped.
+            End Try
             Return
         End If
 
