@@ -98,7 +98,7 @@ Imports Eltelix.WebServices.Adapter.RE
                             Dim updates As New List(Of Tuple(Of Integer, String))
                             While reader.Read()
                                 Dim id As Integer = CInt(reader.GetInt32(0))
-                                Dim data As String = CStr(reader.GetString(1))
+                                Dim data As String = If(reader.IsDBNull(1), Nothing, CStr(reader.GetString(1)))
 
                                 ' Rows with empty DATA are not updated, so they stay
                                 ' IsEncrypted = 0 and are selected again on later passes.
