@@ -109,6 +109,9 @@ Public Class GiftJobTests
         Assert.Equal(CStr(db.Scalar("SELECT ID FROM CONSTITUENT_BANK WHERE CONSTIT_ID = 1 AND BRANCH_ID = 3")), row("722.10"))
         Assert.Equal(1L, CLng(db.Scalar("SELECT COUNT(*) FROM LuminateTransaction WHERE ID = 1 AND ProcessedDate IS NOT NULL AND BatchHeaderID = 1")))
         Assert.Equal(1L, CLng(db.Scalar("SELECT COUNT(*) FROM LuminateTransaction WHERE ID = 2 AND IsDeleted <> 0")))
+        ' The processed gift, loaded and saved again, keeps its batch.
+        Call New LuminateOnlineREPluginUI.Transaction(_plugin, New GiftsAndRegistrationsTransactionType(_plugin), 1).Save()
+        Assert.Equal(1L, CLng(db.Scalar("SELECT BatchHeaderID FROM LuminateTransaction WHERE ID = 1")))
     End Sub
 
     <Fact>

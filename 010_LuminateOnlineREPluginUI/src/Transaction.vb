@@ -25,7 +25,7 @@ Imports RalsaTec.Interfaces.Transactions
        ''' Every alias here must match a column name read in LoadFromRow, since a missing one makes
        ''' the row indexer throw. A null Online reads as 0.
        ''' </summary>
-       Public Const SELECT_ALL_COLUMNS As String = " ID, TransactionType, Data, DownloadDate, ProcessedDate, ProcessedUserId, IsDeleted, IsDirty, DirtyUserID, CheckedOutDate, CheckedOutUserID, " & SELECT_RECORDID & ", ProfileInfoProcessed, UniversalVersion, LocalVersion, LuminateID, LuminateGiftID, LuminateLinkedRecurringGiftID, OriginalLuminateID, OriginalRecordID, OriginalUniversalVersion, OriginalLocalVersion, isnull(online,0) as Online "
+       Public Const SELECT_ALL_COLUMNS As String = " ID, TransactionType, Data, DownloadDate, ProcessedDate, ProcessedUserId, IsDeleted, IsDirty, DirtyUserID, CheckedOutDate, CheckedOutUserID, " & SELECT_RECORDID & ", ProfileInfoProcessed, BatchHeaderID, UniversalVersion, LocalVersion, LuminateID, LuminateGiftID, LuminateLinkedRecurringGiftID, OriginalLuminateID, OriginalRecordID, OriginalUniversalVersion, OriginalLocalVersion, isnull(online,0) as Online "
 	''' <summary>
 	''' {0} is the schema name and must be filled in with String.Format before running.
 	''' </summary>
@@ -84,13 +84,14 @@ Imports RalsaTec.Interfaces.Transactions
        ''' <summary>
        ''' Shares the cache with DorrivoTransactionObject. Whichever is read first fixes the cached
        ''' object, and a later call with another T casts that same object. Deserialization errors
-       ''' are swallowed and leave Nothing.
+       ''' are passed on to the caller.
        ''' </summary>
        Public Function GetDorrivoTransactionObject(Of T)() As T
            If moDorrivoTransactionObject Is Nothing AndAlso Len(Data) > 0 AndAlso IsInitialized() Then
                Try
                    moDorrivoTransactionObject = GetDorrivoTransactionObject(GetType(T))
                Catch ex As Exception
+                   Throw
                End Try
            End If
            Return CType(moDorrivoTransactionObject, T)
@@ -326,6 +327,7 @@ Imports RalsaTec.Interfaces.Transactions
                If Not TypeOf oDR("CheckedOutUserID") Is DBNull Then Me.CheckedOutUserID = CInt(oDR("CheckedOutUserID"))
                If Not TypeOf oDR("RecordID") Is DBNull Then RecordID = CInt(oDR("RecordID"))
                If Not TypeOf oDR("ProfileInfoProcessed") Is DBNull Then Me.ProfileInfoProcessed = CBool(oDR("ProfileInfoProcessed"))
+               If Not TypeOf oDR("BatchHeaderID") Is DBNull Then Me.BatchHeaderID = CInt(oDR("BatchHeaderID"))
                If Not TypeOf oDR("UniversalVersion") Is DBNull Then Me.RecordREVersion = CInt(oDR("UniversalVersion"))
                If Not TypeOf oDR("LocalVersion") Is DBNull Then Me.RecordLuminateVersion = CInt(oDR("LocalVersion"))
                If Not TypeOf oDR("LuminateID") Is DBNull Then Me.LuminateID = CStr(oDR("LuminateID"))
