@@ -115,6 +115,9 @@ Public Class WebServiceClient
                 [error] = ex.Message
             End If
         Finally
+            If Not subKey Is Nothing Then
+                subKey.Close()
+            End If
             If [error].Length = 0 AndAlso retVal.Length = 0 Then
                 [error] = "Registry key not found"
             End If
@@ -203,6 +206,8 @@ Public Class WebServiceClient
                                 _doneEvent.Set()
                             End If
                         End Sub, TaskContinuationOptions.NotOnRanToCompletion)
+                Else
+                    _doneEvent.Set()
                 End If
             End If
         Next
@@ -250,6 +255,8 @@ Public Class WebServiceClient
             Dim responseStream As Stream = myResponse.GetResponseStream()
             Dim sr As New StreamReader(responseStream)
             Response = sr.ReadToEnd()
+            sr.Close()
+            myResponse.Close()
 
             ' Stripping runs on the raw XML before unescaping, so escaped text inside the result
             ' cannot pass for the closing tag.
@@ -261,8 +268,8 @@ Public Class WebServiceClient
             ProcessInvoke()
 
         Catch
-            _doneEvent.Set()
             Response = ""
+            _doneEvent.Set()
         End Try
     End Sub
 
