@@ -30,6 +30,10 @@ Public Class ctl_AutomaticProcessing
             Return _selectedQuery
         End Get
         Set(value As BBInterfaces.IBBDataObject)
+            If _selectedQuery Is Nothing = False AndAlso _selectedQuery IsNot value Then
+                _selectedQuery.CloseDown()
+                If Runtime.InteropServices.Marshal.IsComObject(_selectedQuery) Then Runtime.InteropServices.Marshal.ReleaseComObject(_selectedQuery)
+            End If
             _selectedQuery = value
 
             ' set the title
