@@ -93,6 +93,7 @@ Public Class ctl_ConstitMatching
         If Options.ConstitMatchingSearchFields Is Nothing Then
             ' Defaults are written on first load, so later loads take the saved-settings branch.
             ' Save fills Options first, then Options.Save stores it.
+            CheckBoxMatchExact.Checked = True
             Save()
             Options.Save()
         End If
