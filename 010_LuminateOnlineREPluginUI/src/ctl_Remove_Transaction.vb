@@ -61,6 +61,7 @@ Public Class ctl_Remove_Transaction
                 MsgBox("No Records in selected critaria.", MsgBoxStyle.OkOnly, Me.ParentForm.Text)
             End If
         Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.OkOnly, Me.ParentForm.Text)
         End Try
 
     End Sub
