@@ -19,6 +19,11 @@ Partial Public Class ctl_Tools
     ''' and the loop step in LinkDirtyRecords both use this value.
     ''' </summary>
     Private Const BatchCount As Integer = 200
+    ''' <summary>
+    ''' Record IDs whose batch failed during the current partial-link run. Later passes of the
+    ''' same run leave them out.
+    ''' </summary>
+    Private failedRecordIds As New List(Of Integer)
 
     Friend ReadOnly Property AtLeastRE795 As Boolean
         Get
@@ -333,16 +338,23 @@ Partial Public Class ctl_Tools
                 End Using
             End Using
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
     Private Sub btnPartialLinkDirty_Click(sender As Object, e As EventArgs) Handles btnPartialLinkDirty.Click
-        ' LinkDirtyRecords runs on its own thread, so the click handler returns right away.
-        Dim worker As New Thread(AddressOf LinkDirtyRecords)
-        worker.Start()
+        ' LinkDirtyRecords runs on the UI thread, since it reads the parent form and shows owned
+        ' dialogs. The button stays disabled until the run ends.
+        btnPartialLinkDirty.Enabled = False
+        Try
+            LinkDirtyRecords()
+        Finally
+            btnPartialLinkDirty.Enabled = True
+        End Try
     End Sub
 
     Private Sub LinkDirtyRecords()
+        failedRecordIds.Clear()
         Dim recordCount As Integer = CountPartialLinkedConstituent()
         Dim message As String = ""
         If recordCount > MaxRecordsDirtyCount Then
@@ -393,11 +405,22 @@ Partial Public Class ctl_Tools
                 sql.Append(" Where EXISTS( Select id From dbo.records (nolock) ")
                 sql.Append(" Where id = RecordID And KEY_INDICATOR = 'I' And IS_CONSTITUENT = -1 ) ")
                 sql.Append(" And LuminateID Is null And DateSent Is Not null And dirty = 0 ")
+                If failedRecordIds.Count > 0 Then
+                    sql.Append(" And RecordID Not In (@failed" & String.Join(", @failed", Enumerable.Range(0, failedRecordIds.Count)) & ") ")
+                End If
                 ' Matches records sent more than 24 hours ago with no LuminateID and not dirty,
                 ' oldest first. Keep this in line with CountPartialLinkedConstituent.
                 sql.Append(" And datediff( hour, LuminateRecord.DateSent, getdate() ) > @MESSAGETIMEOUT Order by DateSent  ")
                 Dim db As New REDataBaseAccess(Me.Plugin.SessionContext)
-                ds = db.ExecuteDataset(sql.ToString(), False)
+                db.OpenConnection(REDataBaseAccess.EConnectionType.User)
+                Using cmd As SqlCommand = db.CreateSqlCommand(sql.ToString()), adapter As New SqlDataAdapter(cmd)
+                    For i As Integer = 0 To failedRecordIds.Count - 1
+                        cmd.Parameters.AddWithValue("@failed" & i, failedRecordIds(i))
+                    Next
+                    ds = New DataSet()
+                    adapter.Fill(ds)
+                End Using
+                db.CloseConnection()
                 Dim progress As New OpenApiProgress(
                     Sub(onStatusChange As OpenApiProgress.StatusChangeCallback, onStatusComplete As OpenApiProgress.StatusCompleteCallback)
                         Dim consIds As New List(Of Integer)
@@ -421,22 +444,29 @@ Partial Public Class ctl_Tools
                                 dirtyInREIds.Add(CInt(recordId))
                             End If
                         Next
-                        If dirtyInREIds.Count > 0 Then
-                            UpdateRecordsInRE(String.Join(",", dirtyInREIds.ToArray()), True)
-                            InsertMergeRecordLog("Dirtied in RE: " & String.Join(",", dirtyInREIds.ToArray()), 6)
-                        End If
-                        If consIds.Count > 0 Then
-                            Dim result As dirtyConsByIdResult = DirtyConsById.GetResponse(Options.ConvioAPIURL, Options.ConvioAPIKey, Options.ConvioAPIUsername, Options.ConvioAPIPassword, True, consIds)
-                            If result IsNot Nothing AndAlso result.success Then
-                                ' Rows are stamped only after the site reports success. After a
-                                ' failure they still match the filter, and a later pass picks them
-                                ' up again.
-                                UpdateRecordsInRE(String.Join(",", dirtyInLOIds.ToArray()), False)
-                                InsertMergeRecordLog("Dirtied in LO: " & String.Join(",", consIds.ToArray()), 6)
-                            Else
-                                InsertMergeRecordLog("Dirtied in LO Failed.", 6)
+                        Try
+                            If dirtyInREIds.Count > 0 Then
+                                UpdateRecordsInRE(String.Join(",", dirtyInREIds.ToArray()), True)
+                                InsertMergeRecordLog("Dirtied in RE: " & String.Join(",", dirtyInREIds.ToArray()), 6)
                             End If
-                        End If
+                            If consIds.Count > 0 Then
+                                Dim result As dirtyConsByIdResult = DirtyConsById.GetResponse(Options.ConvioAPIURL, Options.ConvioAPIKey, Options.ConvioAPIUsername, Options.ConvioAPIPassword, True, consIds)
+                                If result IsNot Nothing AndAlso result.success Then
+                                    ' Rows are stamped only after the site reports success. After a
+                                    ' failure they are left out of the later passes of this run.
+                                    UpdateRecordsInRE(String.Join(",", dirtyInLOIds.ToArray()), False)
+                                    InsertMergeRecordLog("Dirtied in LO: " & String.Join(",", consIds.ToArray()), 6)
+                                Else
+                                    failedRecordIds.AddRange(dirtyInLOIds)
+                                    InsertMergeRecordLog("Dirtied in LO Failed.", 6)
+                                End If
+                            End If
+                        Catch ex As Exception
+                            failedRecordIds.AddRange(dirtyInREIds)
+                            failedRecordIds.AddRange(dirtyInLOIds)
+                            onStatusComplete(ex.Message, False)
+                            Return
+                        End Try
                         onStatusComplete("", True)
                     End Sub)
                 Using progressForm As New ProgressForm2(progress)
