@@ -96,6 +96,7 @@ Partial Public Class ctl_TransactionLog
 
             ' Creates the chosen file, or overwrites it if it already exists.
             Dim dest As New System.IO.StreamWriter(dlg.FileName)
+            Try
 
 
             ' No TOP limit here, so the export holds every logged message, not only the 100 shown
@@ -122,8 +123,10 @@ Partial Public Class ctl_TransactionLog
 
             End Using
 
+            Finally
             dest.Close()
             dest.Dispose()
+            End Try
 
         End If
 
