@@ -574,7 +574,11 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
 
         Me.TabPageMain.Focus()
 
-        If Not Me.CompleteTransaction(EProcessingOptions.All, False) Then BuildForm(False, True)
+        If Not Me.CompleteTransaction(EProcessingOptions.All, False) Then
+            BuildForm(False, True)
+
+            Return
+        End If
 
         ' The ID is read after completion, so it reflects any change completion made to the
         ' system-ID field.
