@@ -323,6 +323,7 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
             If rollback Then
                 DBTransactionWrapper.Rollback(Plugin, $"{MethodBase.GetCurrentMethod().ReflectedType.Name}.{MethodBase.GetCurrentMethod().Name}")
                 moCurrentConstit = Nothing
+                mbSuccess = False
             End If
 
 
