@@ -147,9 +147,9 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
 
 				' OpenAPI Function UnlinkConstituent
 				Dim Request As New Eltelix.OpenAPI.Proxy.V1_0.DTO.UnlinkConstituentRequest()
-				' ID1 goes out as MemberId and ID2 as ConvioId, in that fixed order.
-				Request.MemberId = CStr(ID1)
-				Request.ConvioId = CStr(ID2)
+				' ID1 goes out as ConvioId when ConvioFirst is set, otherwise as MemberId; ID2 takes the other.
+				Request.MemberId = CStr(If(ConvioFirst, ID2, ID1))
+				Request.ConvioId = CStr(If(ConvioFirst, ID1, ID2))
 				Dim Response As Eltelix.OpenAPI.Proxy.V1_0.DTO.UnlinkConstituentResponse = _
 			  Eltelix.OpenAPI.Proxy.V1_0.Force.UnlinkConstituent.GetResponse(Plugin.Options.ConvioAPIURL, Plugin.Options.ConvioAPIKey, Plugin.Options.ConvioAPIUsername, Plugin.Options.ConvioAPIPassword, Request)
 
