@@ -184,7 +184,7 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
     ''' <param name="currentPhone">The phone number which is current being updated.</param>
     ''' <param name="phoneType">The type of the phone being updated.</param>
     ''' <param name="constituent">The constituent whose phones are being updated.</param>
-    ''' <returns>True if the phone with the provided number was moved to the first place.</returns>
+    ''' <returns>True if the phone with the provided number is now in the first place.</returns>
     ''' <remarks>This is called when overwriting a duplicate phone. If the phone type is a primary type, the phone with the provided number
     ''' becomes the primary phone of that type.</remarks>
     Public Shared Function SwapPhoneSequence(phones As CConstitAddressPhones, currentPhone As String, phoneType As String, constituent As CRecord)
@@ -212,13 +212,24 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
             End If
 
 
+            Dim hasMatch As Boolean = False
+            Dim matchIsFirst As Boolean = False
+            For Each phone As CConstitAddressPhone In phones
+                If CStr(phone.Fields(ECONSTIT_ADDRESS_PHONEFields.PHONE_TYPE)) = phoneType AndAlso phone.Fields(ECONSTIT_ADDRESS_PHONEFields.NUMBER1) = currentPhone Then
+                    hasMatch = True
+                    If phone.Fields(ECONSTIT_ADDRESS_PHONEFields.SEQUENCE) = 1 Then matchIsFirst = True
+                End If
+            Next
+            boolResult = matchIsFirst
+
             For Each phone As CConstitAddressPhone In phones
 
                 'ConstitAddressPhones
-                If CStr(phone.Fields(ECONSTIT_ADDRESS_PHONEFields.PHONE_TYPE)) = phoneType Then
+                If hasMatch AndAlso Not matchIsFirst AndAlso CStr(phone.Fields(ECONSTIT_ADDRESS_PHONEFields.PHONE_TYPE)) = phoneType Then
                     ' An address phone of this type whose number matches moves to sequence 1 and
-                    ' makes the result True. Every other phone of this type is pushed down by one,
-                    ' including a match that is already at 1. Example: others at 1 and 2 with the
+                    ' makes the result True. Every other phone of this type is pushed down by one.
+                    ' Nothing is shifted when there is no match or the match is already at 1.
+                    ' Example: others at 1 and 2 with the
                     ' match at 3 become 2, 3 and 1.
                     If phone.Fields(ECONSTIT_ADDRESS_PHONEFields.NUMBER1) = currentPhone AndAlso phone.Fields(ECONSTIT_ADDRESS_PHONEFields.SEQUENCE) <> 1 Then
                         'swap sequence
@@ -234,8 +245,8 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
                 End If
             Next
         Catch ex As Exception
-            ' Any exception gives False, but field changes already made before it are kept.
-            boolResult = False
+            ' Any exception is passed on to the caller.
+            Throw
         End Try
         Return boolResult
     End Function
