@@ -530,7 +530,8 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
                         ' uses a provider to pull the value) so use the DataProvider to get values on CE (used when Links are present).
                         sNewValue = ""
                         Select Case CType(nElement, ConstituentDataProvider.EConstituentFieldsDorrivo)
-                            Case ConstituentDataProvider.EConstituentFieldsDorrivo.EFldPreferredAddressLine1, _
+                            Case ConstituentDataProvider.EConstituentFieldsDorrivo.EFldBusinessAddressLine1, _
+                                    ConstituentDataProvider.EConstituentFieldsDorrivo.EFldPreferredAddressLine1, _
                                     ConstituentDataProvider.EConstituentFieldsDorrivo.EFldPreferredAddressLine2, _
                                     ConstituentDataProvider.EConstituentFieldsDorrivo.EFldPreferredAddressLine3, _
                                     ConstituentDataProvider.EConstituentFieldsDorrivo.EFldPreferredAddressLine4, _
@@ -551,6 +552,12 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
                                     ConstituentDataProvider.EConstituentFieldsDorrivo.EFldAddressLine5, _
                                     ConstituentDataProvider.EConstituentFieldsDorrivo.EFldCity, _
                                     ConstituentDataProvider.EConstituentFieldsDorrivo.EFldCountry, _
+                                    ConstituentDataProvider.EConstituentFieldsDorrivo.EFldBusinessCity, _
+                                    ConstituentDataProvider.EConstituentFieldsDorrivo.EFldBusinessCountry, _
+                                    ConstituentDataProvider.EConstituentFieldsDorrivo.EFldBusinessNZCity, _
+                                    ConstituentDataProvider.EConstituentFieldsDorrivo.EFldBusinessNZSuburb, _
+                                    ConstituentDataProvider.EConstituentFieldsDorrivo.EFldBusinessState, _
+                                    ConstituentDataProvider.EConstituentFieldsDorrivo.EFldBusinessZip, _
                                     ConstituentDataProvider.EConstituentFieldsDorrivo.EFldState, _
                                     ConstituentDataProvider.EConstituentFieldsDorrivo.EFldZip
                                 ' Get a formatted address line for location (may be mailing address)
