@@ -92,7 +92,12 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
                     ' Init has to come before any field is set on the new record.
                     moSpouse.Init(Me.Plugin.SessionContext)
 
-                    moSpouse.Fields(EINDIVIDUAL2Fields.EFldINDIVIDUAL2FirstName) = Constituent.Fields(BBInterfaces.ERECORDSFields.EFldRECORDSFirstName)
+                    For i As Integer = 1 To oCurrentGrid.RowCount
+                        Dim iEnum As Integer = CInt(oCurrentGrid.getText(i, 7))
+                        If iEnum > 0 AndAlso ConstituentDataProvider.GetRERecordIDFromDorrivoID(CType(iEnum, ConstituentDataProvider.EConstituentFieldsDorrivo), False) = CInt(EINDIVIDUAL2Fields.EFldINDIVIDUAL2FirstName) Then
+                            moSpouse.Fields(EINDIVIDUAL2Fields.EFldINDIVIDUAL2FirstName) = DataProvider.GetFieldById(CType(iEnum, ConstituentDataProvider.EConstituentFieldsDorrivo), 0, Nothing, "")
+                        End If
+                    Next
                     ' The new relationship is the constituent's, as its spouse.
                     moSpouse.Fields(EINDIVIDUAL2Fields.eIndividual2RelatedrecordID) = Constituent.Fields(BBInterfaces.ERECORDSFields.RECORDS_ID)
                     moSpouse.Fields(EINDIVIDUAL2Fields.IS_SPOUSE) = True
