@@ -428,7 +428,7 @@ Partial Public Class ctrl_TransactionProcessor_Gift
                 ToolTip1.SetToolTip(LabelAutoMatch_Constit, TOOLTIP_TEXT_AUTOMATCHED)
             Else
                 LabelAutoMatch_Constit.Visible = False
-                mbConstituentAutomatched = True
+                mbConstituentAutomatched = False
             End If
         End If
 
@@ -530,6 +530,8 @@ Partial Public Class ctrl_TransactionProcessor_Gift
         End With
     End Sub
 
+    Private mbTributeLayoutShifted As Boolean = False
+
     Private Sub BuildTributeGrid()
 
         ' GiftHelper has loaded LO or RE data as needed
@@ -618,12 +620,14 @@ Partial Public Class ctrl_TransactionProcessor_Gift
             LabelAutoMatch_Tribute.Visible = False
             TextBoxMatch_Tribute.Visible = False
             TextBox_Tribute.Width = 420
-            ' These moves are relative, so each call shifts the controls up another 17 pixels.
-            ' This branch must run only once per control instance, or the tribute panel keeps
-            ' shrinking.
-            LabelTributeOnlineData.Top -= 17
-            TextBox_Tribute.Top -= 17
-            PanelTribute.Height -= 17
+            ' These moves are relative, so they are applied only once per control instance, or
+            ' the tribute panel would keep shrinking.
+            If Not mbTributeLayoutShifted Then
+                LabelTributeOnlineData.Top -= 17
+                TextBox_Tribute.Top -= 17
+                PanelTribute.Height -= 17
+                mbTributeLayoutShifted = True
+            End If
 
         End If
 
