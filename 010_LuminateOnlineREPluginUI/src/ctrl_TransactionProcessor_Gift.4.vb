@@ -367,15 +367,12 @@ Partial Public Class ctrl_TransactionProcessor_Gift
     End Sub
 
     Private Sub EnableEventButtons(ByVal hasEvent As Boolean, ByVal isTeamRaiser As Boolean)
-        ' Both registration objects must exist, because And evaluates both sides. If either is
-        ' Nothing, Find Event keeps whatever enabled state it had.
-        If Not Me.TREventRegistrationHelper.EventRegistrationInformation Is Nothing And Not Me.TREventRegistrationHelper.CalendarEventRegistrationInformation Is Nothing Then
-
-            If isTeamRaiser Then
-                Me.ToolStripButton_FindEvent.Enabled = Me.TREventRegistrationHelper.EventRegistrationInformation.REEventID <= 0
-            Else
-                Me.ToolStripButton_FindEvent.Enabled = Me.TREventRegistrationHelper.CalendarEventRegistrationInformation.REEventID <= 0
-            End If
+        ' Only one registration object exists, TeamRaiser or calendar, and it decides. With
+        ' neither (a ticketed gift), Find Event keeps whatever enabled state it had.
+        If Not Me.TREventRegistrationHelper.EventRegistrationInformation Is Nothing Then
+            Me.ToolStripButton_FindEvent.Enabled = Me.TREventRegistrationHelper.EventRegistrationInformation.REEventID <= 0
+        ElseIf Not Me.TREventRegistrationHelper.CalendarEventRegistrationInformation Is Nothing Then
+            Me.ToolStripButton_FindEvent.Enabled = Me.TREventRegistrationHelper.CalendarEventRegistrationInformation.REEventID <= 0
         End If
     End Sub
 
