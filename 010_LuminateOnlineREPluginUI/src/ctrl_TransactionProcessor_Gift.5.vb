@@ -288,7 +288,8 @@ Partial Public Class ctrl_TransactionProcessor_Gift
                 ConstituentHelper.AddConstitCode(Plugin, objRecord, miConstituentCode)
 
 
-                With New frm_ProfileEditor
+                Using oEditor As New frm_ProfileEditor
+                With oEditor
                     .Plugin = Me.Plugin
                     .TransactionType = Me.TransactionType
 
@@ -308,6 +309,7 @@ Partial Public Class ctrl_TransactionProcessor_Gift
                     End If
 
                 End With
+                End Using
 
                 mbConstituentAutomatched = False
 
@@ -316,6 +318,7 @@ Partial Public Class ctrl_TransactionProcessor_Gift
             End If
 
         Catch ex As Exception
+            Plugin.HandleException(ex, Plugin.SessionContext.MsgBoxCaption, IsBulkProcessing)
         Finally
             LateBoundCloseDown(objRecord)
 
