@@ -110,9 +110,9 @@ Public Class frmAttributesEditor
                             End If
 
                         End If
-                        oTE.CloseDown()
-                        oTE = Nothing
                     End If
+                    oTE.CloseDown()
+                    oTE = Nothing
                 Next
             Finally
                 ' Closes the entry still in hand if an exception leaves the loop.
