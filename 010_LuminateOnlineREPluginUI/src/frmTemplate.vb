@@ -378,10 +378,10 @@ Public Class frmTemplate
 
     ''' <summary>
     ''' Returns the first direct child of oParent whose Alias matches. When none matches it returns
-    ''' oParent itself, not Nothing.
+    ''' Nothing.
     ''' </summary>
     Private Function GetNode(ByVal oParent As CExportTreeNode, lAlias As ExportNodeAlias) As CExportTreeNode
-        Dim oFoundNode As CExportTreeNode = oParent
+        Dim oFoundNode As CExportTreeNode = Nothing
 
         For Each oNode In oParent.Nodes
             If oNode.Alias = lAlias Then
