@@ -428,6 +428,7 @@ End Enum
    End Class
 
    Protected Overrides Sub OnClosing(e As CancelEventArgs)
+      MyBase.OnClosing(e)
 
       Dim oNode As BBCoreUI.Controls.BBTreeView.BBTreeNode
       For Each oNode In mNavTree.Nodes
