@@ -192,8 +192,10 @@ Friend Class frm_ProfileEditor
         ' for manual editing.
         If moCurrentTransactionEditor.AutoCompleteTransaction() = False Then
           mbCloseMe = False
+          RemoveHandler moCurrentTransactionEditor.ControlClosing, AddressOf ControlClosing
           moCurrentTransactionEditor.ReleaseForm()
           Me.Controls.Clear()
+          moCurrentTransactionEditor.Dispose()
           ' This flag must be cleared before the recursive LoadForm, or the retry would
           ' auto-complete again and recurse without end.
           Me.AutoCompleteTransaction = False
