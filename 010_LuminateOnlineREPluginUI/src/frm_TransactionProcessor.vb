@@ -206,6 +206,9 @@ Partial Class frm_TransactionProcessor
         ' no data, and a message is shown instead.
         If Not moCurrentTransactionEditor Is Nothing AndAlso TypeOf moCurrentTransactionEditor Is IPluginTransactionProcessor Then
             With DirectCast(moCurrentTransactionEditor, IPluginTransactionProcessor)
+                RemoveHandler .TransactionDeletedChanged, AddressOf HandleTransactionDeletedChanged
+                RemoveHandler .TransactionProcessChanged, AddressOf HandleTransactionProcessChanged
+                RemoveHandler .ControlClosing, AddressOf ChildControlClosing
                 AddHandler .TransactionDeletedChanged, AddressOf HandleTransactionDeletedChanged
                 AddHandler .TransactionProcessChanged, AddressOf HandleTransactionProcessChanged
                 AddHandler .ControlClosing, AddressOf ChildControlClosing
@@ -213,6 +216,7 @@ Partial Class frm_TransactionProcessor
                     ' The batch number and the values below are passed before the child's
                     ' LoadForm, so the child loads with them.
                     DirectCast(moCurrentTransactionEditor, IPluginBatchTransactionProcessor).BatchNumber = mBatchNumber
+                    DirectCast(moCurrentTransactionEditor, IPluginBatchTransactionProcessor).LoadDefaults = mbLoadDefaults
                 End If
                 .Plugin = Plugin
                 .TransactionType = mTransactionType
