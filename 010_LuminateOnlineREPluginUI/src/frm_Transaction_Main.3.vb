@@ -470,6 +470,16 @@ Partial Public Class frm_Transaction_Main
             Plugin.HandleException(ex, Plugin.SessionContext.MsgBoxCaption, False)
 
             ClearTransactionPanel(ETransactionWindowMode.ShowNoTransactionsSelected)
+            If moCurrentTransactionEditor IsNot Nothing Then
+                If TypeOf moCurrentTransactionEditor Is IPluginTransactionProcessor Then
+                    Dim oFailedForm As IPluginTransactionProcessor = DirectCast(moCurrentTransactionEditor, IPluginTransactionProcessor)
+                    RemoveHandler oFailedForm.TransactionDeletedChanged, AddressOf TransactionDeletedChanged
+                    RemoveHandler oFailedForm.TransactionProcessChanged, AddressOf TransactionProcessChanged
+                    RemoveHandler oFailedForm.ControlClosing, AddressOf ActiveControlClosing
+                    RemoveHandler oFailedForm.ReloadControl, AddressOf ReloadActiveControl
+                End If
+                moCurrentTransactionEditor.Dispose()
+            End If
             moCurrentTransactionEditor = Nothing
 
             BuildForm()
