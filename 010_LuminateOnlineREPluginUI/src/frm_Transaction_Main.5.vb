@@ -40,7 +40,7 @@ Partial Public Class frm_Transaction_Main
             & "set isDirty=1, dirtyUserID=@dirtyUserID" _
             & ", isDeleted=1, transactionType='REJ+' + @transactionType where id=@id and LuminateID = @luminateID" _
             & " and transactionType = @transactionType"
-        ' Failures are caught and dropped, so the caller cannot tell whether any row was marked.
+        ' Failures are reported to the user, so a row left unmarked does not pass unnoticed.
         Try
             Dim obj As New REDataBaseAccess(Plugin.SessionContext)
             obj.OpenConnection(REDataBaseAccess.EConnectionType.User)
@@ -58,7 +58,7 @@ Partial Public Class frm_Transaction_Main
                 End Using
             End Using
         Catch ex As Exception
-            'Nothing to do
+            Plugin.HandleException(ex, Plugin.SessionContext.MsgBoxCaption, False)
         End Try
 
 
@@ -68,6 +68,7 @@ Partial Public Class frm_Transaction_Main
         ' Any earlier run's token is cancelled before a fresh source is made for this run.
         If cts IsNot Nothing Then
             cts.Cancel()
+            cts.Dispose()
         End If
         cts = New Threading.CancellationTokenSource()
         Await ApplyFiltersSync()
@@ -78,6 +79,7 @@ Partial Public Class frm_Transaction_Main
         ' is dropped.
         Transaction_CheckIn()
         ClearTransactionPanel(ETransactionWindowMode.ShowNoTransactionsSelected)
+        If moCurrentTransactionEditor IsNot Nothing Then moCurrentTransactionEditor.Dispose()
         moCurrentTransactionEditor = Nothing
         MainFilterControl.SetTransactionType(moTransactionType)
 
