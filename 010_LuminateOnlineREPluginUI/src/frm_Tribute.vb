@@ -181,7 +181,7 @@ Imports Eltelix.PIA.RE7.RELibB
                 ' selectedIndex stays 0 when no listed tribute carries TributeId. An unmatched
                 ' online tribute added by AddUserTributeToCombo sits at index 0, so it stays
                 ' selected in that case.
-                .SelectedIndex = selectedIndex
+                If .Items.Count > 0 Then .SelectedIndex = selectedIndex
             End With
         Else
             With Me.AxSuperEdit70Ex1
@@ -316,6 +316,7 @@ Imports Eltelix.PIA.RE7.RELibB
             'call ShowSearchForm as a function so that the cancel button can be detected
             If .ShowSearchForm Then
                 Dim helper As GiftAndRegInformationHelper = New GiftAndRegInformationHelper(Me.Plugin)
+                Dim oPrevRecord As ConstitData.CRecord = Me.m_oRecord
                 Select Case .SelectedOption
                     ' Both options build a fresh record from the online tribute instead of using
                     ' the selection.
@@ -329,6 +330,7 @@ Imports Eltelix.PIA.RE7.RELibB
                         Me.m_oRecord = helper.CreateTributeRecord(Me.Tribute, Me.m_oRecord)
 
                 End Select
+                If oPrevRecord IsNot Nothing AndAlso oPrevRecord IsNot Me.m_oRecord Then LateBoundCloseDown(oPrevRecord)
             End If
 
             LateBoundCloseDown(rf, "Eltelix.PIA.RE7.BBInterfaces.IBBSearchScreen", "Eltelix.PIA.RE7.BBInterfaces")
@@ -709,12 +711,12 @@ Imports Eltelix.PIA.RE7.RELibB
                     'save relationship id
                     Try
                         ' The relationship is saved first so that it has a constituent ID to link.
-                        ' A save error is ignored and the ID is read anyway.
+                        ' A save error is passed on to the caller and nothing is linked.
                         If CType(Me.m_oRelation, IBBDataObject).Dirty Then
                             Me.m_oRelation.Save()
                         End If
                     Catch ex As Exception
-
+                        Throw
                     End Try
                     acknRelationshipId = Me.m_oRelation.Fields(ConstitData.EINDIVIDUAL2Fields.eIndividual2ConstitID)
 
