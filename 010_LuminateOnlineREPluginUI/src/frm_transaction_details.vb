@@ -68,7 +68,8 @@ Public Class frm_transaction_details
             ' the grid shows.
             .AutoGenerateColumns = True
 
-            .DataSource = GetTransactionsDataSet.Tables(0)
+            Dim oDS As DataSet = GetTransactionsDataSet()
+            If Not (oDS Is Nothing) Then .DataSource = oDS.Tables(0)
 
         End With
 
@@ -140,7 +141,7 @@ Public Class frm_transaction_details
                     Me.LabelNetCommunityUser.Text = strNetCommunityUser
                     Me.LinkLabelPageLink.Text = ".PageName"
                     Me.LinkLabelPageLink.Tag = ".PageURL"
-                    Me.LinkLabelPageLink.Visible = "(Len(.PageURL) > 0)"
+                    Me.LinkLabelPageLink.Visible = (Len(CStr(Me.LinkLabelPageLink.Tag)) > 0)
                     Me.LabelMIVOTRAPart.Text = ".PartName"
                 End With
             End If
