@@ -164,6 +164,8 @@ Module modDefaults
         ' The ID is read only after ShowForm returns. A set that was not saved has no positive ID,
         ' so -1 is returned and the caller keeps its current selection.
         Dim retVal As Integer = d.Fields(EFieldDefaultSetsFields.cFieldDefaultSetsID)
+        cdf.CloseDown()
+        cdf = Nothing
         d.CloseDown()
         d = Nothing
         If retVal > 0 Then
@@ -181,6 +183,8 @@ Module modDefaults
         cdf.Init(plugin.SessionContext, d)
         cdf.ShowForm(True)
         Dim retVal As Integer = d.Fields(EFieldDefaultSetsFields.cFieldDefaultSetsID)
+        cdf.CloseDown()
+        cdf = Nothing
         d.CloseDown()
         d = Nothing
         If retVal > 0 Then

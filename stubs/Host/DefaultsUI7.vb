@@ -33,5 +33,8 @@ Namespace Eltelix.PIA.RE7.DefaultsUI7
                 Next
             End Using
         End Sub
+
+        Public Sub CloseDown()
+        End Sub
     End Class
 End Namespace
