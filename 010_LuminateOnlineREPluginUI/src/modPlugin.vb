@@ -53,7 +53,7 @@ Module modPlugin
 
         If oTransactionAddr IsNot Nothing Then
 
-            If oAddr.Fields(ECONSTIT_ADDRESSFields.cuf_country_8) <> oTransactionAddr.Country Then
+            If Not String.IsNullOrWhiteSpace(oTransactionAddr.Country) AndAlso oAddr.Fields(ECONSTIT_ADDRESSFields.cuf_country_8) <> oTransactionAddr.Country Then
                 oAddr.Fields(ECONSTIT_ADDRESSFields.constit_address_line6) = ""
             End If
 
@@ -401,9 +401,12 @@ Module modPlugin
         Dim record As CRecordClass = New CRecordClass
         record.Init(plugin.SessionContext)
         record.Load(recordsID, False)
-        record.Fields(ERECORDSFields.constit_records_ra_soliciter_6) = True
-        record.Save()
-        record.CloseDown()
+        Try
+            record.Fields(ERECORDSFields.constit_records_ra_soliciter_6) = True
+            record.Save()
+        Finally
+            record.CloseDown()
+        End Try
 
     End Sub
     Public Function GetEventName(eventID As Integer, plugin As IPlugin) As String
@@ -467,6 +470,7 @@ Module modPlugin
     Friend Function GetConstituentTransactionRowForLuminateID(luminateID As Integer, mPlugin As Plugin) As Integer
 
         Dim db As New REDataBaseAccess(mPlugin.SessionContext)
+        Dim cmd As SqlClient.SqlCommand = Nothing
 
         Try
             Dim dbLocal As New REDataBaseAccess(mPlugin.SessionContext)
@@ -474,13 +478,15 @@ Module modPlugin
             ' TOP 1 has no ORDER BY, so any matching row may be returned. No row gives
             ' Nothing, which CInt turns into 0.
             Dim sqlCmd As String = "select top 1 id from luminatetransaction (nolock) where transactionType='DCEAFCC7-0290-488e-A194-953DE66D6AAB' and luminateId=" & CStr(luminateID) & " and isDeleted=0 and processedDate is null"
-            Dim cmd As SqlClient.SqlCommand = dbLocal.CreateSqlCommand(sqlCmd)
+            cmd = dbLocal.CreateSqlCommand(sqlCmd)
 
             cmd.CommandType = CommandType.Text
             Return CInt(cmd.ExecuteScalar())
         Catch ex As Exception
             MsgBox(ex.Message)
             Return 0
+        Finally
+            If cmd IsNot Nothing AndAlso cmd.Connection IsNot Nothing Then cmd.Connection.Close()
         End Try
 
     End Function
