@@ -25,7 +25,7 @@ Namespace ServerControls
                 oLabel.Text = "MIVOTRA HTML Editor"
                 Me.Controls.Add(oLabel)
             Else
-                Dim oWrapperCtl As Control = Page.LoadControl("~/admin/HTMLEditorControlWrapper.ascx")
+                Dim oWrapperCtl As Control = If(Page, CType(System.Web.HttpContext.Current.Handler, Page)).LoadControl("~/admin/HTMLEditorControlWrapper.ascx")
                 oWrapperCtl.ID = WRAPPER_CTL_ID
                 ' This value is copied once at creation through late binding. Any forwarded
                 ' property access creates the children first, so DisableAutoFieldValidation must
@@ -48,69 +48,76 @@ Namespace ServerControls
 
         Public Property FieldListProvider As Object() Implements IHTMLEditorControl.FieldListProvider
             Get
+                If WrapperControl Is Nothing Then Return Nothing
                 Return WrapperControl.FieldListProvider
             End Get
             Set(value As Object())
-                WrapperControl.FieldListProvider = value
+                If WrapperControl IsNot Nothing Then WrapperControl.FieldListProvider = value
             End Set
         End Property
 
         Public Property LayoutMode As Boolean Implements IHTMLEditorControl.LayoutMode
             Get
+                If WrapperControl Is Nothing Then Return Nothing
                 Return WrapperControl.LayoutMode
             End Get
             Set(value As Boolean)
-                WrapperControl.LayoutMode = value
+                If WrapperControl IsNot Nothing Then WrapperControl.LayoutMode = value
             End Set
         End Property
 
         Public Property StorageHTML As String Implements IHTMLEditorControl.StorageHTML
             Get
+                If WrapperControl Is Nothing Then Return Nothing
                 Return WrapperControl.StorageHTML
             End Get
             Set(value As String)
-                WrapperControl.StorageHTML = value
+                If WrapperControl IsNot Nothing Then WrapperControl.StorageHTML = value
             End Set
         End Property
 
         Public Property EmailMode As Boolean Implements IHTMLEditorControl.EmailMode
             Get
+                If WrapperControl Is Nothing Then Return Nothing
                 Return WrapperControl.EmailMode
             End Get
             Set(value As Boolean)
-                WrapperControl.EmailMode = value
+                If WrapperControl IsNot Nothing Then WrapperControl.EmailMode = value
             End Set
         End Property
 
         Public Property SkinVariant As String Implements IHTMLEditorControl.SkinVariant
             Get
+                If WrapperControl Is Nothing Then Return Nothing
                 Return WrapperControl.SkinVariant
             End Get
             Set(value As String)
-                WrapperControl.SkinVariant = value
+                If WrapperControl IsNot Nothing Then WrapperControl.SkinVariant = value
             End Set
         End Property
 
         Public Property CSSID As Integer Implements IHTMLEditorControl.CSSID
             Get
+                If WrapperControl Is Nothing Then Return Nothing
                 Return WrapperControl.CSSID
             End Get
             Set(value As Integer)
-                WrapperControl.CSSID = value
+                If WrapperControl IsNot Nothing Then WrapperControl.CSSID = value
             End Set
         End Property
 
         Public Property FeaturesMode As Integer Implements IHTMLEditorControl.FeaturesMode
             Get
+                If WrapperControl Is Nothing Then Return Nothing
                 Return WrapperControl.FeaturesMode
             End Get
             Set(value As Integer)
-                WrapperControl.FeaturesMode = value
+                If WrapperControl IsNot Nothing Then WrapperControl.FeaturesMode = value
             End Set
         End Property
 
         Public Sub ValidateFields() Implements IHTMLEditorControl.ValidateFields
-            WrapperControl.ValidateFields()
+            If WrapperControl IsNot Nothing Then WrapperControl.ValidateFields()
         End Sub
 
         Public Overrides ReadOnly Property CallBackArgument As String
@@ -138,43 +145,48 @@ Namespace ServerControls
         ''' </summary>
         Public Overrides Property Height As Unit Implements IHTMLEditorControl.Height
             Get
+                If WrapperControl Is Nothing Then Return Nothing
                 Return WrapperControl.Height
             End Get
             Set(value As Unit)
-                WrapperControl.Height = value
+                If WrapperControl IsNot Nothing Then WrapperControl.Height = value
             End Set
         End Property
 
         Public Property CustomMergeFields As API.Merge.MergeFields Implements IHTMLEditorControl.CustomMergeFields
             Get
+                If WrapperControl Is Nothing Then Return Nothing
                 Return WrapperControl.CustomMergeFields
             End Get
             Set(value As API.Merge.MergeFields)
-                WrapperControl.CustomMergeFields = value
+                If WrapperControl IsNot Nothing Then WrapperControl.CustomMergeFields = value
             End Set
         End Property
 
         Public Property MergeFields As Interfaces.EMergeFields Implements IHTMLEditorControl.MergeFields
             Get
+                If WrapperControl Is Nothing Then Return Nothing
                 Return WrapperControl.MergeFields
             End Get
             Set(value As Interfaces.EMergeFields)
-                WrapperControl.MergeFields = value
+                If WrapperControl IsNot Nothing Then WrapperControl.MergeFields = value
             End Set
         End Property
 
         Public ReadOnly Property MergeFieldsInContent As API.Merge.MergeFields Implements IHTMLEditorControl.MergeFieldsInContent
             Get
+                If WrapperControl Is Nothing Then Return Nothing
                 Return WrapperControl.MergeFieldsInContent
             End Get
         End Property
 
         Public Property SimplePageLinks As Boolean Implements IHTMLEditorControl.SimplePageLinks
             Get
+                If WrapperControl Is Nothing Then Return Nothing
                 Return WrapperControl.SimplePageLinks
             End Get
             Set(value As Boolean)
-                WrapperControl.SimplePageLinks = value
+                If WrapperControl IsNot Nothing Then WrapperControl.SimplePageLinks = value
             End Set
         End Property
     End Class
