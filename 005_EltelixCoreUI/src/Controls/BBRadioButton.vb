@@ -34,6 +34,7 @@ Namespace Controls
 		Private Sub getTheme()
 			' The cached text rectangle is cleared whenever the theme, text or font changes.
 			Me.TextRect = Rectangle.Empty
+			Me.CheckBoxRect = Rectangle.Empty
 
 			If Not mobuttonTheme Is Nothing Then mobuttonTheme.Dispose()
 			mobuttonTheme = Nothing
