@@ -134,6 +134,7 @@ Namespace LuminateOnlineREPlugin
 
             Finally
 
+                If Not cKey Is Nothing Then cKey.Close()
                 If String.IsNullOrWhiteSpace(sError) AndAlso String.IsNullOrWhiteSpace(sValue) Then
                     sError = "No value found for requested registry key."
                 End If
