@@ -6,7 +6,7 @@ Imports Xunit
 Imports Options = Eltelix.WebServices.Adapter.RE.LO.Options
 
 ''' <summary>
-''' Jobs 7 and 15 on the start's seeded host database (stubs/HostStart/Seed.sql: records 1-3 linked
+''' Constituent updates and merges on the start's seeded host database (stubs/HostStart/Seed.sql: records 1-3 linked
 ''' to the online constituents 1001-1003) with the online service's stand-in running in-process:
 ''' one constituent update processed in its editor from the list, and the host's merge events.
 ''' </summary>
