@@ -1258,7 +1258,7 @@ Namespace DrawingResources
                 ByVal pszText As IntPtr, _
                 ByVal iCharCount As Int32, _
                 ByVal dwTextFlags As EDrawTextFlags, _
-                ByVal foo As Integer, _
+                ByVal pBoundingRect As Integer, _
                 ByRef pExtentRect As API_RECT_STRUCT) As Int32
 
             Private Declare Function GetThemeMargins Lib "uxtheme.dll" _
