@@ -248,9 +248,9 @@ Namespace UtilityCode
 
             If ReturnAsHex Then
                 Dim hexString As New StringBuilder
-                Dim thingy As Integer
-                For thingy = 0 To byteHash.Length - 1
-                    hexString.Append(Right(("00" & Hex(byteHash(thingy))), 2))
+                Dim i As Integer
+                For i = 0 To byteHash.Length - 1
+                    hexString.Append(Right(("00" & Hex(byteHash(i))), 2))
                 Next
                 Return hexString.ToString
             Else
