@@ -120,10 +120,10 @@ Namespace DrawingResources
 			Try
 				'clean up exising brushes
 				If Not mBrushes Is Nothing Then
-					Dim enmrtr As System.Collections.IDictionaryEnumerator
-					enmrtr = mBrushes.GetEnumerator()
-					While enmrtr.MoveNext
-						dict = enmrtr.Current
+					Dim enumerator As System.Collections.IDictionaryEnumerator
+					enumerator = mBrushes.GetEnumerator()
+					While enumerator.MoveNext
+						dict = enumerator.Current
 						If Not dict.Value Is Nothing Then
 							CType(dict.Value, Brush).Dispose()
 						End If
@@ -131,10 +131,10 @@ Namespace DrawingResources
 				End If
 
 				If Not mPens Is Nothing Then
-					Dim enmrtr As System.Collections.IDictionaryEnumerator
-					enmrtr = mPens.GetEnumerator()
-					While enmrtr.MoveNext
-						dict = enmrtr.Current
+					Dim enumerator As System.Collections.IDictionaryEnumerator
+					enumerator = mPens.GetEnumerator()
+					While enumerator.MoveNext
+						dict = enumerator.Current
 						If Not dict.Value Is Nothing Then
 							CType(dict.Value, Pen).Dispose()
 						End If
