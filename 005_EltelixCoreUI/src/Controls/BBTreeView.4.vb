@@ -511,10 +511,10 @@ Namespace Controls
             '------------------------------------------------------------------------------------------------------
             Public Overrides Function HitTest(ByVal x As Integer, ByVal y As Integer) As AccessibleObject
                 Dim a As AccessibleObject
-                Dim xx As BBTreeView = TreeView
-                Dim nodee As BBTreeNode = xx.GetNodeAt(New Point(x, y))
+                Dim tree As BBTreeView = TreeView
+                Dim node As BBTreeNode = tree.GetNodeAt(New Point(x, y))
                 ' A node at the point returns this object; otherwise Nothing is returned.
-                If nodee IsNot Nothing Then
+                If node IsNot Nothing Then
                     Return Me
                 Else
                     Return a
