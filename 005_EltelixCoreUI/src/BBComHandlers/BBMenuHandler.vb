@@ -555,12 +555,12 @@ Friend Class BBMenuHandler
             wJustClip.Offset(wBounds.Left, wBounds.Top)
             Dim ptOffset As New Drawing.Point(-wBounds.Left, -wBounds.Top)
 
-            Dim play As API_RECT_STRUCT
-            Dim zz As System.Drawing.Rectangle
-            GetMenuItemRect(Me.Handle, hMenu, oMnuItem.Index, play)
-            zz = Drawing.Rectangle.FromLTRB(play.Left, play.Top, play.Right, play.Bottom)
-            zz.Offset(ptOffset)
-            oMnuItem.InvokeDrawItem(oG, zz)
+            Dim itemRectApi As API_RECT_STRUCT
+            Dim itemRect As System.Drawing.Rectangle
+            GetMenuItemRect(Me.Handle, hMenu, oMnuItem.Index, itemRectApi)
+            itemRect = Drawing.Rectangle.FromLTRB(itemRectApi.Left, itemRectApi.Top, itemRectApi.Right, itemRectApi.Bottom)
+            itemRect.Offset(ptOffset)
+            oMnuItem.InvokeDrawItem(oG, itemRect)
 
         Catch
             'Don't want to kill the app
