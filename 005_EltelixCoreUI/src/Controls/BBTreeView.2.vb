@@ -574,7 +574,7 @@ Namespace Controls
 
                 Dim root As BBTreeNode
                 Dim oCurrent As BBTreeNode
-                Dim mwide As Integer = 0
+                Dim maxWidth As Integer = 0
 
                 ' Cycle through all the Nodes we are going to be displaying.
                 r.Intersect(Rectangle.FromLTRB(NodeIndent, NodeOffset.Y, ClientRectangle.Right, ClientRectangle.Bottom))
@@ -593,15 +593,15 @@ Namespace Controls
                             ' padding.
                             tsz = DrawHelpers.MeasureObject(gr, Column.Value, Columns.HeaderFont, New SizeF(10000, Columns.HeaderHeight), Nothing, Me, Nothing, Nothing)
                             i = CInt(tsz.Width + 6)
-                            If i > mwide Then mwide = i
+                            If i > maxWidth Then maxWidth = i
                         End If
 
                         ' The primary column's width comes from the tree content width or the
                         ' header, whichever is larger, plus 6. Cell values are not measured for
                         ' it.
                         If Column.Index = 0 Then
-                            If mRoot.ClientCX > mwide Then Return (mRoot.ClientCX + 6)
-                            Return (mwide + 6)
+                            If mRoot.ClientCX > maxWidth Then Return (mRoot.ClientCX + 6)
+                            Return (maxWidth + 6)
                         End If
 
                         With Column
@@ -620,7 +620,7 @@ Namespace Controls
 
                             i = CInt(tsz.Width)
 
-                            If i > mwide Then mwide = i
+                            If i > maxWidth Then maxWidth = i
                             ' Measuring stops once the heights of the measured rows use up the
                             ' height of r.
                             r.Height -= root.MinSize.Height
@@ -635,7 +635,7 @@ Namespace Controls
 
                 End Try
 
-                Return 4 + mwide + 6
+                Return 4 + maxWidth + 6
 
             End If
         End Function
