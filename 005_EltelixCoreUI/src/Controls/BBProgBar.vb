@@ -298,7 +298,7 @@ Namespace Controls
 				If Params.State.Selected AndAlso drawColor.Equals(SystemColors.Highlight) Then drawColor = SystemColors.HighlightText
 
 				If ProgressVisible AndAlso mInfo IsNot Nothing Then
-					Dim gracelayer As Rectangle = r
+					Dim labelRect As Rectangle = r
 
 					If DisplayValue Then
 						Dim bbs As New BBGraphicalString(CSng(1.0F).ToString("p"))
@@ -317,37 +317,37 @@ Namespace Controls
 						End If
 						Dim strSz As SizeF = bbs.Measure(Container, OTP)
 
-						gracelayer.Width = CInt(strSz.Width)
-						gracelayer.Width += 4
+						labelRect.Width = CInt(strSz.Width)
+						labelRect.Width += 4
 
 						' Pie view: if the space left beside the label is wider than a square, the
 						' pie sits square at the right and the label takes the rest. Otherwise the
 						' pie goes after the label. Bar view: the label sits at the right with a 1
 						' px gap.
 						If PieView Then
-							If r.Width - (gracelayer.Width + 1) > r.Height Then
+							If r.Width - (labelRect.Width + 1) > r.Height Then
 								r.X = r.Right - r.Height
 								r.Width = r.Height
-								gracelayer.Width = r.X - gracelayer.X - 1
+								labelRect.Width = r.X - labelRect.X - 1
 							Else
-								r.X += gracelayer.Width + 1
-								r.Width -= gracelayer.Width + 1
+								r.X += labelRect.Width + 1
+								r.Width -= labelRect.Width + 1
 							End If
 						Else
-							gracelayer.X = r.Right - gracelayer.Width
-							r.Width -= gracelayer.Width + 1
+							labelRect.X = r.Right - labelRect.Width
+							r.Width -= labelRect.Width + 1
 						End If
-						gracelayer = Rectangle.Intersect(Params.Bounds, gracelayer)
+						labelRect = Rectangle.Intersect(Params.Bounds, labelRect)
 
 						' Space was reserved using "100%". The real value is drawn into that
 						' space.
 						bbs.Value = ToString()
 						If TypeOf Params Is OwnerDrawTextParams Then
 							Dim tp As OwnerDrawTextParams = CType(Params, OwnerDrawTextParams)
-							OTP = New OwnerDrawTextParams(tp.Graphics, gracelayer, tp.Font, tp.TextFormat, tp.ForeGroundBrush, tp.FormatString, tp.FormatProvider)
+							OTP = New OwnerDrawTextParams(tp.Graphics, labelRect, tp.Font, tp.TextFormat, tp.ForeGroundBrush, tp.FormatString, tp.FormatProvider)
 							tp = Nothing
 						Else
-							OTP = New OwnerDrawTextParams(Params.Graphics, gracelayer, Nothing, x)
+							OTP = New OwnerDrawTextParams(Params.Graphics, labelRect, Nothing, x)
 						End If
 
 						bbs.Render(Container, OTP)
