@@ -399,7 +399,7 @@ Public Class QueryPicker
             SetupNewqueryLink()
             sLinkText = AllRecordsText
         Else
-            'always enable it so it can be clicked on to change qs around - bug 14471
+            'always enable it so it can be clicked on to change qs around
             SetupEditImageVisibility(True)
 
             sLinkText = QueryName

@@ -20,7 +20,7 @@ Public Class BBLabel
 
 	Private m_bShowToolTip As Boolean = False
 
-	Public Sub New()                               'BD661
+	Public Sub New()
 
 		MyBase.FlatStyle = Windows.Forms.FlatStyle.Standard
 
