@@ -74,8 +74,7 @@ Public Class SharedUtilities
     Private Shared Function GetBinFolderPath() As String
         ' CodeBase is a URI, so LocalPath turns it back into a file system path.
         Dim uri As New Uri(Assembly.GetExecutingAssembly.CodeBase)
-        Dim sResult As String = Path.GetDirectoryName(uri.LocalPath)
-        Return sResult
+        Return Path.GetDirectoryName(uri.LocalPath)
     End Function
     ''' <summary>
     ''' Within a web request the custom DLLs are searched in the bin folder itself; otherwise in its
