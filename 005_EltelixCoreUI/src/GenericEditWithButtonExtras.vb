@@ -81,7 +81,7 @@ Public Class OpenFile
     <System.ComponentModel.DefaultValue(OpenFileStyle.ShowFile), System.ComponentModel.Browsable(True), System.ComponentModel.Category("Custom")> _
     Public Property Style() As OpenFileStyle
         Get
-            Style = CType(m_iStyle, OpenFileStyle)
+            Style = m_iStyle
         End Get
         Set(ByVal Value As OpenFileStyle)
             m_iStyle = CType(Value, OpenFileStyle)

@@ -439,7 +439,7 @@ Public Property BreakGap() As Integer
             'Must see if clicking on top area or side area of container is heavier 
             ' than clicking on bottom area or other side. Do this by comparing point 
             ' to the corner on both axes and finding shorter distance
-            If Math.Abs(CType(thisctrl.Right - PointToClient(testpoint).X, Integer)) <= Math.Abs(CType(otherctrl.Bottom - PointToClient(testpoint).Y, Integer)) Then
+            If Math.Abs(thisctrl.Right - PointToClient(testpoint).X) <= Math.Abs(otherctrl.Bottom - PointToClient(testpoint).Y) Then
               mSizeX = True
               mSizeCtrl = thisctrl
             Else

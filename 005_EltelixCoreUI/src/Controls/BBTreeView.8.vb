@@ -596,7 +596,7 @@ Partial Public Class BBTreeView
                 Dim oResult As BBTreeNode
                 Try
                     If Not mAnchor Is Nothing Then
-                        oResult = CType(mAnchor, BBTreeNode)
+                        oResult = mAnchor
                         Return oResult
                     End If
                 Catch ex As Exception

@@ -1604,7 +1604,7 @@ Namespace DrawingResources
             Public Function ThemeIntValue(ByVal IntID As EThemeIntIDs) As Int32
                 Dim iIntValue As Int32
                 Try
-                    If GetThemeInt(mhTheme, mPartID, CType(mStateID, Int32), IntID, iIntValue) <> 0 Then
+                    If GetThemeInt(mhTheme, mPartID, mStateID, IntID, iIntValue) <> 0 Then
                         iIntValue = 0
                     End If
                 Catch ex As Exception
