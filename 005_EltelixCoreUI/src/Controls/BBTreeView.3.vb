@@ -686,10 +686,7 @@ Namespace Controls
         ''' Signed high 16 bits. For example, &amp;H00050000 gives 5 and &amp;HFFFE0000 gives -2.
         ''' </summary>
         Private Function HiWord(ByVal dw As Integer) As Short
-            Dim drtrn As Short
-
-            drtrn = (dw And &HFFFF0000) \ &H10000
-            Return drtrn
+            Return (dw And &HFFFF0000) \ &H10000
         End Function
         ''' <summary>
         ''' A one-shot idle handler. It unhooks itself and clears the flag so a later request can
