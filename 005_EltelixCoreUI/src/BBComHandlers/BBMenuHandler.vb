@@ -304,7 +304,6 @@ Friend Class BBMenuHandler
     Private Sub HandleTurnSuspendOff(ByVal sender As Object, ByVal args As System.EventArgs)
         ' Unsubscribes itself, so each idle-deferred rebuild runs once.
         RemoveHandler System.Windows.Forms.Application.Idle, AddressOf HandleTurnSuspendOff
-        Dim bTemp As Boolean = True
         If Not Me.BBMainMenu() Is Nothing AndAlso Not BBMainMenu().GetForm Is Nothing Then
             BBMainMenu.GetForm.SuspendLayout()
         End If

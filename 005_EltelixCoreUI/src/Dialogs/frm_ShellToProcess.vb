@@ -144,7 +144,7 @@ Public Class frm_ShellToProcess
 
                     ' A nonzero handle means a main window was found.
                     If ptrWnd.ToInt32 Then
-                        Dim iTemp As Integer = BringWindowToTop(ptrWnd)
+                        BringWindowToTop(ptrWnd)
                     End If
                 End If
             End With
@@ -180,7 +180,7 @@ Public Class frm_ShellToProcess
             If Not m_oProcess Is Nothing Then
                 ' Any exception is ignored, so a process that has already gone leaves the dialog
                 ' as it is.
-                Dim iTmp As Integer = BringWindowToTop(m_oProcess.MainWindowHandle)
+                BringWindowToTop(m_oProcess.MainWindowHandle)
             End If
         Catch ex As System.Exception
 
