@@ -84,7 +84,7 @@ Public Class OpenFile
             Style = m_iStyle
         End Get
         Set(ByVal Value As OpenFileStyle)
-            m_iStyle = CType(Value, OpenFileStyle)
+            m_iStyle = Value
         End Set
     End Property
 

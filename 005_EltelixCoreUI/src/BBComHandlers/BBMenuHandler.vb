@@ -590,7 +590,7 @@ Friend Class BBMenuHandler
             Exit Function
         End If
 
-        Dim play As API_RECT_STRUCT
+        Dim itemRectApi As API_RECT_STRUCT
         Dim hMMenu As IntPtr = mForm.Menu.Handle
         Dim oReturn As System.Windows.Forms.MenuItem
         Dim nIndex As Integer
@@ -598,8 +598,8 @@ Friend Class BBMenuHandler
             Dim oMnuItm As System.Windows.Forms.MenuItem
             For Each oMnuItm In mForm.Menu.MenuItems
                 If oMnuItm.Visible Then
-                    GetMenuItemRect(Me.Handle, hMMenu, nIndex, play)
-                    If Drawing.Rectangle.FromLTRB(play.Left, play.Top, play.Right, play.Bottom).Contains(pt) Then
+                    GetMenuItemRect(Me.Handle, hMMenu, nIndex, itemRectApi)
+                    If Drawing.Rectangle.FromLTRB(itemRectApi.Left, itemRectApi.Top, itemRectApi.Right, itemRectApi.Bottom).Contains(pt) Then
                         oReturn = oMnuItm
                         Exit For
                     End If
@@ -625,14 +625,14 @@ Friend Class BBMenuHandler
         If Not hMMenu.Equals(IntPtr.Zero) Then
             Dim oMnuItm As System.Windows.Forms.MenuItem
             Dim nIndex As Integer
-            Dim play As API_RECT_STRUCT
-            Dim zz As Drawing.Rectangle
+            Dim itemRectApi As API_RECT_STRUCT
+            Dim itemRect As Drawing.Rectangle
             For Each oMnuItm In mForm.Menu.MenuItems
                 If TypeOf oMnuItm Is BBComMenuItem AndAlso oMnuItm.Visible Then
-                    GetMenuItemRect(Me.Handle, hMMenu, nIndex, play)
-                    zz = Drawing.Rectangle.FromLTRB(play.Left, play.Top, play.Right, play.Bottom)
-                    zz.Offset(offsetpt)
-                    DirectCast(oMnuItm, BBComMenuItem).InvokeDrawItem(gr, zz)
+                    GetMenuItemRect(Me.Handle, hMMenu, nIndex, itemRectApi)
+                    itemRect = Drawing.Rectangle.FromLTRB(itemRectApi.Left, itemRectApi.Top, itemRectApi.Right, itemRectApi.Bottom)
+                    itemRect.Offset(offsetpt)
+                    DirectCast(oMnuItm, BBComMenuItem).InvokeDrawItem(gr, itemRect)
                 End If
                 nIndex += 1
             Next

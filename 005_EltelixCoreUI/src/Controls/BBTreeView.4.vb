@@ -561,32 +561,32 @@ Namespace Controls
             '------------------------------------------------------------------------------------------------------
             Public Overrides Function Navigate(ByVal navdir As AccessibleNavigation) As AccessibleObject
                 If Not IsNothing(ActiveItem()) Then
-                    Dim xx As BBTreeView.BBTreeNode
+                    Dim target As BBTreeView.BBTreeNode
                     ' Right and FirstChild both go to the first child, and Left goes to the
                     ' parent.
                     Select Case navdir
                         Case AccessibleNavigation.Down 'down
-                            xx = ActiveItem.NextVisibleNode
+                            target = ActiveItem.NextVisibleNode
                         Case AccessibleNavigation.FirstChild 'expand first
-                            xx = ActiveItem.FirstNode
+                            target = ActiveItem.FirstNode
                         Case AccessibleNavigation.LastChild 'goto last child
-                            xx = ActiveItem.LastNode
+                            target = ActiveItem.LastNode
                         Case AccessibleNavigation.Left 'goto parent item
-                            xx = ActiveItem.Parent
+                            target = ActiveItem.Parent
                         Case AccessibleNavigation.Next 'goto next sibling
-                            xx = ActiveItem.NextNode
+                            target = ActiveItem.NextNode
                         Case AccessibleNavigation.Previous 'goto previous sibling
-                            xx = ActiveItem.PrevNode
+                            target = ActiveItem.PrevNode
                         Case AccessibleNavigation.Right 'goto first child
-                            xx = ActiveItem.FirstNode
+                            target = ActiveItem.FirstNode
                         Case AccessibleNavigation.Up 'up
-                            xx = ActiveItem.PrevVisibleNode
+                            target = ActiveItem.PrevVisibleNode
                     End Select
 
                     ' The target is made visible and this object is returned. With no target the
                     ' function returns Nothing by default.
-                    If Not xx Is Nothing Then
-                        xx.EnsureVisible(True)
+                    If Not target Is Nothing Then
+                        target.EnsureVisible(True)
                         Return Me
                     End If
                 Else
