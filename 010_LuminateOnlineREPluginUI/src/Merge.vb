@@ -391,39 +391,39 @@ Public NotInheritable Class Merge
                 Dim decryptedData As String = Eltelix.WebServices.Adapter.RE.LO.Common.DecryptString(transData, sharedKey)
                 ' The XML must use the urn:eltelix.RE7.XDATA namespace, or none of the XPath
                 ' lookups below match.
-                Dim xxdocument = New XmlDocument()
-                xxdocument.LoadXml(decryptedData)
+                Dim transactionXml = New XmlDocument()
+                transactionXml.LoadXml(decryptedData)
 
-                Dim nsMnrXX As XmlNamespaceManager = New XmlNamespaceManager(xxdocument.NameTable)
-                nsMnrXX.AddNamespace("x", "urn:eltelix.RE7.XDATA")
+                Dim namespaceManager As XmlNamespaceManager = New XmlNamespaceManager(transactionXml.NameTable)
+                namespaceManager.AddNamespace("x", "urn:eltelix.RE7.XDATA")
 
                 ' Each path changes only its first matching LuminateID node. When none of the five
                 ' paths match, needUpdate stays false and the row is not written.
-                Dim lumNode As XmlNode = xxdocument.SelectSingleNode("/x:GiftTransaction/x:LuminateID/text()", nsMnrXX)
+                Dim lumNode As XmlNode = transactionXml.SelectSingleNode("/x:GiftTransaction/x:LuminateID/text()", namespaceManager)
                 If lumNode IsNot Nothing Then
                     lumNode.Value = ToConstituent.ConvioId
                     needUpdate = True
                 End If
 
-                lumNode = xxdocument.SelectSingleNode("/x:LOCalendarEventRegistrationTransaction/x:LuminateID/text()", nsMnrXX)
+                lumNode = transactionXml.SelectSingleNode("/x:LOCalendarEventRegistrationTransaction/x:LuminateID/text()", namespaceManager)
                 If lumNode IsNot Nothing Then
                     lumNode.Value = ToConstituent.ConvioId
                     needUpdate = True
                 End If
 
-                lumNode = xxdocument.SelectSingleNode("/x:LOCalendarEventRegistrationTransaction/x:RegistrationFee/x:LuminateID/text()", nsMnrXX)
+                lumNode = transactionXml.SelectSingleNode("/x:LOCalendarEventRegistrationTransaction/x:RegistrationFee/x:LuminateID/text()", namespaceManager)
                 If lumNode IsNot Nothing Then
                     lumNode.Value = ToConstituent.ConvioId
                     needUpdate = True
                 End If
 
-                lumNode = xxdocument.SelectSingleNode("/x:TeamRaiserRegistrationTransaction/x:RegistrationFee/x:LuminateID/text()", nsMnrXX)
+                lumNode = transactionXml.SelectSingleNode("/x:TeamRaiserRegistrationTransaction/x:RegistrationFee/x:LuminateID/text()", namespaceManager)
                 If lumNode IsNot Nothing Then
                     lumNode.Value = ToConstituent.ConvioId
                     needUpdate = True
                 End If
 
-                lumNode = xxdocument.SelectSingleNode("/x:TeamRaiserRegistrationTransaction/x:ExtraGift/x:LuminateID/text()", nsMnrXX)
+                lumNode = transactionXml.SelectSingleNode("/x:TeamRaiserRegistrationTransaction/x:ExtraGift/x:LuminateID/text()", namespaceManager)
                 If lumNode IsNot Nothing Then
                     lumNode.Value = ToConstituent.ConvioId
                     needUpdate = True
@@ -431,7 +431,7 @@ Public NotInheritable Class Merge
 
 
                 'convert back to xml format
-                Dim newGiftData As String = Eltelix.WebServices.Adapter.RE.LO.Common.EncryptString(xxdocument.OuterXml, sharedKey)
+                Dim newGiftData As String = Eltelix.WebServices.Adapter.RE.LO.Common.EncryptString(transactionXml.OuterXml, sharedKey)
                 Dim sql As StringBuilder = New StringBuilder()
 
                 sql.Append("Update LT SET Data = ")
@@ -473,12 +473,12 @@ Public NotInheritable Class Merge
     Private Function RetrieveEncryptedData(ByVal superDb As CSuperData) As Dictionary(Of String, String)
         'this function copy not dealing with ds
         Dim rows = New Dictionary(Of String, String)
-        Dim outuno As Integer
+        Dim fromLuminateId As Integer
 
         ' Rows are read only when the From Luminate ID parses as an integer above 0. Otherwise the
         ' result is empty and no transaction is rewritten. The check also guarantees that the ID
         ' appended to the SQL below is a plain number.
-        If (Integer.TryParse(FromConstituent.ConvioId, outuno) AndAlso outuno > 0) Then
+        If (Integer.TryParse(FromConstituent.ConvioId, fromLuminateId) AndAlso fromLuminateId > 0) Then
             'go through all the rows with luminate id and get conv id away from another process.
             'need null check to prevent pull data when this is called in other event
             Dim sql As StringBuilder = New StringBuilder("select id, cast(cast(Data as varchar(MAX)) as text) as Data from dbo.LuminateTransaction LT (nolock) ")
