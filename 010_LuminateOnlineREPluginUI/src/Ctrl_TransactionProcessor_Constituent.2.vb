@@ -110,16 +110,16 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
 
                 'also copy over the phone numbers
                 If (Me.Plugin.AtLeastRE794 = False) AndAlso (Not (Constituent Is Nothing)) AndAlso (Not (Constituent.PreferredAddress Is Nothing)) AndAlso (Not (Constituent.PreferredAddress.Phones Is Nothing)) Then
-                    Dim phone8 As CConstitAddressPhone
-                    For Each phone9 As CConstitAddressPhone In Constituent.PreferredAddress.Phones
+                    Dim newPhone As CConstitAddressPhone
+                    For Each oldPhone As CConstitAddressPhone In Constituent.PreferredAddress.Phones
                         ' Each old phone gets its own new entry on the new address, and four
                         ' of its fields are copied across.
-                        phone8 = CurrentAddress.Phones.Add
+                        newPhone = CurrentAddress.Phones.Add
                         'add phone type/phone/extension
-                        phone8.Fields(CType(6, ECONSTIT_ADDRESS_PHONEFields)) = phone9.Fields(CType(6, ECONSTIT_ADDRESS_PHONEFields))
-                        phone8.Fields(CType(7, ECONSTIT_ADDRESS_PHONEFields)) = phone9.Fields(CType(7, ECONSTIT_ADDRESS_PHONEFields))
-                        phone8.Fields(CType(10, ECONSTIT_ADDRESS_PHONEFields)) = phone9.Fields(CType(10, ECONSTIT_ADDRESS_PHONEFields))
-                        phone8.Fields(CType(13, ECONSTIT_ADDRESS_PHONEFields)) = phone9.Fields(CType(13, ECONSTIT_ADDRESS_PHONEFields))
+                        newPhone.Fields(CType(6, ECONSTIT_ADDRESS_PHONEFields)) = oldPhone.Fields(CType(6, ECONSTIT_ADDRESS_PHONEFields))
+                        newPhone.Fields(CType(7, ECONSTIT_ADDRESS_PHONEFields)) = oldPhone.Fields(CType(7, ECONSTIT_ADDRESS_PHONEFields))
+                        newPhone.Fields(CType(10, ECONSTIT_ADDRESS_PHONEFields)) = oldPhone.Fields(CType(10, ECONSTIT_ADDRESS_PHONEFields))
+                        newPhone.Fields(CType(13, ECONSTIT_ADDRESS_PHONEFields)) = oldPhone.Fields(CType(13, ECONSTIT_ADDRESS_PHONEFields))
                     Next
                 End If
 
