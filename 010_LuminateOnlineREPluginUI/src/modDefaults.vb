@@ -37,14 +37,14 @@ Module modDefaults
     ''' </summary>
     Public Sub LoadDefaults(ByRef indComboBox As ComboBox, ByRef orgComboBox As ComboBox, ByVal plugin As Plugin, Optional ByVal indSetID As Integer = -1, Optional ByVal orgSetID As Integer = -1)
 
-        Dim defaults1 As CFieldDefaultSets
-        Dim defaults3 As CFieldDefaultSets
+        Dim individualDefaultSets As CFieldDefaultSets
+        Dim organizationDefaultSets As CFieldDefaultSets
         Dim item As ComboBoxItem
         Dim index As Integer
 
         'Individual Defaults
-        defaults1 = New CFieldDefaultSetsClass
-        defaults1.Init(plugin.SessionContext, EBBFieldDefaultSetTypes.Constituent)
+        individualDefaultSets = New CFieldDefaultSetsClass
+        individualDefaultSets.Init(plugin.SessionContext, EBBFieldDefaultSetTypes.Constituent)
 
         indComboBox.ValueMember = "ID"
         indComboBox.DisplayMember = "Name"
@@ -55,13 +55,13 @@ Module modDefaults
         indComboBox.Items.Add(New ComboBoxItem(DO_NOT_USE_DEFAULTS, "-1"))
         indComboBox.Text = DO_NOT_USE_DEFAULTS
 
-        Dim defaults1Enumerator = CType(defaults1.GetEnumerator(), IEnumerator)
+        Dim individualSetsEnumerator = CType(individualDefaultSets.GetEnumerator(), IEnumerator)
 
-        While defaults1Enumerator.MoveNext()
+        While individualSetsEnumerator.MoveNext()
 
-            Dim aDefaultSet1 As CFieldDefaultSet = CType(defaults1Enumerator.Current, CFieldDefaultSet)
+            Dim individualSet As CFieldDefaultSet = CType(individualSetsEnumerator.Current, CFieldDefaultSet)
 
-            item = New ComboBoxItem(aDefaultSet1.Fields(EFieldDefaultSetsFields.cFieldDefaultSetsName), aDefaultSet1.Fields(EFieldDefaultSetsFields.cFieldDefaultSetsID))
+            item = New ComboBoxItem(individualSet.Fields(EFieldDefaultSetsFields.cFieldDefaultSetsName), individualSet.Fields(EFieldDefaultSetsFields.cFieldDefaultSetsID))
 
             index = indComboBox.Items.Add(item)
 
@@ -81,16 +81,16 @@ Module modDefaults
 
             item = Nothing
             ' Each set is closed as soon as its name and ID are copied into the list item.
-            aDefaultSet1.CloseDown()
-            aDefaultSet1 = Nothing
+            individualSet.CloseDown()
+            individualSet = Nothing
         End While
 
-        defaults1.CloseDown()
-        defaults1 = Nothing
+        individualDefaultSets.CloseDown()
+        individualDefaultSets = Nothing
 
         'Organization Defaults
-        defaults3 = New CFieldDefaultSetsClass
-        defaults3.Init(plugin.SessionContext, EBBFieldDefaultSetTypes.Organization)
+        organizationDefaultSets = New CFieldDefaultSetsClass
+        organizationDefaultSets.Init(plugin.SessionContext, EBBFieldDefaultSetTypes.Organization)
 
         orgComboBox.ValueMember = "ID"
         orgComboBox.DisplayMember = "Name"
@@ -99,9 +99,9 @@ Module modDefaults
         orgComboBox.Items.Add(New ComboBoxItem(DO_NOT_USE_DEFAULTS, "-1"))
         orgComboBox.Text = DO_NOT_USE_DEFAULTS
 
-        For Each aDefaultSet3 As CFieldDefaultSet In defaults3
+        For Each organizationSet As CFieldDefaultSet In organizationDefaultSets
 
-            item = New ComboBoxItem(aDefaultSet3.Fields(EFieldDefaultSetsFields.cFieldDefaultSetsName), aDefaultSet3.Fields(EFieldDefaultSetsFields.cFieldDefaultSetsID))
+            item = New ComboBoxItem(organizationSet.Fields(EFieldDefaultSetsFields.cFieldDefaultSetsName), organizationSet.Fields(EFieldDefaultSetsFields.cFieldDefaultSetsID))
 
             index = orgComboBox.Items.Add(item)
 
@@ -118,13 +118,13 @@ Module modDefaults
             End If
 
             item = Nothing
-            aDefaultSet3.CloseDown()
-            aDefaultSet3 = Nothing
+            organizationSet.CloseDown()
+            organizationSet = Nothing
 
         Next
 
-        defaults3.CloseDown()
-        defaults3 = Nothing
+        organizationDefaultSets.CloseDown()
+        organizationDefaultSets = Nothing
 
     End Sub
 
