@@ -262,9 +262,9 @@ Imports Eltelix.PIA.RE7.RELibB
         ' using the current txtType text. That text is also written back into Tribute.TributeType.
         If (Not foundTribute AndAlso Len(Me.Tribute.TributeType) > 0) Then
             Me.Tribute.TributeType = Me.txtType.Text
-            Dim ti1 As TributeItem = New TributeItem(Me.Tribute)
-            Me.cboTribute.Items.Add(ti1)
-            Me.cboTribute.SelectedItem = ti1
+            Dim onlineTributeItem As TributeItem = New TributeItem(Me.Tribute)
+            Me.cboTribute.Items.Add(onlineTributeItem)
+            Me.cboTribute.SelectedItem = onlineTributeItem
         End If
     End Sub
 
@@ -547,25 +547,25 @@ Imports Eltelix.PIA.RE7.RELibB
     Private Function CreateAckRelationship(ByVal acknInfo As Eltelix.WebServices.Adapter.RE.LO.Data.GiftInformation.TributeInformation.AcknowledgeeInformation, _
                                           ByVal recordID As Int32, _
                                           ByVal byPassSession As IBBSessionContext) As ConstitData.CIndividual2
-        Dim o2 As ConstitData.CIndividual2 = New ConstitData.CIndividual2()
+        Dim ackRelationship As ConstitData.CIndividual2 = New ConstitData.CIndividual2()
         Dim lastname As String = Nothing
         Dim firstName As String = Nothing
         Dim middleName As String = Nothing
         Dim title As String = Nothing
         Dim suffix As String = Nothing
 
-        o2.Init(byPassSession)
-        o2.Fields(ConstitData.EINDIVIDUAL2Fields.eIndividual2RelatedrecordID) = recordID
+        ackRelationship.Init(byPassSession)
+        ackRelationship.Fields(ConstitData.EINDIVIDUAL2Fields.eIndividual2RelatedrecordID) = recordID
 
         ' ParseName fills title, first, middle, last and suffix. The relationship is unsaved until
         ' AddTributeAcknowledgee saves it.
         Me.Plugin.CommonCode.ParseName(acknInfo.FullName, title, firstName, middleName, lastname, suffix)
-        With o2
+        With ackRelationship
             'adds lastkey name
             If lastname IsNot Nothing AndAlso Len(lastname) > 0 Then
                 .Fields(ConstitData.EINDIVIDUAL2Fields.eIndividual2LastKeyname) = lastname
             Else
-                o2 = Nothing
+                ackRelationship = Nothing
                 CreateAckRelationship = Nothing
                 Exit Function
             End If
@@ -595,7 +595,7 @@ Imports Eltelix.PIA.RE7.RELibB
 
         End With
 
-        Return o2
+        Return ackRelationship
 
     End Function
 
