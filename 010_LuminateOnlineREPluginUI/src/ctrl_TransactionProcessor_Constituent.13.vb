@@ -732,7 +732,7 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
     ''' The name is truncated again on every resize because the space available to the label
     ''' changes.
     ''' </summary>
-    Private Sub ctrl_TransactionProcessor_Profile_Resize(sender As Object, e As EventArgs) Handles Me.Resize
+    Private Sub ctrl_TransactionProcessor_Constituent_Resize(sender As Object, e As EventArgs) Handles Me.Resize
         ResizeConstituentNameDisplayText()
     End Sub
 

@@ -185,7 +185,7 @@ Partial Public Class ctrl_TransactionProcessor_Gift
     Public Sub ReleaseForm() Implements IPluginTransactionProcessor.ReleaseForm
     End Sub
 
-    Private Sub frm_Transaction_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub ctrl_TransactionProcessor_Gift_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
     End Sub
 

@@ -70,7 +70,7 @@ Partial Public Class frm_Transaction_Main
 
 #End Region
 
-    Private Sub frm_Transaction1_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub frm_Transaction_Main_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         'We dont want to actually close this form, we only want to close the active control loaded in it
         CloseActiveControl(False, True) 'close transaction type, but do not refresh the tree view yet.
         FreeGrids()
@@ -104,7 +104,7 @@ Partial Public Class frm_Transaction_Main
         End Try
     End Sub
 
-    Private Sub frm_Transaction1_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyUp
+    Private Sub frm_Transaction_Main_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyUp
         ' All three hidden commands need both Ctrl and Alt. F5 is checked last with no modifier
         ' test, so Ctrl+Alt+F5 also refreshes.
         If e.Alt AndAlso e.Control AndAlso e.KeyCode = Keys.F6 Then
@@ -133,7 +133,7 @@ Partial Public Class frm_Transaction_Main
         End If
     End Sub
 
-    Private Sub frm_Transactions_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frm_Transaction_Main_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' The enhanced items are hidden before BuildForm, so they stay hidden unless Ctrl+Alt+F8
         ' is pressed.
         TransactionDataToolStripMenuItem.Visible = False
