@@ -424,7 +424,6 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
     End Sub
 
     Private Sub UpdateGridCell(ByVal o As AxGridWrapper, ByVal e As __GridWrapper_CellLostFocusEvent, ByVal MIVOTRACategoryID As Integer, ByVal MIVOTRARecordID As Integer)
-        'MIVOTRA-3088
         Me.mbTransactionIsDirty = True
 
         CheckAndSetDirty(o, e.lRow, e.sContents)
