@@ -427,8 +427,6 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
         Me.mbTransactionIsDirty = True
 
         CheckAndSetDirty(o, e.lRow, e.sContents)
-        Dim iTemp1 As Integer = MIVOTRACategoryID
-        Dim iTemp2 As Integer = MIVOTRARecordID
         Select Case MIVOTRARecordID
             Case ConstituentDataProvider.EConstituentFieldsDorrivo.EFldPrimaryBusinessFullAddress 'EFldPrimaryBusinessAddressLine1, EFldPrimaryBusinessAddressLine2,EFldPrimaryBusinessAddressCity, EFldPrimaryBusinessAddressState,  EFldPrimaryBusinessAddressZip, EFldPrimaryBusinessAddressCountry
                 Me.DataProvider.SetAddressLines(ConstituentDataProvider.EAddressType.PrimaryBusiness, e.sContents)
