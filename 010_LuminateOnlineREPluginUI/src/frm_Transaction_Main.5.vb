@@ -34,7 +34,7 @@ Partial Public Class frm_Transaction_Main
     '   is in the luminate transaction table but is not in the return table of the webservice call
     ' **************************************************************************************************
     Private Sub RemoveThisGiftByID(ByVal id As Integer, ByVal luminateid As String, ByVal transactionTypeID As String)
-        '[3089] - ensure we are more restrictive on which records to remove based on LuminateID AND transactionTypeID
+        'ensure we are more restrictive on which records to remove based on LuminateID AND transactionTypeID
         '   besides, if we don't do this, the SPROC will error since we union two datasets with different columns
         Dim qry As String = "update luminatetransaction " _
             & "set isDirty=1, dirtyUserID=@dirtyUserID" _

@@ -171,7 +171,7 @@ Partial Public Class frm_Transaction_Main
     Private moGiftInformation As GiftInformation
     Private mbFormLoaded As Boolean
 
-    ' MIVOTRA-4275 : Added transactionLoading bool to disable events on Grid load
+    ' Added transactionLoading bool to disable events on Grid load
     Private transactionLoading As Boolean
 
 #End Region
