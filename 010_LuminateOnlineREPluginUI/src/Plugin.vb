@@ -385,9 +385,9 @@ Public Class Plugin
             'Update the options if revisions have ran
             revisionManager.UpdateOptions(_pluginOptions)
 
-            '[BB-557][BB-2465] Revision 140 encrypts our options, and after this revision we need to do this prior to
+            'Revision 140 encrypts our options, and after this revision we need to do this prior to
             '    the options being used so we pull in the plugin.
-            '[BB-557] Add encrypted option Key
+            'Add encrypted option Key
             If _pluginOptions.RevisionID <= 155 Then
                 Dim keyEncryptionKey As String = GetEncryptionKey(SessionContext)
                 revisionManager.EncryptDataColumn(keyEncryptionKey)
@@ -444,7 +444,7 @@ Public Class Plugin
         ' applied only if the set is not already marked encrypted.
         If createdNewOptions Then
             If Not _pluginOptions.IsEncrypted Then
-                'Encrypt options before saving if they are not currently encrypted (BB-557)
+                'Encrypt options before saving if they are not currently encrypted
                 _pluginOptions = EncryptOptions(_pluginOptions)
             End If
             'Save options before we start the dashboard
@@ -452,7 +452,7 @@ Public Class Plugin
         End If
     End Sub
 
-    'Decrypt the options set before we use them (BB-557)
+    'Decrypt the options set before we use them
     Private Function DecryptOptions(optionSet As Eltelix.WebServices.Adapter.RE.LO.Options) As Eltelix.WebServices.Adapter.RE.LO.Options
         ' Works on the object passed in, not a copy; the same instance is returned.
         If optionSet.IsEncrypted Then
@@ -464,7 +464,7 @@ Public Class Plugin
         Return optionSet
     End Function
 
-    'Encrypt the options set before we save them (BB-557)
+    'Encrypt the options set before we save them
     Private Function EncryptOptions(optionSet As Eltelix.WebServices.Adapter.RE.LO.Options) As Eltelix.WebServices.Adapter.RE.LO.Options
         ' Both the key and the password must be non-Nothing; otherwise nothing is encrypted,
         ' IsEncrypted is left as it was, and the set is saved as is.
@@ -599,7 +599,7 @@ Public Class Plugin
                     frmOptions.SessionContext = SessionContext
                     frmOptions.StartPosition = FormStartPosition.CenterScreen
                     If frmOptions.ShowDialog() = Windows.Forms.DialogResult.OK Then
-                        '[BB-557] Encrypt options before saving
+                        'Encrypt options before saving
                         EncryptOptions(_pluginOptions)
                         _pluginOptions.Save()
                         Return True
