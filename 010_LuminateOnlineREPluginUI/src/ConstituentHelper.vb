@@ -286,7 +286,7 @@ Partial Public Class ConstituentHelper
             End If
             ' New records are individuals, which BuildConstitBlock formats by name.
             .Fields(ERECORDSFields.CONSTITUENT_TYPE_CODE) = Eltelix.PIA.RE7.BBInterfaces.bbKeyIndicator.biPrimary
-            'PT-01-913 defaults should not be applied directly to a constitutuent. constitutuent defaults should be by event
+            'defaults should not be applied directly to a constitutuent. constitutuent defaults should be by event
             Try
                 If Me.Plugin.Options.IndDefaultsEnabled Then
                     LoadConstitDefaults(oConstit, Me.Plugin)
@@ -304,7 +304,6 @@ Partial Public Class ConstituentHelper
                 End If
             End Try
 
-            'PT-01-850
             AddConstitCode(Me.Plugin, oConstit, mPlugin.Options.SignupConstitCodeTableEntryID)
 
         End With
@@ -406,7 +405,7 @@ Partial Public Class ConstituentHelper
         Dim com2 As IBBCommonCode2 = com
         Dim countryID As Integer = csvr.GetTableEntryID(countryLong, ECodeTableNumbers.ADDRESS_COUNTRY)
 
-        'TFS 00000800 added this back in to account for country entry is not found. handle odd situation of country code table entry missing
+        'added this back in to account for country entry is not found. handle odd situation of country code table entry missing
         If countryID = 0 Then countryID = csvr.GetTableEntryID(countryLong, ECodeTableNumbers.ADDRESS_COUNTRY, OnlyActive:=False)
 
         ' County is looked up including inactive entries in a single pass.
@@ -414,13 +413,12 @@ Partial Public Class ConstituentHelper
         Dim retVal As String
 
         retVal = com2.BuildFullAddressNew(address, city, state, postCode, countyID, countryID, nzSuburb, nzCity)
-        'TFS 00000800 added this back in also to account for if address comes back empty but we do have address info
+        'added this back in also to account for if address comes back empty but we do have address info
         If countryID <> 0 AndAlso retVal Is Nothing Then
             countryID = 0
             retVal = com2.BuildFullAddressNew(address, city, state, postCode, countyID, countryID, nzSuburb, nzCity)
         End If
 
-        ' TFS 00000025409 & TFS 00000025507
         ' If no default country id defined on Dorrivo and countryLong has value
         If 0 = countryID AndAlso countryLong IsNot Nothing AndAlso GetDefaultCountryLabelLineNumber() > 0 Then
             ' Splitting on vbCr alone leaves the vbLf at the start of each later line. The join
@@ -517,7 +515,6 @@ Partial Public Class ConstituentHelper
 
     Public Shared Sub AddConstitCode(ByVal oPlugin As Plugin, ByVal oConstit As CRecord, ByVal ConstitCodeToAdd As Integer)
 
-        'PT-01-850
         ' We need to add in the Constituent code for new constituents from the Signup and My Account pages
 
         ' Test to see if the constituent code is already set, in which case we won't add it
@@ -544,7 +541,7 @@ Partial Public Class ConstituentHelper
             Next
 
             If bAddConstitCode Then
-                'PT-01-850  Now add in the constituent code for people adding themselves from the web
+                'Now add in the constituent code for people adding themselves from the web
                 sCode = oPlugin.CodeTableServer.GetTableEntryDescription(ConstitCodeToAdd, ECodeTableNumbers.CONSTITUENT_CODES,
                                                                          oPlugin.UseShortDescription)
                 ' A code ID with no description in the table adds nothing.
@@ -604,11 +601,10 @@ Partial Public Class ConstituentHelper
                 oConstit.Primary_Business_information.Is_Primary = CStr(True)
                 If Not .Address Is Nothing Then
 
-                    ' added for issue CMB-442 to force CRLF carriage returns to replace LF only line feeds 
+                    ' force CRLF carriage returns to replace LF only line feeds 
                     If InStr(.Address.StreetAddress, vbLf) > 0 AndAlso InStr(.Address.StreetAddress, vbCrLf) = 0 Then
                         .Address.StreetAddress = Replace(.Address.StreetAddress, vbLf, vbCrLf)
                     End If
-                    ' end of insert for CMB-442
 
                     oConstit.Address.Preferred_Address.Addrline1 = .Address.StreetAddress
                     oConstit.Address.Preferred_Address.City = .Address.City
