@@ -143,7 +143,7 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
                         ' This replaces the True set just above, so it must stay after that line.
                         ' An empty incoming country comes in unchecked and is not processed.
                         If iCurrentDorrivoField = ConstituentDataProvider.EConstituentFieldsDorrivo.EFldBusinessCountry Then
-                            'fix bug 3493 - primary business country gets overwritten with a '1'
+                            'primary business country gets overwritten with a '1'
                             'force it to be unchecked when it would have been set to a default value
                             .MIVOTRAIsInSelection = Not String.IsNullOrEmpty(.MIVOTRAChangedToValue)
                         End If
@@ -307,7 +307,7 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
             'Moved from ProcessThisQuestionGroup (was ran when there was an exception)
             DBTransactionWrapper.Rollback(Me.Plugin, System.Reflection.MethodInfo.GetCurrentMethod.ReflectedType.Name & "." & System.Reflection.MethodInfo.GetCurrentMethod.Name)
             'This is done outside of the DBTransactionWrapper
-            'SPLUS51143 if the constituent record is not removed a null constituent record is created upon addpe
+            'if the constituent record is not removed a null constituent record is created upon addpe
             moCurrentConstit = Nothing
             Return False
         Finally
@@ -332,7 +332,7 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
         If oOrganization IsNot Nothing Then
             ' This flag comes from the org passed in. The name check at 327 uses
             ' mbPrimBusIsConstit instead, which was captured when the options were set.
-            bIsPrimBusConstit = CBool(oOrganization.Fields(EORGANIZATION2FIELDS.ORGANIZATION2FIELD_FISCONSTIT))   'FR-30661 - When updating the top level organization, always set the business as constituent flag of the org based on the top level org
+            bIsPrimBusConstit = CBool(oOrganization.Fields(EORGANIZATION2FIELDS.ORGANIZATION2FIELD_FISCONSTIT))   'When updating the top level organization, always set the business as constituent flag of the org based on the top level org
         End If
         Dim ocNewPrimBus As CRecord
         Dim bCreateNewPrimBus As Boolean
@@ -343,7 +343,7 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
             bCreateNewPrimBus = True
             'See if we should make this a primary business
             bMakeNewPrimBus = chk_MakeNewPrimBus.Checked
-            'New - FR-30661 - There is an existing Primary Org record (which may be null) and we are overriding it.
+            'There is an existing Primary Org record (which may be null) and we are overriding it.
             'Either way, we're making it a primary business unless the user elects not to.
         ElseIf oOrganization Is Nothing Then
             'Make a new primary business since there is no other primary business record
@@ -360,7 +360,7 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
             'Make primary business has been selected.  Indicate that the primary business should be made just in case
             'the record that was previously primary is removed.
 
-            bMakeNewPrimBus = True      'New - FR-30661
+            bMakeNewPrimBus = True
 
         End If
 
@@ -377,7 +377,7 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
             ' places where name is shown.
             bUpdateName = True
         ElseIf UpdateOrgName(oCurrentGrid) Then
-            ' FR-30661 note, this shuld never occur in lieu of other primary business changes but this code path still
+            ' this shuld never occur in lieu of other primary business changes but this code path still
             ' exists for backwards compatibility reasons.
             bUpdateName = True
         End If
@@ -397,7 +397,7 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
 
             If bCreateNewPrimBus Then
                 'Create a new Organization for this Constituent.
-                'Create/Update the new primary business record, if necessary FR #76612 Don't create constituent for primary business if row exists
+                'Create/Update the new primary business record, if necessary. Don't create constituent for primary business if row exists
                 Dim nRecNum As Integer
                 ' The business constituent record is created only for gift and registration
                 ' transactions. For other types nRecNum stays 0, and the org is not marked as a
@@ -465,7 +465,7 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
                         .Fields(EORGANIZATION2FIELDS.ORGANIZATION2FIELD_FISPRIMARYORGANIZATION) = True
                     End If
                     If TypeOf TransactionType Is GiftsAndRegistrationsTransactionType Then
-                        ' Only set if not batch - FR-30661
+                        ' Only set if not batch
                         .Fields(EORGANIZATION2FIELDS.ORGANIZATION2FIELD_FISCONSTIT) = True 'business constituent
                         .Fields(EORGANIZATION2FIELDS.ORGANIZATION2FIELD_FBUSINESSCONSTITID) = nRecNum
                     End If
@@ -480,7 +480,7 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
                     End If
                 End With
             ElseIf bIsPrimBusConstit Then
-                ' Update the existing Business CRecord because this was apparently a constituent before - FR-30661
+                ' Update the existing Business CRecord because this was apparently a constituent before
                 'Set fields and update the existing Organization object
                 If oOrganization IsNot Nothing AndAlso Len(sOrgName) > 0 Then
                     ' The business constituent is loaded by the ID stored on the org, then saved
@@ -498,7 +498,7 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
                     End With
                 End If
             Else
-                ' In this scenario, the primary business is updated only - not the individual constituent record - FR-30661
+                ' In this scenario, the primary business is updated only - not the individual constituent record
                 'Set fields and update the existing Organization object
                 oOrganization.Fields(EORGANIZATION2FIELDS.ORGANIZATION2FIELD_FBUSINESSNAME) = sOrgName
             End If
