@@ -494,7 +494,7 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
                 If Not Constituent Is Nothing AndAlso
                    Constituent.PreferredAddress IsNot Nothing AndAlso
                    Constituent.PreferredAddress.Phones IsNot Nothing Then
-                    'Get the Universal name - "email" that was introduced in LUM-14820
+                    'Get the Universal name - "email"
                     'TableEntries.LongDescription that maps to LuminateEmailTypeMapping.UniversalDescription
                     Dim ud As String = String.Empty
                     Dim sd As CDataSet = sud.DataSets.Add("select TableEntries.LongDescription from dbo.TableEntries inner join dbo.LuminateEmailTypeMapping on LuminateEmailTypeMapping.TableEntriesID = TableEntries.TableEntriesID where LuminateEmailTypeMapping.UniversalName='Email'", CType(128 * 1024, sudRecordsetFlags), "", 0, Nothing)

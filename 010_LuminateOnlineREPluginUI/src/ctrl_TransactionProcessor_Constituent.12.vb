@@ -294,7 +294,7 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
         bIncludeDeceased = CheckBoxIncludeDeceased.Checked
         bIncludeInactive = CheckBoxIncludeInactive.Checked
 
-        '' begin defect 27108: Matching Transactions with Phone/Email Addresses, Any Address could result in SQL syntax error and could not match 
+        '' begin fix: Matching Transactions with Phone/Email Addresses, Any Address could result in SQL syntax error and could not match 
         ''set parens in the beginning and and of the search statement
         Dim oFilterfields As REQUEX.CFilterFields
         oFilterfields = oSQLStmt.FilterFields
@@ -304,7 +304,7 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
             DirectCast(oFilterfields.Item(1), REQUEX.CFilterField).AddExtraParenL2 = True
             DirectCast(oFilterfields.Item(oFilterfields.Count), REQUEX.CFilterField).AddExtraParenR2 = True
         End If
-        '' end defect 27108: Matching Transactions with Phone/Email Addresses, Any Address could result in SQL syntax error and could not match 
+        '' end fix: Matching Transactions with Phone/Email Addresses, Any Address could result in SQL syntax error and could not match 
 
         LabelSearchCriteria.Text = "Search results for: "
 
@@ -431,7 +431,7 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
                     End If
                 Next
 
-                ''begin defect 27108: Matching Transactions with Phone/Email Addresses, Any Address could result in SQL syntax error and could not match 
+                ''begin fix: Matching Transactions with Phone/Email Addresses, Any Address could result in SQL syntax error and could not match 
                 'Take these previous Field values and add them to the Sql Query with the ORs:
                 '....Where ((Name = 'Adam') OR (Name = 'Adams')) AND...
 
@@ -454,7 +454,7 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
 
                 Next
 
-                ''end defect 27108: Matching Transactions with Phone/Email Addresses, Any Address could result in SQL syntax error and could not match 
+                ''end fix: Matching Transactions with Phone/Email Addresses, Any Address could result in SQL syntax error and could not match 
 
             End If
 
@@ -677,9 +677,9 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
 
             ConstituentID = 0
 
-            '' begin defect 18850: Non Selected Values From Selection Form Pop-up Saved Into Transaction
+            '' begin fix: Non Selected Values From Selection Form Pop-up Saved Into Transaction
             ConstituentTransaction.RERecordID = 0
-            '' end defect 18850: Non Selected Values From Selection Form Pop-up Saved Into Transaction
+            '' end fix: Non Selected Values From Selection Form Pop-up Saved Into Transaction
 
             If moSpouse IsNot Nothing Then
                 moSpouse.CloseDown()
