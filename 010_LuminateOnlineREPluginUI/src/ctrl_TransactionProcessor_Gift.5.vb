@@ -404,7 +404,7 @@ Partial Public Class ctrl_TransactionProcessor_Gift
         ' gives 0. Anything else, including an unchanged text or a failed add, gives
         ' miConstituentCode.
         If iConstitCodeTypeID > 0 Then
-            'BugFix DE17693 - Save Constituent Code
+            'Save Constituent Code
             iid = iConstitCodeTypeID
         ElseIf ComboBoxConstitCode.Text.Length = 0 AndAlso miConstituentCode > 0 Then
             'default if constit has a constit code and you clear the combo box.
@@ -453,7 +453,6 @@ Partial Public Class ctrl_TransactionProcessor_Gift
         Select Case args
             Case EHandleEventTypes.FindExisting, EHandleEventTypes.Open
 
-                'FIRST PROV-2832
                 'Yes. This is based on system settings data and whether we charge suppmental fee
                 '(In which case the system setting data is stored in the Transaction PER ROW as opposed different extra gift records)
                 'Also, either soft credit is not allowed (get split amount is zero), OR we are already split without extra gift records
@@ -466,7 +465,7 @@ Partial Public Class ctrl_TransactionProcessor_Gift
                     GiftHelper.EditSplitGiftFunds()
                 End If
         End Select
-        'PROV-721; Fix popup appearing inside grid.
+        'Fix popup appearing inside grid.
         UpdateTransactionData()
 
         BuildDesignations()
