@@ -134,7 +134,7 @@ Partial Friend NotInheritable Class BatchCreator
         Else
             If GiftUnmappedWriteInCount > 0 Then
                 'If there are write-in designations in Luminate Online that don't have designation # correspondence
-                'in Banner then we want to display a message to the user.  This is a result of Issue 43131.
+                'in Banner then we want to display a message to the user.
                 If Len(MessageText) > 0 Then MessageText &= vbCrLf
                 MessageText &= CStr(GiftUnmappedWriteInCount) & " transaction"
                 ' Pluralizes, so 1 gives "1 transaction" and 3 gives "3 transactions".

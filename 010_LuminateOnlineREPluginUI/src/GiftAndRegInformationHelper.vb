@@ -582,7 +582,7 @@ Public Class GiftAndRegInformationHelper
 
         ' An unknown bank id gives an empty name here, so nothing is shown from RE.
         If String.IsNullOrWhiteSpace(bankName) Then
-           '' FB35037 - There are 4 types of information that can be displayed here:
+           '' There are 4 types of information that can be displayed here:
            ''
            'BankName
            'RoutingNumber

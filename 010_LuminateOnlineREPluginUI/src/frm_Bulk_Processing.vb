@@ -221,7 +221,7 @@ Friend Class frm_Bulk_Processing
     End Sub
 
     Private Function GetProfileDataAction() As TransactionProcessor.EProfileDataAction
-        '#1332. We are only bulk creating new constituents and then linking. Modeled after 'Import As is' Constituents on single transactions.
+        'We are only bulk creating new constituents and then linking. Modeled after 'Import As is' Constituents on single transactions.
         Return TransactionProcessor.EProfileDataAction.Reject
     End Function
 
