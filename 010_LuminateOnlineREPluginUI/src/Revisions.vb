@@ -97,8 +97,8 @@ Imports Eltelix.WebServices.Adapter.RE
                         Using reader = selectCommand.ExecuteReader()
                             Dim updates As New List(Of Tuple(Of Integer, String))
                             While reader.Read()
-                                Dim id As Integer = CInt(reader.GetInt32(0))
-                                Dim data As String = If(reader.IsDBNull(1), Nothing, CStr(reader.GetString(1)))
+                                Dim id As Integer = reader.GetInt32(0)
+                                Dim data As String = If(reader.IsDBNull(1), Nothing, reader.GetString(1))
 
                                 ' Rows with empty DATA are not updated, so they stay
                                 ' IsEncrypted = 0 and are selected again on later passes.
