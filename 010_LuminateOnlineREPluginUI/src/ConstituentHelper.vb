@@ -493,9 +493,9 @@ Partial Public Class ConstituentHelper
     ''' </summary>
     Public Function OpenConstituent(ByVal oConstit As CRecord, ByVal bModal As Boolean, ByVal readOnlyMode As Boolean) As Integer
         oConstit.ReadOnlyMode = readOnlyMode
-        Dim miscui As IBBMiscUI = CType(New Eltelix.PIA.RE7.RELibUI.CMiscUIClass, IBBMiscUI)
+        Dim miscui As IBBMiscUI = New Eltelix.PIA.RE7.RELibUI.CMiscUIClass
         miscui.Init(Me.Plugin.SessionContext)
-        miscui.ShowUIForDataObjectO(bbDataObjConstants.eRecord, CType(oConstit, IBBDataObject), bModal, 0, Nothing, Nothing)
+        miscui.ShowUIForDataObjectO(bbDataObjConstants.eRecord, oConstit, bModal, 0, Nothing, Nothing)
         miscui.CloseDown()
         Return CInt(oConstit.Fields(ERECORDSFields.eRecordsRecordID))
     End Function

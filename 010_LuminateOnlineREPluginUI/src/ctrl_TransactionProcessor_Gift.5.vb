@@ -528,9 +528,9 @@ Partial Public Class ctrl_TransactionProcessor_Gift
         bank.Init(Plugin.SessionContext)
         Try
             If bankID > 0 Then bank.Load(bankID, False)
-            Dim miscui As IBBMiscUI = CType(New Eltelix.PIA.RE7.RELibUI.CMiscUIClass, IBBMiscUI)
+            Dim miscui As IBBMiscUI = New Eltelix.PIA.RE7.RELibUI.CMiscUIClass
             miscui.Init(Plugin.SessionContext)
-            miscui.ShowUIForDataObjectO(bbDataObjConstants.eBank, CType(bank, IBBDataObject), True, 0, Nothing, Nothing)
+            miscui.ShowUIForDataObjectO(bbDataObjConstants.eBank, bank, True, 0, Nothing, Nothing)
             miscui.CloseDown()
             Return CInt(Val(bank.Fields(Eltelix.PIA.RE7.RELibB.EBANKFields.ID)))
         Finally
