@@ -1518,7 +1518,7 @@ Partial Friend NotInheritable Class BatchCreator
     ''' </summary>
     Private Function GetCodeTableForAttribute(ByVal category As String) As Integer
         For Each ct As CCodeTable In Plugin.CodeTableServer.CodeTables
-            If ct.Fields(ECodeTableFields.ctlocDESCRIPTION) = CType(category, String) Then
+            If ct.Fields(ECodeTableFields.ctlocDESCRIPTION) = category Then
                 Return CInt(ct.Fields(ECodeTableFields.ctlocNUMBER))
             End If
         Next

@@ -129,7 +129,7 @@ Module CodeTable
         ' return.
         oTable.Fields(PIA_RELib7.ECodeTableFields.CODETABLES_ID) = plugin.CodeTableServer.GetNextCodeTablesID(True)
         oTable.Fields(PIA_RELib7.ECodeTableFields.CODETABLES_ID_VAL) = 0
-        oTable.Fields(PIA_RELib7.ECodeTableFields.CODETABLES_SYS_CODE_TABLE) = CInt(0) 'local
+        oTable.Fields(PIA_RELib7.ECodeTableFields.CODETABLES_SYS_CODE_TABLE) = 0 'local
         oTable.Fields(PIA_RELib7.ECodeTableFields.CODETABLES_ACTIVE) = True
         oTable.Fields(PIA_RELib7.ECodeTableFields.CODETABLES_ID_DESC) = name
         oTable.Save()

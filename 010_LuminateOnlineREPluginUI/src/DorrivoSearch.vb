@@ -305,7 +305,7 @@ Imports LuminateOnlineREPluginUI.ConstituentDataProvider
         Finally
             ' Runs even if DisplayText throws, so the record is always closed down.
             If oRec IsNot Nothing Then
-                CType(oRec, CRecord).CloseDown()
+                oRec.CloseDown()
                 oRec = Nothing
             End If
         End Try

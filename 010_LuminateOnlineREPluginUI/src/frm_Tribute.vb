@@ -464,7 +464,7 @@ Imports Eltelix.PIA.RE7.RELibB
                     ' that case no relationship is linked.
                     Me.m_oRelation = CreateAckRelationship(Me.Tribute.Acknowledgee, CInt(Me.m_oRecord.Fields(ERECORDSFields.eRecordsRecordID)), bypssSession)
                 Else
-                    PopulatePhones(Me.Tribute.Acknowledgee, Me.m_oRelation.Address.Phones, CType(Me.Plugin, Plugin))
+                    PopulatePhones(Me.Tribute.Acknowledgee, Me.m_oRelation.Address.Phones, Me.Plugin)
                 End If
             End If
             'want RE to be post primary always
@@ -590,7 +590,7 @@ Imports Eltelix.PIA.RE7.RELibB
             UpdateAddress(Me.Plugin.CommonCode, Me.Plugin.CodeTableServer, acknInfo.Address, .Address, Me.Plugin.Options.AddressCodeTableEntryID, Me.Plugin)
 
             With .Address
-                PopulatePhones(acknInfo, .Phones, CType(Me.Plugin, Plugin))
+                PopulatePhones(acknInfo, .Phones, Me.Plugin)
             End With
 
         End With
