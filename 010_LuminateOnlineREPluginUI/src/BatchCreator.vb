@@ -1727,16 +1727,14 @@ Partial Friend NotInheritable Class BatchCreator
 
             oAttrTypes = AttrServer.AttributeTypes(bbAttributeRecordTypes.bbARTSqueezePlay)
             oAttrType = oAttrTypes.Add
-            Dim oAttrType2 As CAttributeType = oAttrType
-            oAttrType2.Fields(EAttributeTypeFields.ART_fld_ATTRIBUTE_RECORD_TYPE) = bbAttributeRecordTypes.bbARTSqueezePlay
-            oAttrType2.Fields(EAttributeTypeFields.ART_fld_MAY_REPEAT) = Not mustBeUnique
-            oAttrType2.Fields(EAttributeTypeFields.ART_fld_ACTIVE) = False
-            oAttrType2.Fields(EAttributeTypeFields.ART_fld_ATTRIBUTE_TYPE) = type
-            oAttrType2.Fields(EAttributeTypeFields.ART_fld_CATEGORY_DESCRIPTION) = category
+            oAttrType.Fields(EAttributeTypeFields.ART_fld_ATTRIBUTE_RECORD_TYPE) = bbAttributeRecordTypes.bbARTSqueezePlay
+            oAttrType.Fields(EAttributeTypeFields.ART_fld_MAY_REPEAT) = Not mustBeUnique
+            oAttrType.Fields(EAttributeTypeFields.ART_fld_ACTIVE) = False
+            oAttrType.Fields(EAttributeTypeFields.ART_fld_ATTRIBUTE_TYPE) = type
+            oAttrType.Fields(EAttributeTypeFields.ART_fld_CATEGORY_DESCRIPTION) = category
             If type = bbAttributeTypes.bbATCodeTable Then
-                oAttrType2.Fields(EAttributeTypeFields.EDD_fld_ATTRIBUTE_LOOKUP_CODE) = CodeTable.MakeNewCodeTable(Plugin, category)
+                oAttrType.Fields(EAttributeTypeFields.EDD_fld_ATTRIBUTE_LOOKUP_CODE) = CodeTable.MakeNewCodeTable(Plugin, category)
             End If
-            oAttrType2 = Nothing
             oAttrTypes.Save()
             lAttrID = CInt(oAttrType.Fields(EAttributeTypeFields.Attribute_Type_ID))
             oAttrTypes.CloseDown()
