@@ -327,7 +327,7 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
     Private Function UpdateOrganization(ByVal oOrganization As COrganization2, ByVal oCurrentGrid As AxGridWrapper) As COrganization2
         'Update the organization based on the new Controls on the form (opt_AddNewPrimBus, opt_MakePrimBus, chk_UpdateOrgName...).
         'If the primary business was updated (organization name) in the transaction processor then update it.
-        'Fixes issue SPLUS_50850 Primary business fields match on the PDP
+        'Primary business fields match on the PDP
         Dim bIsPrimBusConstit As Boolean
         If oOrganization IsNot Nothing Then
             ' This flag comes from the org passed in. The name check at 327 uses
@@ -351,7 +351,7 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
             bMakeNewPrimBus = True
 
         ElseIf opt_MakePrimBus.Checked AndAlso bIsPrimBusConstit AndAlso Not chk_PrimBus_UpdateName.Checked AndAlso mbPrimaryOrganizationNameIsInTransaction Then
-            'SPLUS_16420 Used to create a new Org with a Business Link to the top level Org by the transaction processor.  Now this scenario is treated the same as (opt_AddNewPrimBus.Checked AndAlso chk_MakeNewPrimBus.Checked) above.
+            'Used to create a new Org with a Business Link to the top level Org by the transaction processor.  Now this scenario is treated the same as (opt_AddNewPrimBus.Checked AndAlso chk_MakeNewPrimBus.Checked) above.
             'Create a new organization for the constituent
             bCreateNewPrimBus = True
             bMakeNewPrimBus = True
@@ -596,7 +596,7 @@ Partial Public Class ctrl_TransactionProcessor_Constituent
     Public Sub EnableUpdateOrgName()
         'Update the enabled state of the Update Organization Name checkbox
         'This function controls its enabled state.  The checkbox sets the data provider property.
-        'SPLUS_49840 Do not hide the checkbox but disable it by requirements
+        'Do not hide the checkbox but disable it by requirements
         chk_PrimBus_UpdateName.Enabled = (mbPrimaryOrganizationNameIsInTransaction And opt_MakePrimBus.Checked And opt_MakePrimBus.Enabled) AndAlso mbPrimBusIsConstit
         ' Unchecking here keeps a disabled, checked box from driving the rename branch in
         ' UpdateOrganization.
