@@ -35,12 +35,12 @@ Public Class AddressUI
     If FindControl(WRAPPER_CTL_ID) Is Nothing Then
       ' The loaded control must implement IAddressUIControl, or the conversion in WrappedControl
       ' fails at run time.
-      Dim o As Control = If(Page, CType(System.Web.HttpContext.Current.Handler, Page)).LoadControl("~/admin/common/addressui.ascx")
+      Dim o As Control = Utility.SharedUtilities.HostPage(Me).LoadControl("~/admin/common/addressui.ascx")
       o.ID = WRAPPER_CTL_ID
       Controls.Add(o)
     End If
     ' Validators are set up here only on postbacks.
-    If If(Page, CType(System.Web.HttpContext.Current.Handler, Page)).IsPostBack Then SetupValidators()
+    If Utility.SharedUtilities.HostPage(Me).IsPostBack Then SetupValidators()
   End Sub
   Private ReadOnly Property WrappedControl() As IAddressUIControl
     Get

@@ -32,7 +32,7 @@ Namespace ServerControls
         Protected Overrides Sub CreateChildControls()
             ' The cast throws InvalidCastException at load if the control does not implement
             ' IEmailEditorControl.
-            Dim oWrapperCtl As Control = CType(If(Page, CType(System.Web.HttpContext.Current.Handler, Page)).LoadControl("~/admin/Email/EmailEditorControl.ascx"), IEmailEditorControl)
+            Dim oWrapperCtl As Control = CType(Utility.SharedUtilities.HostPage(Me).LoadControl("~/admin/Email/EmailEditorControl.ascx"), IEmailEditorControl)
             ' Adding the UniqueID keeps IDs distinct when several editors share a page. For
             ' example, UniqueID "ctl00$Main$Editor1" gives
             ' "EmailEditorControlWrapper1ctl00_Main_Editor1".

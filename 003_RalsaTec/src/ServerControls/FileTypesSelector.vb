@@ -24,7 +24,7 @@ Namespace ServerControls
                 oLabel.Text = "File Types Selector"
                 Me.Controls.Add(oLabel)
             Else
-                Dim oWrapperCtl As Control = If(Page, CType(System.Web.HttpContext.Current.Handler, Page)).LoadControl("~/admin/DocUpload/FileTypesSelector.ascx")
+                Dim oWrapperCtl As Control = Utility.SharedUtilities.HostPage(Me).LoadControl("~/admin/DocUpload/FileTypesSelector.ascx")
                 oWrapperCtl.ID = WRAPPER_CTL_ID
                 Me.Controls.Add(oWrapperCtl)
             End If

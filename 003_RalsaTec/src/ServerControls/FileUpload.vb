@@ -24,7 +24,7 @@ Namespace ServerControls
         End Property
 
         Protected Overrides Sub CreateChildControls()
-            Dim oWrapperCtl As Control = If(Page, CType(System.Web.HttpContext.Current.Handler, Page)).LoadControl("~/admin/DocUpload/ctlFileUploader.ascx")
+            Dim oWrapperCtl As Control = Utility.SharedUtilities.HostPage(Me).LoadControl("~/admin/DocUpload/ctlFileUploader.ascx")
             oWrapperCtl.ID = WRAPPER_CTL_ID
             Me.Controls.Add(oWrapperCtl)
         End Sub

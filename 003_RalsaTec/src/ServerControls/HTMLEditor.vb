@@ -25,7 +25,7 @@ Namespace ServerControls
                 oLabel.Text = "MIVOTRA HTML Editor"
                 Me.Controls.Add(oLabel)
             Else
-                Dim oWrapperCtl As Control = If(Page, CType(System.Web.HttpContext.Current.Handler, Page)).LoadControl("~/admin/HTMLEditorControlWrapper.ascx")
+                Dim oWrapperCtl As Control = Utility.SharedUtilities.HostPage(Me).LoadControl("~/admin/HTMLEditorControlWrapper.ascx")
                 oWrapperCtl.ID = WRAPPER_CTL_ID
                 ' This value is copied once at creation through late binding. Any forwarded
                 ' property access creates the children first, so DisableAutoFieldValidation must

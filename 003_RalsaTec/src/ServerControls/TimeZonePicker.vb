@@ -34,7 +34,7 @@ Public Class TimeZonePicker
         If mWrapperControl Is Nothing Then
             ' Before this control is on a page, the page handling the current request loads the
             ' wrapper.
-            mWrapperControl = If(Page, CType(System.Web.HttpContext.Current.Handler, Page)).LoadControl("~\admin\Common\TimeZonePicker.ascx")
+            mWrapperControl = Utility.SharedUtilities.HostPage(Me).LoadControl("~\admin\Common\TimeZonePicker.ascx")
             mWrapperControl.ID = WRAPPER_CTL_ID
             Controls.Add(mWrapperControl)
         End If

@@ -401,6 +401,11 @@ Private Overloads Shared Function GetSvcProxyInternal(ByVal bNeedDBNum As Boolea
         End Get
     End Property
 
+    ''' <summary>The control's page, or the page handling the request while the control is on none yet.</summary>
+    Friend Shared Function HostPage(ByVal ctl As System.Web.UI.Control) As System.Web.UI.Page
+        Return If(ctl.Page, CType(HttpContext.Current.Handler, System.Web.UI.Page))
+    End Function
+
     Friend Shared ReadOnly Property ConnectionString() As String
         Get
             If CurrentPlatformContext IsNot Nothing Then
