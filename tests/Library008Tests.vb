@@ -10,6 +10,12 @@ Public Class Library008Tests
         ds.Tables(0).Rows.Add("Ann Lee")
         Dim back = CType(ZipLibrary.UnZip(ZipLibrary.Zip(ds)), DataSet)
         Assert.Equal("Ann Lee", back.Tables("Gift").Rows(0)("Donor"))
+        ds.RemotingFormat = SerializationFormat.Binary
+        Assert.Equal("Ann Lee", DSCompression.DecompressDataSet(DSCompression.CompressDataSet(ds)).Tables("Gift").Rows(0)("Donor"))
+        ' Data that holds any other type is refused, not built.
+        Dim other As New Uri("http://example.org/give")
+        Assert.Throws(Of Runtime.Serialization.SerializationException)(Function() ZipLibrary.UnZip(ZipLibrary.Zip(other)))
+        Assert.Throws(Of Runtime.Serialization.SerializationException)(Function() DSCompression.DecompressDataSet(Compression.Compress(other)))
     End Sub
 
     <Fact>

@@ -16,7 +16,7 @@ Public Class DSCompression
     End Function
 
     Public Shared Function DecompressDataSet(ByVal compressedDS As Byte()) As DataSet
-        Return CType(Compression.Decompress(compressedDS), DataSet)
+        Return CType(Compression.Decompress(compressedDS, New DataSetBinder), DataSet)
     End Function
 End Class
 
@@ -54,8 +54,9 @@ Public Class Compression
     ''' Wrapper function to handle the actual decompression &amp; deserialization.
     ''' </summary>
     ''' <param name="oBytes"></param>
+    ''' <param name="binder">When given, limits the types that are read back.</param>
     ''' <returns>Decompressed obect.  Must be casted to the original type.</returns>
-    Public Shared Function Decompress(ByVal oBytes As Byte()) As Object
+    Public Shared Function Decompress(ByVal oBytes As Byte(), Optional ByVal binder As System.Runtime.Serialization.SerializationBinder = Nothing) As Object
 
         Dim oByteArray As Byte()
         Using oStream As New MemoryStream(oBytes)
@@ -67,7 +68,7 @@ Public Class Compression
             End Using
             Using expandedOStream As New MemoryStream(oByteArray)
                 expandedOStream.Position = 0
-                Dim oFormat As New BinaryFormatter
+                Dim oFormat As New BinaryFormatter With {.Binder = binder}
                 Return oFormat.Deserialize(expandedOStream)
             End Using
         End Using

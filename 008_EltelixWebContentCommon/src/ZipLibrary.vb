@@ -74,8 +74,8 @@ Public Class ZipLibrary
          '//Force a flush on the Stream
          .Flush()
 
-         '//Read in the Unzipped Data from the Inflater Stream
-         Dim bf As New BinaryFormatter
+         '//Read in the Unzipped Data from the Inflater Stream; only a data set's own types are read
+         Dim bf As New BinaryFormatter With {.Binder = New DataSetBinder}
 
          '//Return the Unzipped Data
          Return bf.Deserialize(infStream)
@@ -264,5 +264,24 @@ Public Class ZipLibrary
 		End Using
 
 		Return sData
+	End Function
+End Class
+
+
+''' <summary>
+''' Lets a BinaryFormatter read only the types a DataSet is made of: those of System.Data, and the
+''' value and collection types of mscorlib's System and System.Collections namespaces that it
+''' stores. Any other type in the data is refused.
+''' </summary>
+Friend NotInheritable Class DataSetBinder
+	Inherits SerializationBinder
+
+	Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+		Dim sAssembly As String = New Reflection.AssemblyName(assemblyName).Name
+		Dim sNamespace As String = typeName.Substring(0, Math.Max(typeName.LastIndexOf("."c), 0))
+		If sAssembly = "System.Data" OrElse (sAssembly = "mscorlib" AndAlso (sNamespace = "System" OrElse sNamespace = "System.Collections")) Then
+			Return Type.GetType(typeName & ", " & assemblyName, True)
+		End If
+		Throw New SerializationException("The data holds a type that a data set does not: " & typeName)
 	End Function
 End Class
