@@ -79,8 +79,16 @@ Public Class Library003Tests
         Inherits CustomServiceBase
         Public Overrides ReadOnly Property Name As String = "Schedule"
         Public Overrides ReadOnly Property Interval As Integer = 3600
+        Public StartError As Exception
+        Public LogFolder As String = ""
         Public Overrides Sub StartService()
+            If StartError IsNot Nothing Then Throw StartError
         End Sub
+        Protected Overrides ReadOnly Property LogPath As String
+            Get
+                Return LogFolder
+            End Get
+        End Property
         Protected Overrides Sub Elapsed()
         End Sub
         Public Function Due(scheduleOption As eScheduleOption, hoursSinceLastRun As Integer) As Boolean
@@ -98,5 +106,9 @@ Public Class Library003Tests
         Assert.False(service.Due(CustomServiceBase.eScheduleOption.eNever, 48))
         Assert.True(service.Due(CustomServiceBase.eScheduleOption.eDaily, 23))
         Assert.False(service.Due(CustomServiceBase.eScheduleOption.eDaily, 22))
+        ' A service that fails to start says why in its log.
+        Dim failing As New Schedule With {.StartError = New InvalidOperationException("no schedule table"), .LogFolder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))}
+        failing.Start()
+        Assert.Contains("no schedule table", File.ReadAllText(Directory.GetFiles(failing.LogFolder).Single()))
     End Sub
 End Class

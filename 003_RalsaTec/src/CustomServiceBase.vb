@@ -23,8 +23,8 @@ Public MustInherit Class CustomServiceBase
   ''' <summary>
   ''' Order matters here. The log source is set before StartService so it can log, and the timer
   ''' is created stopped and armed only at the end. LastRunTime is set to now, so the first run is
-  ''' measured from startup rather than from Date.MinValue. Any exception is swallowed, which
-  ''' leaves the timer unarmed.
+  ''' measured from startup rather than from Date.MinValue. An exception leaves the timer unarmed
+  ''' and is written to the event log and the file log, as a failed run is.
   ''' </summary>
   Public Sub Start() Implements BackgroundServices.INetCommunityService.Start
     Try
@@ -37,7 +37,8 @@ Public MustInherit Class CustomServiceBase
       StartTimer()
 
     Catch ex As Exception
-
+      Me.WriteLogEntry(ex.ToString, EventLogEntryType.Error)
+      Me.WriteLog(ex.ToString)
     End Try
   End Sub
   Protected Overridable Sub ShutdownCleanUp()
