@@ -309,15 +309,16 @@ Private Overloads Shared Function GetSvcProxyInternal(ByVal bNeedDBNum As Boolea
 
     Private Shared Sub GetServiceProxySettingsFromDB(ByVal connString As String, ByRef sUrl As String, ByRef DBNumToUse As Integer, ByRef EEDBNumToUse As Integer, ByRef sServiceUserName As String, ByRef sServicePassword As String)
         ' Static locals in a Shared method are shared by every caller, so settings are read once
-        ' per app domain with the connection string of the first call. Later edits to dbo.setting
+        ' per app domain for each connection string. Later edits to dbo.setting
         ' are not seen until restart. The dictionary is assigned only after the query succeeds, and
         ' an empty result is not kept, so after a failed query the next call runs it again.
         Static keysListLock As New Object
-        Static serviceProxySettings As Dictionary(Of Integer, String)
+        Static settingsByConnection As New Collections.Concurrent.ConcurrentDictionary(Of String, Dictionary(Of Integer, String))
+        Dim serviceProxySettings As Dictionary(Of Integer, String) = Nothing
 
-        If serviceProxySettings Is Nothing OrElse serviceProxySettings.Count = 0 Then
+        If Not settingsByConnection.TryGetValue(connString, serviceProxySettings) OrElse serviceProxySettings.Count = 0 Then
             SyncLock keysListLock
-                If serviceProxySettings Is Nothing OrElse serviceProxySettings.Count = 0 Then
+                If Not settingsByConnection.TryGetValue(connString, serviceProxySettings) OrElse serviceProxySettings.Count = 0 Then
                     Dim loadedSettings As New Dictionary(Of Integer, String)()
                     'Keys will be encrypted/decrypted using the infinity database key?
                     Dim sSQL As String = _
@@ -337,6 +338,7 @@ Private Overloads Shared Function GetSvcProxyInternal(ByVal bNeedDBNum As Boolea
                     End Using
                     Threading.Thread.MemoryBarrier()
                     serviceProxySettings = loadedSettings
+                    settingsByConnection(connString) = loadedSettings
                 End If
             End SyncLock
         End If
