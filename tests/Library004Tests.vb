@@ -28,6 +28,20 @@ Public Class Library004Tests
     End Sub
 
     <Fact>
+    Public Sub ExcelExportOfAQueryKeepsTextCodesAsText()
+        Dim db = HostDatabase.Database.Open(Path.GetTempFileName())
+        Dim file = Path.GetTempFileName()
+        Using cn As New SqlClient.SqlConnection(db.ConnectionString)
+            cn.Open()
+            Dim excel = CType(New ExportWriter(ExportFormats.Excel).FormatImplementor, ExportImplementor_Excel)
+            excel.OpenInExcel = False
+            excel.ExportData("SELECT '007' AS Code, 7 AS Amount", cn, file)
+        End Using
+        Assert.Contains("<td>'007</td><td>7</td>", Net.WebUtility.HtmlDecode(IO.File.ReadAllText(file)))
+        IO.File.Delete(file)
+    End Sub
+
+    <Fact>
     Public Sub CsvExportRefusesAnExistingFileAndABadSeparator()
         Dim file = Path.GetTempFileName()
         Assert.Throws(Of EltelixException)(Sub() CsvWriter().ExportData(New DataTable(), file, False))

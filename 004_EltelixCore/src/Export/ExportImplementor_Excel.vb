@@ -92,9 +92,9 @@ Namespace Export
 					If oDataReader.IsDBNull(iCol) Then
 						oSpreadSheet.ActiveSheet.Cells(iRow, iCol + 1) = ""
 					Else
-						' Values that look numeric are written without an apostrophe so the sheet
-						' can treat them as numbers.
-						If IsNumeric(oDataReader.GetValue(iCol)) Then
+						' Numeric values of a column that is not text are written without an
+						' apostrophe so the sheet can treat them as numbers.
+						If IsNumeric(oDataReader.GetValue(iCol)) AndAlso Not oDataReader.GetFieldType(iCol) Is GetType(String) Then
 							oSpreadSheet.ActiveSheet.Cells(iRow, iCol + 1) = oDataReader.GetValue(iCol).ToString()
 
 						ElseIf oDataReader.GetFieldType(iCol).IsArray Then
