@@ -79,7 +79,7 @@ Public Class SQLDirBrowse
 #Region " Public Methods "
     Public Sub RefreshList()
         If Me.tvBrowse.SelectedNode Is Nothing = False Then
-            _Path = Me.tvBrowse.SelectedNode.Text
+            _Path = ServerPath(Me.tvBrowse.SelectedNode.FullPath)
         End If
         loadPaths()
     End Sub
