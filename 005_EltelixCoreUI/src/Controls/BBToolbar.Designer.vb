@@ -5,6 +5,8 @@ Partial Class BBToolbar
 
   Protected Overrides Overloads Sub Dispose(ByVal disposing As Boolean)
     If disposing Then
+      ' The menu's handler is released, so a toolbar attached later can claim it.
+      If Not (mMainMenu Is Nothing) AndAlso mMainMenu.Handler.Toolbar Is Me Then mMainMenu.Handler.Toolbar = Nothing
       mMainMenu = Nothing
 
       If Not (components Is Nothing) Then
