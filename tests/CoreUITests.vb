@@ -77,9 +77,11 @@ Public Class CoreUITests
             Dim tree = CType(GetType(SQLDirBrowse).GetProperty("tvBrowse", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(browse), TreeView)
 
             tree.SelectedNode = tree.SelectedNode.PrevNode
+            ' A refresh finds the selected folder again.
+            browse.RefreshList()
         End Using
 
-        Assert.Equal({"C:\ C:\Backup\Weekly", "C:\ C:\Backup\Daily"}, picked)
+        Assert.Equal({"C:\ C:\Backup\Weekly", "C:\ C:\Backup\Daily", "C:\ C:\Backup\Daily"}, picked)
         Assert.Equal("C:\Backup\Daily", browse.Path)
     End Sub
 
