@@ -86,6 +86,30 @@ Public Class CoreUITests
     End Sub
 
     <Fact>
+    Public Sub CachedBackgroundFollowsImageOpacityAndGradient()
+        Dim image As New Drawing.Bitmap(40, 20)
+        Using g = Drawing.Graphics.FromImage(image)
+            g.Clear(Drawing.Color.Red)
+        End Using
+        Using ctl As New BBTranslucentControlBase With {.Size = New Drawing.Size(40, 20), .BackColor = Drawing.Color.White, .BackgroundImage = image, .BackgroundImageAlignment = BBTranslucentControlBase.EImageAlignment.Stretch, .CacheBGBrush = True}
+            Dim pixel = Function(x As Integer, y As Integer)
+                            Using bmp As New Drawing.Bitmap(40, 20), g = Drawing.Graphics.FromImage(bmp)
+                                ctl.FillWithbackground(g, ctl.RectangleToScreen(ctl.ClientRectangle))
+                                Return bmp.GetPixel(x, y)
+                            End Using
+                        End Function
+            Assert.Equal(Drawing.Color.Red.ToArgb(), pixel(39, 0).ToArgb())
+            ctl.BackgroundImageOpacity = 128
+            Assert.InRange(pixel(39, 0).G, 100, 160)
+            ' The gradient is drawn over the image, from clear at the start edge to the end colour.
+            ctl.GradientEndColor = Drawing.Color.Blue
+            Assert.True(pixel(39, 0).B > 200 AndAlso pixel(39, 0).R < 100)
+            ctl.GradientMode = Drawing.Drawing2D.LinearGradientMode.Vertical
+            Assert.True(pixel(39, 0).R > 200)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub FindInAllDirectionsWrapsToTheFirstNode()
         Dim tv As New BBTreeView
         For Each s In {"Ann Lee", "Bob Ray", "Cy Dunn"}

@@ -111,8 +111,9 @@ Namespace Controls
             Set(ByVal value As System.Drawing.Drawing2D.LinearGradientMode)
                 If Not mGradientMode.Equals(value) Then
                     mGradientMode = value
-                    ' The mode matters only when a gradient is actually drawn without an image.
-                    If Not BackColor.Equals(GradientEndColor) AndAlso BackgroundImage Is Nothing Then
+                    ' The mode matters only when a gradient is actually drawn, with or without an
+                    ' image.
+                    If Not BackColor.Equals(GradientEndColor) Then
                         flushBrush(True)
                     End If
                 End If
@@ -131,9 +132,9 @@ Namespace Controls
                 End If
             End Get
             Set(ByVal value As System.Drawing.Color)
-                ' The cache is dropped only when a gradient can show, which is only without an
-                ' image, but the colour is stored in every case.
-                If Not mEndGradientColor.Equals(value) AndAlso BackgroundImage Is Nothing Then
+                ' The gradient is drawn with or without an image, so a new colour always drops
+                ' the cache.
+                If Not mEndGradientColor.Equals(value) Then
                     mEndGradientColor = value
                     flushBrush(True)
                 End If
@@ -191,7 +192,7 @@ Namespace Controls
                 If Not value = mBGImageAlpha Then
                     mBGImageAlpha = value
                     If BackgroundImage IsNot Nothing Then
-                        Invalidate()
+                        flushBrush(True)
                     End If
                 End If
             End Set
