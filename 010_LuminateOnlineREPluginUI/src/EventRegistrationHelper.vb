@@ -26,7 +26,7 @@ Public Class EventRegistrationHelper
     Public Sub New(ByVal mPlugin As Plugin, ByVal moNetCommunityTransaction As Transaction)
         Me.plugin = mPlugin
         If String.Equals(moNetCommunityTransaction.TransactionType, "F15C00B4-E4AA-45cb-BF13-BF3B58D340F1", StringComparison.OrdinalIgnoreCase) Then
-            EventRegistrationInformation = moNetCommunityTransaction.GetDorrivoTransactionObject(Of LOEventRegistrationTransaction)()
+            EventRegistrationInformation = moNetCommunityTransaction.GetDorrivoTransactionObject(Of TeamRaiserRegistrationTransaction)()
         ElseIf String.Equals(moNetCommunityTransaction.TransactionType, "C35B3AFF-E7F3-4940-9F22-914A61982D6F", StringComparison.OrdinalIgnoreCase) Then
             CalendarEventRegistrationInformation = moNetCommunityTransaction.GetDorrivoTransactionObject(Of LOCalendarEventRegistrationTransaction)()
         ElseIf String.Equals(moNetCommunityTransaction.TransactionType, "9DC7AD6E-BDAD-4704-A719-4610D665B33A", StringComparison.OrdinalIgnoreCase) Then
