@@ -336,7 +336,6 @@ Private Overloads Shared Function GetSvcProxyInternal(ByVal bNeedDBNum As Boolea
                         Loop
                         dr.Close()
                     End Using
-                    Threading.Thread.MemoryBarrier()
                     serviceProxySettings = loadedSettings
                     settingsByConnection(connString) = loadedSettings
                 End If

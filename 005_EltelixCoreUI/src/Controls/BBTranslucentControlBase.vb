@@ -138,7 +138,6 @@ Namespace Controls
                     mEndGradientColor = value
                     flushBrush(True)
                 End If
-                mEndGradientColor = value
 
             End Set
         End Property
